@@ -5,6 +5,13 @@ Namespace GBasic
     ''' </summary>
     Public Module GGBasic
 
+        ''' <summary>GB, reached as GBasic.GB or bare under Imports GBasic.</summary>
+        Public ReadOnly Property GB() As GBGlobal
+            Get
+                Return GBGlobal.GB
+            End Get
+        End Property
+
         ''' <summary>True for a database null (or no value at all).</summary>
         Public Function IsDBValueNull(ByVal v As Object) As Boolean
             Return v Is Nothing OrElse IsDBNull(v)
