@@ -4,8 +4,6 @@ Namespace DAO
 
     Public Interface _Field
         Property Value() As Object
-        ReadOnly Property Name() As String
-        ReadOnly Property Type() As Short
     End Interface
 
     Public Class Field
@@ -23,7 +21,7 @@ Namespace DAO
             mDeclType = If(declType, "")
         End Sub
 
-        Public ReadOnly Property Name() As String Implements _Field.Name
+        Public ReadOnly Property Name() As String
             Get
                 Return mName
             End Get
@@ -42,7 +40,7 @@ Namespace DAO
         End Property
 
         ''' <summary>The DAO type (DataTypeEnum) of the column's declared type; for an expression, of its value.</summary>
-        Public ReadOnly Property Type() As Short Implements _Field.Type
+        Public ReadOnly Property Type() As Short
             Get
                 Dim t As String = mDeclType.ToLowerInvariant()
                 Dim p As Integer = t.IndexOf("("c)

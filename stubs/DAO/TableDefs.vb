@@ -15,12 +15,6 @@ Namespace DAO
             Next
         End Sub
 
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return mTables.Count
-            End Get
-        End Property
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return mTables.GetEnumerator()
         End Function

@@ -16,7 +16,7 @@ Namespace SqlStandIn
     ''' lose their parentheses; DELETE * loses its *; Jet's UPDATE a, b SET and T-SQL's qualified SET
     ''' columns become SQLite's UPDATE a SET col=... FROM b; Jet's "table IN 'file'" reads the table
     ''' of another file (attached under an alias, the path given back in attached); Right calls
-    ''' and the bare type or date-part words of CONVERT/DATEPART/DATEADD/DATEDIFF are quoted for the
+    ''' and the bare type or date-part words of CONVERT/DATEPART/DATEADD are quoted for the
     ''' functions SqlFunctions registers; text columns of CREATE TABLE compare without case.
     ''' </summary>
     Public NotInheritable Class SqlRewriter
@@ -327,7 +327,7 @@ Namespace SqlStandIn
         End Sub
 
         ''' <summary>
-        ''' Right( is an SQLite keyword: the registered function is called by its quoted name. CONVERT's type and DATEPART/DATEADD/DATEDIFF/DATENAME's part word become text
+        ''' Right( is an SQLite keyword: the registered function is called by its quoted name. CONVERT's type and DATEPART/DATEADD's part word become text
         ''' arguments of the registered functions.
         ''' </summary>
         Private Shared Sub QuoteFunctionWords(ByVal t As List(Of Tok))
@@ -355,7 +355,7 @@ Namespace SqlStandIn
                             t(a).Text = "'" & typeText & "'"
                             t(a).Kind = K.Str
                         End If
-                    Case "DATEPART", "DATEADD", "DATEDIFF", "DATENAME"
+                    Case "DATEPART", "DATEADD"
                         If t(a).Kind = K.Ident AndAlso IsSym(t, Sig(t, a, 1), ",") Then
                             t(a).Text = "'" & t(a).Text & "'"
                             t(a).Kind = K.Str

@@ -11,12 +11,6 @@ Namespace GBasic
             mIndex = index
         End Sub
 
-        Public ReadOnly Property Name() As String
-            Get
-                Return mResult.Table.Columns(mIndex).ColumnName
-            End Get
-        End Property
-
         ''' <summary>The value in the current row; a database null is DBNull.</summary>
         Public ReadOnly Property Value() As Object
             Get
