@@ -8,7 +8,9 @@ dotnet build BackOffice.slnx -c Release -nologo -v quiet
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 mkdir -p out
 status=0
-mono "$runner" tests/bin/Release/net48/Tests.dll -noshadow -nologo -xml out/tests.xml || status=$?
+# the GUI tests need an X display: without one, they run on a virtual one (Xvfb)
+x=""; [ -n "${DISPLAY:-}" ] || x="xvfb-run -a"
+$x mono "$runner" tests/bin/Release/net48/Tests.dll -noshadow -nologo -xml out/tests.xml || status=$?
 python3 - <<'PY'
 import xml.etree.ElementTree as ET
 r = ET.parse("out/tests.xml").getroot()

@@ -11,7 +11,8 @@ Namespace SqlStandIn
     ''' <summary>
     ''' Rewrites one SQL text of a dialect for SQLite. Only what SQLite lacks changes:
     ''' date literals (Jet #mm/dd/yyyy hh:nn:ss#, T-SQL 'yyyymmdd hh:mm:ss') become ISO text, the form
-    ''' dates are stored in; = NULL and &lt;&gt; NULL outside an UPDATE's SET list become IS [NOT] NULL;
+    ''' dates are stored in, and the null date (1/1/0001, the framework's empty date) becomes NULL, where
+    ''' = and &lt;&gt; outside an UPDATE's SET list become IS [NOT] NULL;
     ''' + between text operands becomes ||; SELECT TOP n becomes LIMIT n; parenthesised UNION members
     ''' lose their parentheses; DELETE * loses its *; Jet's UPDATE a, b SET and T-SQL's qualified SET
     ''' columns become SQLite's UPDATE a SET col=... FROM b; Jet's "table IN 'file'" reads the table
@@ -28,6 +29,7 @@ Namespace SqlStandIn
             QIdent
             Num
             DateLit
+            NullDate
             Sym
         End Enum
 
@@ -218,6 +220,7 @@ Namespace SqlStandIn
         Private Shared Sub Literals(ByVal t As List(Of Tok), ByVal dialect As Dialect)
             Dim d As Date
             For Each x As Tok In t
+                d = Date.MaxValue
                 If x.Kind = K.DateLit Then
                     If Date.TryParseExact(x.Text.Trim("#"c).Trim(), New String() {"M/d/yyyy", "M/d/yyyy H:mm:ss", "M/d/yyyy H:mm", "M/d/yyyy h:mm:ss tt"}, CultureInfo.InvariantCulture, DateTimeStyles.None, d) Then
                         x.Text = d.ToString("\'yyyy-MM-dd HH:mm:ss\'", CultureInfo.InvariantCulture)
@@ -229,6 +232,10 @@ Namespace SqlStandIn
                     If Date.TryParseExact(text, formats, CultureInfo.InvariantCulture, DateTimeStyles.None, d) Then
                         x.Text = d.ToString("\'yyyy-MM-dd HH:mm:ss\'", CultureInfo.InvariantCulture)
                     End If
+                End If
+                If d = Date.MinValue Then
+                    x.Text = "NULL"
+                    x.Kind = K.NullDate
                 End If
             Next
         End Sub
@@ -306,8 +313,8 @@ Namespace SqlStandIn
         End Function
 
         ''' <summary>
-        ''' x = NULL and x &lt;&gt; NULL compare with the null value (a null date's literal is NULL):
-        ''' IS NULL / IS NOT NULL. An UPDATE's SET col = NULL stays an assignment.
+        ''' x = and x &lt;&gt; the null date ask for a null date: IS NULL / IS NOT NULL. An UPDATE's
+        ''' SET col = null date stays an assignment; a plain NULL keeps SQL's rule (= NULL matches nothing).
         ''' </summary>
         Private Shared Sub NullComparisons(ByVal t As List(Of Tok))
             Dim d As Integer() = Depths(t)
@@ -321,7 +328,8 @@ Namespace SqlStandIn
             For i As Integer = 0 To t.Count - 1
                 If IsSym(t, i, "=") OrElse IsSym(t, i, "<>") OrElse IsSym(t, i, "!=") Then
                     If i > setStart AndAlso i < setEnd AndAlso d(i) = 0 Then Continue For
-                    If IsWord(t, Sig(t, i, 1), "NULL") Then t(i).Text = If(t(i).Text = "=", " IS ", " IS NOT ")
+                    Dim n As Integer = Sig(t, i, 1)
+                    If n >= 0 AndAlso n < t.Count AndAlso t(n).Kind = K.NullDate Then t(i).Text = If(t(i).Text = "=", " IS ", " IS NOT ")
                 End If
             Next
         End Sub

@@ -49,10 +49,10 @@ Public Class GBValueTest
     End Sub
 
     <Fact>
-    Public Sub NullDateIsNullInSqlAndKeepsATimeOfDay()
+    Public Sub NullDateKeepsATimeOfDay()
         Dim d As New GBDate
         d.SetDateNull()
-        Assert.Equal("NULL", d.DateVBtoSQL(GDeclaration.EDBDriverType.EDBSQLServer))
+        Assert.Equal("'00010101'", d.DateVBtoSQL(GDeclaration.EDBDriverType.EDBSQLServer))
         Assert.True(d.DateTimeIsNull())
         d.Value = #6:30:00 PM#
         Assert.True(d.DateIsNull())

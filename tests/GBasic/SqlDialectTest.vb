@@ -92,8 +92,11 @@ Public Class SqlDialectTest
             Assert.True(GGDta.ExecuteQueryWithResult(query, Rs, n))
             Assert.Equal(1, n)
             Assert.Equal("O1", Rs.rdoColumns("InternalRef").Value)
+            ' A plain NULL keeps SQL's rule, which 007 GGlobal.vb ToSQLNumber counts on: it matches no row.
+            Assert.True(GGDta.ExecuteQueryWithResult("SELECT InternalRef FROM [Order] WHERE AccountingDate = NULL", Rs, n))
+            Assert.Equal(0, n)
             ' Setting a date back to the null date is an assignment, not a comparison.
-            Assert.True(GGDta.ExecuteQuery("UPDATE [Order] SET AccountingDate=" & TimeLimit.DateVBtoSQL(GGDta.BaseType) & " WHERE InternalRef <> NULL AND InternalRef='O3'"))
+            Assert.True(GGDta.ExecuteQuery("UPDATE [Order] SET AccountingDate=" & TimeLimit.DateVBtoSQL(GGDta.BaseType) & " WHERE InternalRef='O3'"))
             Assert.True(GGDta.ExecuteQueryWithResult(Replace(query, "TOP 1000", "TOP 1"), Rs, n))
             Assert.Equal(1, n)
             Assert.Equal("O3", Rs.rdoColumns("InternalRef").Value)

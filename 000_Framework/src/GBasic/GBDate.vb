@@ -4,7 +4,8 @@ Namespace GBasic
 
     ''' <summary>
     ''' A Date value as the parts keep it. The null date is the empty Date (#1/1/0001 00:00:00#), the
-    ''' value of a new GBDate and of a database null; its SQL literal is NULL.
+    ''' value of a new GBDate and of a database null; its SQL literal (that date in the driver's form)
+    ''' stands for a database null: compared with =, it matches the rows whose date is still null.
     ''' </summary>
     Public Class GBDate
 
@@ -40,16 +41,14 @@ Namespace GBasic
             Return Value.TimeOfDay = TimeSpan.Zero
         End Function
 
-        ''' <summary>The date literal for the driver: #mm/dd/yyyy# (Access), 'yyyymmdd' (SQL Server), NULL for the null date.</summary>
+        ''' <summary>The date literal for the driver: #mm/dd/yyyy# (Access), 'yyyymmdd' (SQL Server).</summary>
         Public Function DateVBtoSQL(ByVal driver As GDeclaration.EDBDriverType) As String
-            If DateIsNull() Then Return "NULL"
             If driver = GDeclaration.EDBDriverType.ESQLServer Then Return Value.ToString("\'yyyyMMdd\'", CultureInfo.InvariantCulture)
             Return Value.ToString("\#MM/dd/yyyy\#", CultureInfo.InvariantCulture)
         End Function
 
-        ''' <summary>The date and time literal for the driver: #mm/dd/yyyy hh:nn:ss# (Access), 'yyyymmdd hh:mm:ss' (SQL Server), NULL for the null date.</summary>
+        ''' <summary>The date and time literal for the driver: #mm/dd/yyyy hh:nn:ss# (Access), 'yyyymmdd hh:mm:ss' (SQL Server).</summary>
         Public Function DateTimeVBtoSQL(ByVal driver As GDeclaration.EDBDriverType) As String
-            If DateTimeIsNull() Then Return "NULL"
             If driver = GDeclaration.EDBDriverType.ESQLServer Then Return Value.ToString("\'yyyyMMdd HH:mm:ss\'", CultureInfo.InvariantCulture)
             Return Value.ToString("\#MM/dd/yyyy HH:mm:ss\#", CultureInfo.InvariantCulture)
         End Function
