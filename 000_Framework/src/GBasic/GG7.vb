@@ -42,6 +42,11 @@ Namespace GBasic
             SetPath("GSHAREDPATH", path)
         End Sub
 
+        ''' <summary>Where service packs for the installation are put: GSHAREDPATH\ServicePack.</summary>
+        Public Function GetServicePackFolder() As String
+            Return GetPath("GSHAREDPATH") & "\ServicePack"
+        End Function
+
     End Module
 
 End Namespace
