@@ -34,6 +34,7 @@ Friend Module Installation
                 Dim tmp As String = Path.Combine(Path.GetTempPath(), "gbinstall-" & Process.GetCurrentProcess().Id)
                 RunScript(Path.Combine(RepoRoot, "sample", "setup"), """" & tmp & """", Path.Combine(tmp, "home"))
                 mFolder = tmp
+                AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Directory.Delete(tmp, True)
             End If
             Environment.SetEnvironmentVariable("G7PATH", mFolder & "/G7")
             Environment.SetEnvironmentVariable("GPATH", mFolder & "/Data/Current")

@@ -12,6 +12,7 @@ Namespace GBasicCS
     Public Class GTrace
 
         Private Shared ReadOnly Lock As New Object
+        Private Shared ReadOnly LevelNames() As String = {"Off", "Error", "Warning", "Info", "Verbose", "Everything"}
         Private ReadOnly mSource As TraceSourceEnum
 
         Public Sub New(ByVal source As TraceSourceEnum)
@@ -41,7 +42,7 @@ Namespace GBasicCS
             Dim file As String = Global.GBasic.GGBasic.NativePath(TraceFilename)
             SyncLock Lock
                 Directory.CreateDirectory(Path.GetDirectoryName(file))
-                IO.File.AppendAllText(file, Now.ToString("yyyy-MM-dd HH:mm:ss.fff") & " [" & level.ToString() & "] " & text & Environment.NewLine)
+                IO.File.AppendAllText(file, Now.ToString("yyyy-MM-dd HH:mm:ss.fff") & " [" & LevelNames(level) & "] " & text & Environment.NewLine)
             End SyncLock
         End Sub
 
