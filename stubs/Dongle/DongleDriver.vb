@@ -1,3 +1,4 @@
+' Stand-in for the licence key (dongle) driver: no key is attached, none can be made.
 Namespace Dongle
 
     ''' <summary>

@@ -1,3 +1,4 @@
+' Stand-in for a licence key (dongle) as its driver reads it.
 Namespace Dongle
 
     ''' <summary>

@@ -7,7 +7,8 @@ Namespace GBasicCS
     ''' A trace source: lines "yyyy-MM-dd HH:mm:ss.fff [level] text" appended to
     ''' G7Path\log\&lt;source&gt;.log, those up to the source's level only. The level is
     ''' G7Path\GTrace.ini [Trace] &lt;source&gt;= (a TraceLevel number or name), Info when unset.
-    ''' It needs no GB.Init, so a module may build it at start.
+    ''' It needs no GB.Init, so a module may build it at start; without an installation (G7PATH) it
+    ''' writes nothing.
     ''' </summary>
     Public Class GTrace
 
@@ -30,6 +31,7 @@ Namespace GBasicCS
         Public Function IsTraceEnabled(ByVal level As TraceLevel) As Boolean
             Dim setting As String = ""
             Dim max As TraceLevel = TraceLevel.Info
+            If Global.GBasic.GG7.GetPath("G7PATH") = "" Then Return False ' no installation: nothing is traced
             Call New Global.GBasic.GConfig(Global.GBasic.GG7.GetPath("G7PATH") & "\GTrace.ini").ReadString("Trace", mSource.ToString(), "", setting)
             If setting <> "" Then [Enum].TryParse(setting, True, max)
             Return level <> TraceLevel.Off AndAlso level <= max
