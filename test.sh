@@ -10,7 +10,8 @@ mkdir -p out
 status=0
 # the GUI tests need an X display: without one, they run on a virtual one (Xvfb)
 x=""; [ -n "${DISPLAY:-}" ] || x="xvfb-run -a"
-$x mono "$runner" tests/bin/Release/net48/Tests.dll -noshadow -nologo -xml out/tests.xml || status=$?
+# the tests share GB, one object per process, so they run one at a time
+$x mono "$runner" tests/bin/Release/net48/Tests.dll -noshadow -nologo -parallel none -xml out/tests.xml || status=$?
 python3 - <<'PY'
 import xml.etree.ElementTree as ET
 r = ET.parse("out/tests.xml").getroot()

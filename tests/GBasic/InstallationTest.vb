@@ -49,4 +49,25 @@ Public Class InstallationTest
         Assert.Equal("ReadString", GB.Error.Method)
     End Sub
 
+    <Fact>
+    Public Sub MessageFileOfTheIniGivesItsTextsByGroupAndNumber()
+        Installation.Use()
+        GB.Init()
+        ' as 004 GGUIImport.Init reads its message file
+        Dim s As String = Nothing
+        Assert.True(New GConfig(GB.GPath & "\INI\GUIGImport.ini").ReadString("Database", "Message", "", s, False))
+        Dim MMessage As New GMMessage
+        Assert.True(MMessage.Init(GB.G7Path & "\" & s))
+        Assert.Equal("Company", MMessage.FindMessage(2, 3))
+        Assert.Equal("", MMessage.FindMessage(2, 99))
+        Dim m As New GMessage, codes As String = ""
+        Dim found As Boolean = MMessage.FindFirstMessage(2, m)
+        Do While found
+            codes &= m.Code
+            found = MMessage.FindNextMessage(m)
+        Loop
+        Assert.Equal("123456", codes)
+        Assert.False(New GMMessage().Init(GB.G7Path & "\Message\None.mdb"))
+    End Sub
+
 End Class

@@ -130,9 +130,9 @@ Namespace GBasic
             mDB = Nothing
         End Sub
 
-        ''' <summary>A database error: the call that met it returns False; the message goes to the trace.</summary>
-        Friend Shared Sub ReportError(ByVal ex As Exception)
-            System.Diagnostics.Trace.WriteLine("GBasic database error: " & ex.Message)
+        ''' <summary>A database error: the call that met it returns False; the message goes to GB.Error.</summary>
+        Friend Shared Sub ReportError(ByVal ex As Exception, <System.Runtime.CompilerServices.CallerMemberName> Optional ByVal method As String = "")
+            GBGlobal.GB.Error.InitWithString(ex.Message, GDeclaration.EErrorLevel.EError, "GMDB", method)
         End Sub
 
     End Class

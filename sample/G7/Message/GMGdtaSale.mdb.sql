@@ -1,0 +1,27 @@
+-- Message file GMGdtaSale.mdb: the numbered texts (group, number) the code asks for.
+CREATE TABLE Message (Domain INTEGER NOT NULL, Code INTEGER NOT NULL, Message TEXT NOT NULL, PRIMARY KEY (Domain, Code));
+INSERT INTO Message (Domain, Code, Message) VALUES
+(1, 1, 'Err No Sale'),
+(1, 2, 'Err Updt Trans'),
+(1, 3, 'Err Query'),
+(1, 4, 'Err No Partner'),
+(1, 5, 'Err No Vendor'),
+(1, 8, 'Notransac'),
+(1, 9, 'Trans Count'),
+(1, 10, 'Proc Trans'),
+(1, 11, 'Proc Sales'),
+(1, 13, 'Err No Payment'),
+(1, 14, 'Err No Config'),
+(1, 15, 'Err No Person'),
+(1, 16, 'Err On Client'),
+(1, 18, 'Err No Order Payment'),
+(1, 19, 'Proc CRM Sales'),
+(1, 20, 'Err Anonymous CRM Order'),
+(1, 21, 'Err No Ticket Number'),
+(1, 22, 'Err B2 B Changed'),
+(1, 24, 'Warn Unknow B2 B'),
+(1, 25, 'Log Initfor Date'),
+(1, 26, 'Log Stop'),
+(1, 27, 'Log Shift Init'),
+(1, 28, 'Log Err Sale'),
+(1, 29, 'Log Catalog Id');
