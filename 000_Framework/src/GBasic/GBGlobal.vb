@@ -52,6 +52,9 @@ Namespace GBasic
 
         Private mLastRef As Double
 
+        ''' <summary>True once Init has succeeded: the components that start GB themselves when needed look at it.</summary>
+        Friend Initialized As Boolean
+
         ''' <summary>
         ''' Reads the installation's folders again (GG7), then, with readSettings, GBasic.ini and the
         ''' active season of GPath. userName and password, when given, are the database login.
@@ -62,6 +65,7 @@ Namespace GBasic
             GPath = GG7.GetPath("GPATH")
             GCurrentPath = GG7.GetPath("GCURRENTPATH")
             GLocalPath = GG7.GetPath("GLOCALPATH")
+            Initialized = False
             GHelpPath = G7Path & "\Help"
             Temp = GLocalPath & "\Temp"
             For Each p In {New With {.Name = "G7PATH", .Value = G7Path}, New With {.Name = "GPATH", .Value = GPath}}
@@ -86,6 +90,7 @@ Namespace GBasic
             End If
             If userName <> "" Then Me.UserName = userName
             If password <> "" Then Me.Password = password
+            Initialized = True
             Return True
         End Function
 

@@ -1,0 +1,160 @@
+Imports GBasic
+
+Namespace GData
+
+    ''' <summary>
+    ''' GData's global services: the main database (the companies, their cashiers and cash desks)
+    ''' and the login. Every way the parts reach GD (GDGlobal.GD, an instance's GD, GData.GD, bare
+    ''' GD under Imports GData) gives the one shared object. Failures fill GB.Error.
+    ''' </summary>
+    Public Class GDGlobal
+
+        Private Shared ReadOnly mGD As New GDGlobal
+
+        Public Shared ReadOnly Property GD() As GDGlobal
+            Get
+                Return mGD
+            End Get
+        End Property
+
+        Private ReadOnly mDB As New GMDB
+        Private mDSN As String = ""
+
+        ''' <summary>
+        ''' Starts GB when it has not been started, then opens the main database: the data source
+        ''' named by GPath\INI\GData.ini [Database] GData. False (GB.Error filled) when it cannot.
+        ''' </summary>
+        Public Function Init() As Boolean
+            Dim GB As GBGlobal = GBGlobal.GB
+            If Not GB.Initialized Then
+                If Not GB.Init() Then Return False
+            End If
+            Dim config As New GConfig(GB.GPath & "\INI\GData.ini")
+            mDSN = ""
+            mDB.Dispose()
+            If Not config.ReadString("Database", "GData", "", mDSN, True) Then Return False
+            If Not New GDsn().Find(mDSN) Then
+                GB.Error.InitWithString("Data source " & mDSN & " not found.", GDeclaration.EErrorLevel.ECritical, "GDGlobal", "Init", mDSN)
+                Return False
+            End If
+            Return mDB.Init(mDSN)
+        End Function
+
+        ''' <summary>The data source of the main database (GData.ini [Database] GData).</summary>
+        Public ReadOnly Property DSN() As String
+            Get
+                Return mDSN
+            End Get
+        End Property
+
+        ''' <summary>The driver of the main database: Access or SQL Server.</summary>
+        Public ReadOnly Property BaseType() As GDeclaration.EDBDriverType
+            Get
+                Return mDB.BaseType
+            End Get
+        End Property
+
+        ''' <summary>How many companies the main database holds.</summary>
+        Public ReadOnly Property NumberOfCompany() As Integer
+            Get
+                Return CompanyCodes().Count
+            End Get
+        End Property
+
+        ''' <summary>The code of the only company when the database holds one; empty otherwise.</summary>
+        Public ReadOnly Property CompanyCode() As GBString
+            Get
+                Dim codes As List(Of String) = CompanyCodes()
+                Return New GBString(If(codes.Count = 1, codes(0), ""))
+            End Get
+        End Property
+
+        ''' <summary>Reads the company of that code into company (name, dongle flag, licences); False when there is none.</summary>
+        Public Function FindCompany(ByRef code As GBString, ByRef company As GCompany) As Boolean
+            Dim rs As GMDBResultSet = Nothing
+            Dim n As Integer
+            If company Is Nothing Then company = New GCompany
+            If Not mDB.ExecuteQueryWithResult("SELECT Code, Name, WithDongle FROM Company WHERE Code" & code.VBtoSQLEgal(), rs, n) Then Return False
+            If n = 0 Then
+                GBGlobal.GB.Error.InitWithString("Company " & code.Value & " not found.", GDeclaration.EErrorLevel.EError, "GDGlobal", "FindCompany", code.Value)
+                Return False
+            End If
+            company.Code.SQLToVB(rs("Code"))
+            company.Name.SQLToVB(rs("Name"))
+            company.WithDongle.SQLToVB(rs("WithDongle"))
+            If Not mDB.ExecuteQueryWithResult("SELECT RightCode FROM CompanyRight WHERE CompanyCode" & company.Code.VBtoSQLEgal(), rs, n) Then Return False
+            company.SetRights(Values(rs, "RightCode"))
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' The login: reads cashier cashierCode of company companyCode into cashier (names, admin
+        ''' flag, rights), checking password when checkPassword is set; cashDesk gets the cash desk
+        ''' of the company whose lock key is that of the key plugged into this machine, when there
+        ''' is one. False (GB.Error filled) for an unknown cashier or a wrong password.
+        ''' </summary>
+        Public Function Connect(ByRef companyCode As GBString, ByRef cashierCode As GBString, ByRef password As GBString, ByVal checkPassword As Boolean, ByRef cashier As GCashier, ByRef cashDesk As GCashDesk) As Boolean
+            Dim rs As GMDBResultSet = Nothing
+            Dim n As Integer
+            Dim where As String = " WHERE CompanyCode" & companyCode.VBtoSQLEgal() & "AND "
+            If Not mDB.ExecuteQueryWithResult("SELECT CompanyCode, Code, Name, Surname, Password, Administrator FROM Cashier" & where & "Code" & cashierCode.VBtoSQLEgal(), rs, n) Then Return False
+            If n = 0 Then
+                GBGlobal.GB.Error.InitWithString("Unknown user " & cashierCode.Value & " for company " & companyCode.Value & ".", GDeclaration.EErrorLevel.EError, "GDGlobal", "Connect", companyCode.Value & "," & cashierCode.Value)
+                Return False
+            End If
+            If checkPassword AndAlso GBString.ConvertFromSQL(rs("Password")) <> password.Value Then
+                GBGlobal.GB.Error.InitWithString("Wrong password for user " & cashierCode.Value & ".", GDeclaration.EErrorLevel.EError, "GDGlobal", "Connect", companyCode.Value & "," & cashierCode.Value)
+                Return False
+            End If
+            If cashier Is Nothing Then cashier = New GCashier
+            cashier.CompanyCode.SQLToVB(rs("CompanyCode"))
+            cashier.Code.SQLToVB(rs("Code"))
+            cashier.Name.SQLToVB(rs("Name"))
+            cashier.Surname.SQLToVB(rs("Surname"))
+            Dim admin As New GBBoolean
+            admin.SQLToVB(rs("Administrator"))
+            If Not mDB.ExecuteQueryWithResult("SELECT RightCode FROM CashierRight" & where & "CashierCode" & cashier.Code.VBtoSQLEgal(), rs, n) Then Return False
+            cashier.SetRights(admin.Value, Values(rs, "RightCode"))
+            If cashDesk Is Nothing Then cashDesk = New GCashDesk
+            Dim key As New GBString
+            If GBGlobal.GB.LockKey(key) Then FindCashDeskWithLockKey(companyCode, key, cashDesk)
+            Return True
+        End Function
+
+        ''' <summary>Reads into cashDesk the cash desk of the company whose lock key is lockKey; False when there is none.</summary>
+        Public Function FindCashDeskWithLockKey(ByRef companyCode As GBString, ByRef lockKey As GBString, ByRef cashDesk As GCashDesk) As Boolean
+            Dim rs As GMDBResultSet = Nothing
+            Dim n As Integer
+            If cashDesk Is Nothing Then cashDesk = New GCashDesk
+            If Not mDB.ExecuteQueryWithResult("SELECT CompanyCode, Code, Label, LockKey FROM CashDesk WHERE CompanyCode" & companyCode.VBtoSQLEgal() & "AND LockKey" & lockKey.VBtoSQLEgal(), rs, n) Then Return False
+            If n = 0 Then
+                GBGlobal.GB.Error.InitWithString("No cash desk of company " & companyCode.Value & " has the lock key " & lockKey.Value & ".", GDeclaration.EErrorLevel.EError, "GDGlobal", "FindCashDeskWithLockKey", companyCode.Value & "," & lockKey.Value)
+                Return False
+            End If
+            cashDesk.CompanyCode.SQLToVB(rs("CompanyCode"))
+            cashDesk.Code.SQLToVB(rs("Code"))
+            cashDesk.Label.SQLToVB(rs("Label"))
+            cashDesk.LockKey.SQLToVB(rs("LockKey"))
+            Return True
+        End Function
+
+        ''' <summary>The codes of the companies, in order; none when they cannot be read.</summary>
+        Private Function CompanyCodes() As List(Of String)
+            Dim rs As GMDBResultSet = Nothing
+            If Not mDB.ExecuteQueryWithResultNoNbr("SELECT Code FROM Company ORDER BY Code", rs) Then Return New List(Of String)
+            Return Values(rs, "Code")
+        End Function
+
+        ''' <summary>One column of every row of a result, as text.</summary>
+        Private Shared Function Values(ByVal rs As GMDBResultSet, ByVal column As String) As List(Of String)
+            Dim list As New List(Of String)
+            Do While Not rs.EOF
+                list.Add(GBString.ConvertFromSQL(rs(column)))
+                rs.MoveNext()
+            Loop
+            Return list
+        End Function
+
+    End Class
+
+End Namespace
