@@ -24,6 +24,25 @@ Namespace GUI
 
         Private mSplash As frmSplash
 
+        ''' <summary>GUI's message file, under G7Path.</summary>
+        Private Const MessageFile As String = "Message\GMGUI.mdb"
+
+        ''' <summary>GUI's own texts, read by Init.</summary>
+        Public ReadOnly Translator As New GTranslator
+
+        ''' <summary>
+        ''' Starts GUI: GB first when it has not been started (the programs read GB's folders right
+        ''' after), then GUI's message file G7Path\Message\GMGUI.mdb. False (GB.Error filled) when
+        ''' either fails.
+        ''' </summary>
+        Public Function Init() As Boolean
+            Dim GB As GBasic.GBGlobal = GBasic.GBGlobal.GB
+            If Not GB.Initialized Then
+                If Not GB.Init() Then Return False
+            End If
+            Return Translator.Init(GB.G7Path & "\" & MessageFile)
+        End Function
+
         ''' <summary>Shows the application's splash until UnloadSplash.</summary>
         Public Sub ShowSplash(ByVal app As ApplicationEnum)
             UnloadSplash()
