@@ -11,6 +11,16 @@ Public Class GUIGlobalTest
     Private ReadOnly GU As GUIGlobal = GUIGlobal.GU
 
     <Fact>
+    Public Sub InitReadsGUIsOwnTexts()
+        Installation.Use()
+        Assert.True(GBasic.GB.Init() AndAlso GU.Init())
+        Assert.Equal("Cancel", GU.Translator.GetGlobalMessage(GDeclaration.EGGUIDglobalMessages.ECancel))
+        Assert.Equal("Save As", GU.Translator.GetGlobalMessage(GDeclaration.EGGUIDglobalMessages.EGMSaveAs))
+        Assert.Equal("Photo path", GU.Translator.GetCleanMessage("&Photo path :"))
+        Assert.Equal("Save & close", GU.Translator.GetCleanMessage("&Save && close..."))
+    End Sub
+
+    <Fact>
     Public Sub DateFieldIsValidOnlyWhenFilledWithARealDate()
         Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
         Thread.CurrentThread.CurrentCulture = New CultureInfo("fr-FR")
