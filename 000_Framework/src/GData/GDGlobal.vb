@@ -89,9 +89,9 @@ Namespace GData
 
         ''' <summary>
         ''' The login: reads cashier cashierCode of company companyCode into cashier (names, admin
-        ''' flag, rights), checking password when checkPassword is set; cashDesk gets the cash desk
-        ''' of the company whose lock key is that of the key plugged into this machine, when there
-        ''' is one. False (GB.Error filled) for an unknown cashier or a wrong password.
+        ''' flag, rights), checking password when checkPassword is set. The back office logs in at
+        ''' no cash desk: cashDesk stays as given (the unattended run finds its own with
+        ''' FindCashDeskWithLockKey). False (GB.Error filled) for an unknown cashier or a wrong password.
         ''' </summary>
         Public Function Connect(ByRef companyCode As GBString, ByRef cashierCode As GBString, ByRef password As GBString, ByVal checkPassword As Boolean, ByRef cashier As GCashier, ByRef cashDesk As GCashDesk) As Boolean
             Dim rs As GMDBResultSet = Nothing
@@ -116,8 +116,6 @@ Namespace GData
             If Not mDB.ExecuteQueryWithResult("SELECT RightCode FROM CashierRight" & where & "CashierCode" & cashier.Code.VBtoSQLEgal(), rs, n) Then Return False
             cashier.SetRights(admin.Value, Values(rs, "RightCode"))
             If cashDesk Is Nothing Then cashDesk = New GCashDesk
-            Dim key As New GBString
-            If GBGlobal.GB.LockKey(key) Then FindCashDeskWithLockKey(companyCode, key, cashDesk)
             Return True
         End Function
 
