@@ -1,17 +1,13 @@
-Imports System.Resources
-
 Namespace Skidata.Internationalization
 
     ''' <summary>
-    ''' The resource files of translated texts a program has opened, one manager per program
-    ''' (MyInstance). Dispose, at the end of the program, closes them; a later MyInstance starts a
-    ''' new manager.
+    ''' The translated-text resources of a program, one manager per program (MyInstance). Dispose,
+    ''' at the end of the program, ends it; a later MyInstance starts a new manager.
     ''' </summary>
     Public Class ResourceFileManager
         Implements IDisposable
 
         Private Shared mInstance As ResourceFileManager
-        Private ReadOnly mOpened As New Dictionary(Of String, ResourceSet)(StringComparer.OrdinalIgnoreCase)
 
         Public Shared ReadOnly Property MyInstance() As ResourceFileManager
             Get
@@ -21,10 +17,6 @@ Namespace Skidata.Internationalization
         End Property
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            For Each r As ResourceSet In mOpened.Values
-                r.Close()
-            Next
-            mOpened.Clear()
             If mInstance Is Me Then mInstance = Nothing
         End Sub
 
