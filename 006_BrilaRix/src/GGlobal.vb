@@ -72,6 +72,25 @@ Module GGlobal
 	Public MLockDatabase As GMLockDatabase
 	Public MCCashState As GMCCashState
 
+    ' Message groups of the BrilaRix message file, as the forms name them.
+    Public Enum EMlocalForm
+        EMDB = GDeclaration.EGADMDomain.EGADMDfrmDBConfig
+        EMTransfer = GDeclaration.EGADMDomain.EGADMDfrmDBTransfert
+    End Enum
+
+    Public Enum ETransferFileMessage
+        EDeletionDone = 11
+    End Enum
+
+    Public Enum EDBMessages
+        EGMApplicationMessages = GDeclaration.EGADMDomain.EGADMDDBMessages
+        EGMFrmDBTransfert = GDeclaration.EGADMDomain.EGADMDfrmDBTransfert
+    End Enum
+
+    Public Enum EConfirmationMessage
+        eBackupRestoreContent = GDeclaration.EGADMDomain.EGADMBackupContent
+    End Enum
+
 #Region "SQL file"
     ''' <summary>
     ''' Rebuilds the invoicing database at path from the model GInvoicing.mdb. Only the six

@@ -1,0 +1,7 @@
+Namespace GAccount
+
+    Public Class GAGlobal
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GAccount
+
+    Public Class GCashState
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GAccount
+
+    Public Class GGAccount
+
+    End Class
+
+End Namespace

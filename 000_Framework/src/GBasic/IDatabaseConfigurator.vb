@@ -1,0 +1,7 @@
+Namespace GBasic
+
+    Public Interface IDatabaseConfigurator
+
+    End Interface
+
+End Namespace

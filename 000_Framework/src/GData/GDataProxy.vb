@@ -1,0 +1,7 @@
+Namespace GData
+
+    Public Class GDataProxy
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GData
+
+    Public Module GDeclaration
+
+    End Module
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GData
+
+    Public Class GSiteProfile
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GDta
+
+    Public Class GGDta
+
+    End Class
+
+End Namespace

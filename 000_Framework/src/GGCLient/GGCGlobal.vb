@@ -1,0 +1,7 @@
+Namespace GGCLient
+
+    Public Class GGCGlobal
+
+    End Class
+
+End Namespace

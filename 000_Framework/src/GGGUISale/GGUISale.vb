@@ -1,0 +1,7 @@
+Namespace GGGUISale
+
+    Public Class GGUISale
+
+    End Class
+
+End Namespace

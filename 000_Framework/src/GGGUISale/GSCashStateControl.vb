@@ -1,0 +1,7 @@
+Namespace GGGUISale
+
+    Public Class GSCashStateControl
+
+    End Class
+
+End Namespace

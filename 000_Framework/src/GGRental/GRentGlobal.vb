@@ -1,0 +1,7 @@
+Namespace GGRental
+
+    Public Class GRentGlobal
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GInvoicing
+
+    Public Class GGInvoicing
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GInvoicing
+
+    Public Class GIGlobal
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GSDControl
+
+    Public Class GAccessControl
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GSale
+
+    Public Module GDeclaration
+
+    End Module
+
+End Namespace

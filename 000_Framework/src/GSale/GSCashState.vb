@@ -1,0 +1,7 @@
+Namespace GSale
+
+    Public Class GSCashState
+
+    End Class
+
+End Namespace

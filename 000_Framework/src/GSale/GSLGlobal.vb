@@ -1,0 +1,7 @@
+Namespace GSale
+
+    Public Class GSLGlobal
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GSale
+
+    Public Class GSOperation
+
+    End Class
+
+End Namespace

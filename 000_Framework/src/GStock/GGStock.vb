@@ -1,0 +1,7 @@
+Namespace GStock
+
+    Public Class GGStock
+
+    End Class
+
+End Namespace

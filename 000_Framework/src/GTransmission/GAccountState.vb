@@ -1,0 +1,7 @@
+Namespace GTransmission
+
+    Public Class GAccountState
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GTransmission
+
+    Public Class GTGlobal
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace GUI
+
+    Public Class GXArray
+
+    End Class
+
+End Namespace

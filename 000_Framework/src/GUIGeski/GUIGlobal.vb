@@ -1,0 +1,7 @@
+Namespace GUIGeski
+
+    Public Class GUIGlobal
+
+    End Class
+
+End Namespace

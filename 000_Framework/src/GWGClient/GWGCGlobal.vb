@@ -1,0 +1,7 @@
+Namespace GWGClient
+
+    Public Class GWGCGlobal
+
+    End Class
+
+End Namespace
