@@ -23,7 +23,7 @@ Namespace GData
         ''' <summary>True when the cashier holds the right (e.g. "SImport"); otherwise False with GB.Error telling which.</summary>
         Public Function Allow(ByVal right As String) As Boolean
             If mRights.Contains(right) Then Return True
-            GBGlobal.GB.Error.InitWithString("The user " & Code.Value & " does not have the right " & right & ".", GDeclaration.EErrorLevel.EError, "GCashier", "Allow", right)
+            GBGlobal.GB.Error.InitWithString("The user " & Code.Value & " does not have the right " & right & ".", GBasic.GDeclaration.EErrorLevel.EError, "GCashier", "Allow", right)
             Return False
         End Function
 

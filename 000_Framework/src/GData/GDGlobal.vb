@@ -34,7 +34,7 @@ Namespace GData
             mDB.Dispose()
             If Not config.ReadString("Database", "GData", "", mDSN, True) Then Return False
             If Not New GDsn().Find(mDSN) Then
-                GB.Error.InitWithString("Data source " & mDSN & " not found.", GDeclaration.EErrorLevel.ECritical, "GDGlobal", "Init", mDSN)
+                GB.Error.InitWithString("Data source " & mDSN & " not found.", GBasic.GDeclaration.EErrorLevel.ECritical, "GDGlobal", "Init", mDSN)
                 Return False
             End If
             Return mDB.Init(mDSN)
@@ -48,7 +48,7 @@ Namespace GData
         End Property
 
         ''' <summary>The driver of the main database: Access or SQL Server.</summary>
-        Public ReadOnly Property BaseType() As GDeclaration.EDBDriverType
+        Public ReadOnly Property BaseType() As GBasic.GDeclaration.EDBDriverType
             Get
                 Return mDB.BaseType
             End Get
@@ -76,7 +76,7 @@ Namespace GData
             If company Is Nothing Then company = New GCompany
             If Not mDB.ExecuteQueryWithResult("SELECT Code, Name, WithDongle FROM Company WHERE Code" & code.VBtoSQLEgal(), rs, n) Then Return False
             If n = 0 Then
-                GBGlobal.GB.Error.InitWithString("Company " & code.Value & " not found.", GDeclaration.EErrorLevel.EError, "GDGlobal", "FindCompany", code.Value)
+                GBGlobal.GB.Error.InitWithString("Company " & code.Value & " not found.", GBasic.GDeclaration.EErrorLevel.EError, "GDGlobal", "FindCompany", code.Value)
                 Return False
             End If
             company.Code.SQLToVB(rs("Code"))
@@ -99,11 +99,11 @@ Namespace GData
             Dim where As String = " WHERE CompanyCode" & companyCode.VBtoSQLEgal() & "AND "
             If Not mDB.ExecuteQueryWithResult("SELECT CompanyCode, Code, Name, Surname, Password, Administrator FROM Cashier" & where & "Code" & cashierCode.VBtoSQLEgal(), rs, n) Then Return False
             If n = 0 Then
-                GBGlobal.GB.Error.InitWithString("Unknown user " & cashierCode.Value & " for company " & companyCode.Value & ".", GDeclaration.EErrorLevel.EError, "GDGlobal", "Connect", companyCode.Value & "," & cashierCode.Value)
+                GBGlobal.GB.Error.InitWithString("Unknown user " & cashierCode.Value & " for company " & companyCode.Value & ".", GBasic.GDeclaration.EErrorLevel.EError, "GDGlobal", "Connect", companyCode.Value & "," & cashierCode.Value)
                 Return False
             End If
             If checkPassword AndAlso GBString.ConvertFromSQL(rs("Password")) <> password.Value Then
-                GBGlobal.GB.Error.InitWithString("Wrong password for user " & cashierCode.Value & ".", GDeclaration.EErrorLevel.EError, "GDGlobal", "Connect", companyCode.Value & "," & cashierCode.Value)
+                GBGlobal.GB.Error.InitWithString("Wrong password for user " & cashierCode.Value & ".", GBasic.GDeclaration.EErrorLevel.EError, "GDGlobal", "Connect", companyCode.Value & "," & cashierCode.Value)
                 Return False
             End If
             If cashier Is Nothing Then cashier = New GCashier
@@ -126,7 +126,7 @@ Namespace GData
             If cashDesk Is Nothing Then cashDesk = New GCashDesk
             If Not mDB.ExecuteQueryWithResult("SELECT CompanyCode, Code, Label, LockKey FROM CashDesk WHERE CompanyCode" & companyCode.VBtoSQLEgal() & "AND LockKey" & lockKey.VBtoSQLEgal(), rs, n) Then Return False
             If n = 0 Then
-                GBGlobal.GB.Error.InitWithString("No cash desk of company " & companyCode.Value & " has the lock key " & lockKey.Value & ".", GDeclaration.EErrorLevel.EError, "GDGlobal", "FindCashDeskWithLockKey", companyCode.Value & "," & lockKey.Value)
+                GBGlobal.GB.Error.InitWithString("No cash desk of company " & companyCode.Value & " has the lock key " & lockKey.Value & ".", GBasic.GDeclaration.EErrorLevel.EError, "GDGlobal", "FindCashDeskWithLockKey", companyCode.Value & "," & lockKey.Value)
                 Return False
             End If
             cashDesk.CompanyCode.SQLToVB(rs("CompanyCode"))
