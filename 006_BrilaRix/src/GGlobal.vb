@@ -87,6 +87,14 @@ Module GGlobal
         EGMFrmDBTransfert = GDeclaration.EGADMDomain.EGADMDfrmDBTransfert
     End Enum
 
+    ' Status flags of a cash state in the control register (CCashState.Status).
+    <Flags()> Public Enum GSTCCashStateStatus
+        ECCSSReceived = 1
+        ECCSSTransmitted = 4
+        ECCSSAccounted = 8
+        ECCSSIsAjusted = 16
+    End Enum
+
     Public Enum EConfirmationMessage
         eBackupRestoreContent = GDeclaration.EGADMDomain.EGADMBackupContent
     End Enum

@@ -20,7 +20,7 @@ Public Class GMReset
         ' function returns True only when all four steps succeed.
         Dim ret1 As Boolean, ret2 As Boolean, ret3 As Boolean, ret4 As Boolean
         Dim supportpath As String, companypath As String
-        Dim BaseType As GDeclaration.EDBDriverType, newbasetype As GDeclaration.EDBDriverType
+        Dim BaseType As GBasic.GDeclaration.EDBDriverType, newbasetype As GBasic.GDeclaration.EDBDriverType
         Dim keepFiles As Collection
         Dim activeCode As GSeason
         Dim currentcode As GSeason

@@ -74,6 +74,27 @@ Namespace GBasic
             End Try
         End Function
 
+        ''' <summary>Runs the framework's own query, its values given as parameters @p0, @p1 ...; Nothing when it fails.</summary>
+        Friend Function Query(ByVal sql As String, ByVal ParamArray values As Object()) As DataTable
+            Try
+                Return mDB.Query(sql, values)
+            Catch ex As Exception
+                ReportError(ex)
+                Return Nothing
+            End Try
+        End Function
+
+        ''' <summary>Runs the framework's own statement, its values given as parameters @p0, @p1 ...</summary>
+        Friend Function Execute(ByVal sql As String, ByVal ParamArray values As Object()) As Boolean
+            Try
+                mDB.Execute(sql, values)
+                Return True
+            Catch ex As Exception
+                ReportError(ex)
+                Return False
+            End Try
+        End Function
+
         ''' <summary>Adds every row of the table to the table of that name (columns matched by name).</summary>
         Public Function InsertDataTable(ByVal rows As DataTable, ByVal tableName As String) As Boolean
             Dim names As String = ""

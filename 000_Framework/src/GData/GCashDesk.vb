@@ -9,6 +9,17 @@ Namespace GData
         Public Code As New GBString
         Public Label As New GBString
         Public LockKey As New GBString
+        Public TypeCode As New GBLong
+
+        Public Enum ECashDeskType
+            ECashDesk = GDeclaration.ECashDeskType.ECashDesk
+            ECentral = GDeclaration.ECashDeskType.ECentral
+            EAdmin = GDeclaration.ECashDeskType.EAdmin
+        End Enum
+
+        Public Function TypeCodeIs(ByVal type As GDeclaration.ECashDeskType) As Boolean
+            Return TypeCode.Value = type
+        End Function
 
     End Class
 

@@ -136,6 +136,90 @@ Namespace GData
             Return True
         End Function
 
+        ''' <summary>The folder of the data shared by the machines (GSHAREDPATH).</summary>
+        Public GSharedPath As String = GG7.GetPath("GSHAREDPATH")
+
+        Public Function ConnectDB() As Boolean
+            Return mDB.Init(mDSN)
+        End Function
+
+        Public Sub DisconnectDB()
+            mDB.Dispose()
+        End Sub
+
+        ''' <summary>Runs GData's own query, its values as parameters @p0, @p1 ...; Nothing when it fails.</summary>
+        Friend Function Query(ByVal sql As String, ByVal ParamArray values As Object()) As DataTable
+            Return mDB.Query(sql, values)
+        End Function
+
+        ''' <summary>
+        ''' Reads into cashDesk this machine's cash desk of the company: the one that
+        ''' GLocalPath\LocalIni\GData.ini [CashDesk] names under the company code. False when there is none.
+        ''' </summary>
+        Public Function FindMyLocalCashDesk(ByVal companyCode As GBString, ByRef cashDesk As GCashDesk) As Boolean
+            Dim code As String = ""
+            Call New GConfig(GBGlobal.GB.GLocalPath & "\LocalIni\GData.ini").ReadString("CashDesk", companyCode.Value, "", code)
+            Dim rows As DataTable = Query("SELECT CompanyCode, Code, Label, LockKey, TypeCode FROM CashDesk WHERE CompanyCode=@p0 AND Code=@p1", companyCode.Value, code)
+            If rows Is Nothing OrElse rows.Rows.Count = 0 Then
+                GBGlobal.GB.Error.InitWithString("This machine has no cash desk of company " & companyCode.Value & ".", GBasic.GDeclaration.EErrorLevel.EError, "GDGlobal", "FindMyLocalCashDesk", companyCode.Value)
+                Return False
+            End If
+            If cashDesk Is Nothing Then cashDesk = New GCashDesk
+            Dim row As DataRow = rows.Rows(0)
+            cashDesk.CompanyCode.SQLToVB(row("CompanyCode"))
+            cashDesk.Code.SQLToVB(row("Code"))
+            cashDesk.Label.SQLToVB(row("Label"))
+            cashDesk.LockKey.SQLToVB(row("LockKey"))
+            cashDesk.TypeCode.SQLToVB(row("TypeCode"))
+            Return True
+        End Function
+
+        ''' <summary>GData's settings (table Config), read from the database at each call.</summary>
+        Public ReadOnly Property GDConfig() As GDConfig
+            Get
+                Dim config As New GDConfig
+                Dim rows As DataTable = Query("SELECT StartDate, EndDate, TermPayment_Code FROM Config")
+                If rows IsNot Nothing AndAlso rows.Rows.Count > 0 Then
+                    config.StartDate.SQLToVB(rows.Rows(0)("StartDate"))
+                    config.EndDate.SQLToVB(rows.Rows(0)("EndDate"))
+                    config.TermPayment_Code.SQLToVB(rows.Rows(0)("TermPayment_Code"))
+                End If
+                Return config
+            End Get
+        End Property
+
+        Friend Function UpdateConfig(ByVal config As GDConfig, ByVal GCommit As Boolean) As Boolean
+            Dim ret As Boolean = True
+            If GCommit Then ret = mDB.BeginTransaction()
+            If ret Then ret = mDB.Execute("UPDATE Config SET StartDate=@p0, EndDate=@p1", config.StartDate.Value.ToString("yyyy-MM-dd HH:mm:ss"), config.EndDate.Value.ToString("yyyy-MM-dd HH:mm:ss"))
+            If GCommit Then mDB.EndTransaction(ret)
+            Return ret
+        End Function
+
+        Public ReadOnly Property MainCurrency() As GCurrency
+            Get
+                Return ConfigCurrency("MainCurrencyCode")
+            End Get
+        End Property
+
+        Public ReadOnly Property SecondCurrency() As GCurrency
+            Get
+                Return ConfigCurrency("SecondCurrencyCode")
+            End Get
+        End Property
+
+        ''' <summary>The currency that a column of Config names; an empty one when it names none.</summary>
+        Private Function ConfigCurrency(ByVal column As String) As GCurrency
+            Dim currency As New GCurrency
+            Dim rows As DataTable = Query("SELECT c.Code, c.CodeAlpha, c.Label FROM Currency c INNER JOIN Config f ON c.Code = f." & column)
+            If rows IsNot Nothing AndAlso rows.Rows.Count > 0 Then
+                currency.Code.SQLToVB(rows.Rows(0)("Code"))
+                currency.CodeAlpha.SQLToVB(rows.Rows(0)("CodeAlpha"))
+                currency.Label.SQLToVB(rows.Rows(0)("Label"))
+            End If
+            Return currency
+        End Function
+
         ''' <summary>The codes of the companies, in order; none when they cannot be read.</summary>
         Private Function CompanyCodes() As List(Of String)
             Dim rs As GMDBResultSet = Nothing
