@@ -1,6 +1,28 @@
 Namespace GSale
 
+    ''' <summary>The enums of GSale.</summary>
     Public Module GDeclaration
+
+        ''' <summary>
+        ''' Kind of a row of a shift's SOperation table (column OperationType). A transaction opens with
+        ''' a FirstTransaction row, then holds its sales and its payments. The sales that make the
+        ''' turnover (the shift-file list sums OperationType IN (0,4,7,10,13)) are Sale, ExchangeSale,
+        ''' OrderExchangeSale, VoucherSale and ExemptedSale; the cancellations carry negative amounts.
+        ''' </summary>
+        Public Enum EOperation
+            EType_Sale = 0
+            EType_CancelSale = 1
+            EType_Deposit = 2
+            EType_Withdraw = 3
+            EType_ExchangeSale = 4
+            EType_CancelOrderSale = 5
+            EType_PayCreditCustomer = 6
+            EType_OrderExchangeSale = 7
+            EType_FirstTransaction = 8
+            EType_VoucherSale = 10
+            ''' <summary>A ticket given with a main sale (MainInternalRef, LinkQuantity per main ticket).</summary>
+            EType_ExemptedSale = 13
+        End Enum
 
     End Module
 
