@@ -24,6 +24,11 @@ Namespace GSale
             EType_ExemptedSale = 13
         End Enum
 
+        ''' <summary>Flag of a cash state's Status (shift files, and CashState in accounting) set once the shift is closed.</summary>
+        <Flags()> Public Enum ECashStateStatus
+            ECSSClosed = 2
+        End Enum
+
     End Module
 
 End Namespace

@@ -15,6 +15,6 @@ INSERT INTO Company (Code, Name, WithDongle) VALUES ('01', 'Company 1', 0);
 INSERT INTO Cashier (CompanyCode, Code, Name, Surname, Password, Administrator) VALUES ('01', 'ADMIN', 'Administrator', '', 'admin', 1);
 INSERT INTO CashierRight (CompanyCode, CashierCode, RightCode) VALUES ('01', 'ADMIN', 'SImport'), ('01', 'ADMIN', 'SExport'), ('01', 'ADMIN', 'SEUpdate');
 INSERT INTO CashDesk (CompanyCode, Code, Label, LockKey, TypeCode) VALUES ('01', 'C1', 'Central desk', NULL, 1);
-INSERT INTO Config (StartDate, EndDate, TermPayment_Code, MainCurrencyCode, SecondCurrencyCode) VALUES ('2025-11-01 00:00:00', '2026-04-30 23:59:59', 'TP', 'EUR', NULL);
+INSERT INTO Config (StartDate, EndDate, TermPayment_Code, MainCurrencyCode, SecondCurrencyCode) VALUES ('2025-10-01 00:00:00', '2026-05-31 23:59:59', 'TP', 'EUR', NULL);
 INSERT INTO Currency (CompanyCode, Code, CodeAlpha, Label) VALUES ('01', 'EUR', 'EUR', 'Euro');
 INSERT INTO Period (CompanyCode, Code, Label, StartDate, EndDate) VALUES ('01', 'HS', 'High season', '2025-12-20 00:00:00', '2026-01-05 23:59:59'), ('01', 'LS', 'Low season', '2026-01-06 00:00:00', '2026-04-30 23:59:59');

@@ -1,0 +1,41 @@
+Imports BrilaRix
+Imports GBasic
+
+''' <summary>006 started as its admin host starts it, once per run, on the sample installation.</summary>
+Friend Module Admin
+
+    Public Function Start() As GGAdmin
+        Installation.Use()
+        Dim host As GGAdmin = New BrilaRixGlobal().GADM
+        Assert.True(host.Init(), GB.Error.ToString())
+        ' the host names this machine's cash desk (the sample's central desk) and its kind
+        GData.GD.FindMyLocalCashDesk(New GBString("01"), host.CashDesk)
+        host.IsCentral = True
+        Return host
+    End Function
+
+    ''' <summary>A season a year after the current one, in the seasons' folder, not yet written.</summary>
+    Public Function NextSeason(ByVal code As String) As GSeason
+        Dim current As New GSeason
+        Assert.True(current.FindCurrent())
+        Dim season As New GSeason
+        season.Code.Value = code
+        season.Label.Value = "Season " & code
+        season.StartDate.Value = current.StartDate.Value.AddYears(1)
+        season.EndDate.Value = current.EndDate.Value.AddYears(1)
+        season.path.Value = current.path.Value
+        season.Status.Value = ESeasonStatus.SeasonStatus_Archived
+        Return season
+    End Function
+
+    ''' <summary>One value of a query on an Access file.</summary>
+    Public Function Scalar(ByVal file As String, ByVal sql As String) As Object
+        Dim db As New GMDBDAO
+        Dim rs As DAO.Recordset = Nothing
+        Assert.True(db.Init(file))
+        Assert.True(db.ExecuteQueryWithResult(sql, rs, 0))
+        Scalar = rs.Fields(0).Value
+        db.Dispose()
+    End Function
+
+End Module
