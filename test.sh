@@ -11,7 +11,10 @@ status=0
 # the GUI tests need an X display: without one, they run on a virtual one (Xvfb)
 x=""; [ -n "${DISPLAY:-}" ] || x="xvfb-run -a"
 # the tests share GB, one object per process, so they run one at a time
-$x mono "$runner" tests/bin/Release/net48/Tests.dll -noshadow -nologo -parallel none -xml out/tests.xml || status=$?
+# the season tests move the installation's folders (GBasic.GG7 keeps them in Mono's registry under HOME):
+# the run gets a HOME of its own
+home="$(mktemp -d)"
+HOME="$home" $x mono "$runner" tests/bin/Release/net48/Tests.dll -noshadow -nologo -parallel none -xml out/tests.xml || status=$?
 python3 - <<'PY'
 import xml.etree.ElementTree as ET
 r = ET.parse("out/tests.xml").getroot()
@@ -20,4 +23,5 @@ failed = sum(int(a.get("failed", 0)) + int(a.get("errors", 0)) for a in r.iter("
 skipped = sum(int(a.get("skipped", 0)) for a in r.iter("assembly"))
 print(f"{total - failed - skipped} passed, {failed} failed" + (f", {skipped} skipped" if skipped else ""))
 PY
+rm -rf "$home"
 exit $status
