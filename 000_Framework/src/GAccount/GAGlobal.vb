@@ -1,6 +1,62 @@
+Imports GBasic
+
 Namespace GAccount
 
+    ''' <summary>
+    ''' The accounting global: each company's accounting database (GPath\DB\&lt;Company&gt;\GAccount.mdb,
+    ''' the data source GPath\INI\GAccount.ini [Database] GAccount names, followed by the company code),
+    ''' whose CashState table holds the shifts loaded into accounting. Every way the parts reach GA
+    ''' gives the one shared object. Failures fill GB.Error.
+    ''' </summary>
     Public Class GAGlobal
+        Inherits GDBGlobal
+
+        Private Shared ReadOnly mGA As New GAGlobal
+
+        Public Shared ReadOnly Property GA() As GAGlobal
+            Get
+                Return mGA
+            End Get
+        End Property
+
+        ''' <summary>The lock flag of a cash state's Status (the flags of GSale's cash states: 1 locked, 2 stopped, 4 transmitted, 8 accounted).</summary>
+        Private Const StatusLocked As Short = 1
+
+        Public Sub New()
+            MyBase.New("GAccount", True)
+        End Sub
+
+        ''' <summary>Starts GB when it has not been started, then opens the accounting database of the company.</summary>
+        Public Function Init(ByVal companyCode As GBString) As Boolean
+            If Not GBGlobal.GB.Initialized AndAlso Not GBGlobal.GB.Init() Then Return False
+            If InitDB(companyCode.Value) Then Return True
+            GetDSN(companyCode.Value) ' an unknown data source fills GB.Error
+            Return False
+        End Function
+
+        ''' <summary>Reads into cashState the accounted cash state of that reference; False when accounting has none.</summary>
+        Public Function FindCashState(ByVal companyCode As GBString, ByVal internalRef As GBString, ByRef cashState As GCashState) As Boolean
+            Dim rs As GMDBResultSet = Nothing
+            Dim n As Integer
+            If Not ExecuteQueryWithResult("SELECT Status, PositionNumber, AccountingDate FROM CashState WHERE CompanyCode" & companyCode.VBtoSQLEgal() & "AND InternalRef" & internalRef.VBtoSQLEgal(), rs, n) OrElse n = 0 Then Return False
+            If cashState Is Nothing Then cashState = New GCashState
+            cashState.Status = CShort(rs("Status").Value)
+            cashState.PositionNumber = CInt(rs("PositionNumber").Value)
+            cashState.AccountingDate.SQLToVB(rs("AccountingDate"))
+            Return True
+        End Function
+
+        ''' <summary>Clears the lock flag of every cash state of the accounting database.</summary>
+        Public Function UnLockAll() As Boolean
+            Dim rs As GMDBResultSet = Nothing
+            If Not ExecuteQueryWithResultNoNbr("SELECT DISTINCT Status FROM CashState", rs) Then Return False
+            Do While Not rs.EOF
+                Dim status As Short = CShort(rs("Status").Value)
+                If (status And StatusLocked) <> 0 AndAlso Not ExecuteQuery("UPDATE CashState SET Status = " & (status And Not StatusLocked) & " WHERE Status = " & status) Then Return False
+                rs.MoveNext()
+            Loop
+            Return True
+        End Function
 
     End Class
 

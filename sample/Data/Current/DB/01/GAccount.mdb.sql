@@ -1,0 +1,35 @@
+-- Accounting database of company 01 (data source GAccount01): the shifts loaded into accounting
+-- (CashState; Status flags 1 locked, 2 stopped, 4 transmitted, 8 accounted) and their sale, order and
+-- payment operations. One shift, stopped and accounted: that of the shift file DB\01\20250115\01-ADMIN-M1-D1-1.mdb
+-- (two day passes sold, paid in cash).
+CREATE TABLE CashState (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, InternalRef varchar(34) COLLATE NOCASE NOT NULL, AccountingDate datetime,
+  CashDeskModelCode varchar(5) COLLATE NOCASE, CashDeskCode varchar(5) COLLATE NOCASE, UserCode varchar(5) COLLATE NOCASE,
+  PositionNumber smallint NOT NULL DEFAULT 0, Status smallint NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, InternalRef));
+CREATE TABLE SaleOperation (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL, InternalRef float NOT NULL,
+  MSaleOperation_InternalRef float, TransactionCode int NOT NULL DEFAULT 0, OperationType smallint NOT NULL DEFAULT 0, OperationDate datetime,
+  TicketCompanyCode varchar(5) COLLATE NOCASE, TicketCode varchar(5) COLLATE NOCASE, TicketMinUnit int NOT NULL DEFAULT 0, TicketUsage int NOT NULL DEFAULT 0,
+  PriceGroupCode varchar(5) COLLATE NOCASE, MainCurrencyCode varchar(5) COLLATE NOCASE, TicketPrice float NOT NULL DEFAULT 0, Amount float NOT NULL DEFAULT 0,
+  TicketQuantity int NOT NULL DEFAULT 0, Difference float NOT NULL DEFAULT 0, CurrencyCode varchar(5) COLLATE NOCASE, CurrencyAmount float NOT NULL DEFAULT 0,
+  ContractCustomerCompanyCode varchar(5) COLLATE NOCASE, ContractCustomerCode varchar(5) COLLATE NOCASE, Voucher varchar(20) COLLATE NOCASE,
+  OrderCompanyCode varchar(5) COLLATE NOCASE, OrderCode varchar(10) COLLATE NOCASE, ClientCompanyCode varchar(5) COLLATE NOCASE, ClientCode varchar(10) COLLATE NOCASE,
+  PRIMARY KEY (CompanyCode, CashState_InternalRef, InternalRef));
+CREATE TABLE OrderOperation (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL, InternalRef float NOT NULL,
+  MOrderOperation_InternalRef float, TransactionCode int NOT NULL DEFAULT 0, OperationType smallint NOT NULL DEFAULT 0, OperationDate datetime,
+  TicketCompanyCode varchar(5) COLLATE NOCASE, TicketCode varchar(5) COLLATE NOCASE, TicketMinUnit int NOT NULL DEFAULT 0, TicketUsage int NOT NULL DEFAULT 0,
+  PriceGroupCode varchar(5) COLLATE NOCASE, MainCurrencyCode varchar(5) COLLATE NOCASE, TicketPrice float NOT NULL DEFAULT 0, Amount float NOT NULL DEFAULT 0,
+  TicketQuantity int NOT NULL DEFAULT 0, Difference float NOT NULL DEFAULT 0, CurrencyCode varchar(5) COLLATE NOCASE, CurrencyAmount float NOT NULL DEFAULT 0,
+  ContractCustomerCompanyCode varchar(5) COLLATE NOCASE, ContractCustomerCode varchar(5) COLLATE NOCASE, Voucher varchar(20) COLLATE NOCASE,
+  OrderCompanyCode varchar(5) COLLATE NOCASE, OrderCode varchar(10) COLLATE NOCASE, ClientCompanyCode varchar(5) COLLATE NOCASE, ClientCode varchar(10) COLLATE NOCASE,
+  PRIMARY KEY (CompanyCode, CashState_InternalRef, InternalRef));
+CREATE TABLE PaymentOperation (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL, InternalRef float NOT NULL,
+  TransactionCode int NOT NULL DEFAULT 0, OperationType smallint NOT NULL DEFAULT 0, OperationDate datetime, PaymentTypeCode varchar(5) COLLATE NOCASE,
+  MainCurrencyCode varchar(5) COLLATE NOCASE, Amount float NOT NULL DEFAULT 0, Difference float NOT NULL DEFAULT 0, CurrencyCode varchar(5) COLLATE NOCASE,
+  CurrencyAmount float NOT NULL DEFAULT 0, ContractCustomerCompanyCode varchar(5) COLLATE NOCASE, ContractCustomerCode varchar(5) COLLATE NOCASE,
+  Voucher varchar(20) COLLATE NOCASE, ClientCompanyCode varchar(5) COLLATE NOCASE, ClientCode varchar(10) COLLATE NOCASE,
+  PRIMARY KEY (CompanyCode, CashState_InternalRef, InternalRef));
+INSERT INTO CashState VALUES ('01', '01D120250115080000', '2025-01-15 00:00:00', 'M1', 'D1', 'ADMIN', 1, 10);
+INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSaleOperation_InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode,
+  TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, MainCurrencyCode, TicketPrice, Amount, TicketQuantity, CurrencyCode, CurrencyAmount) VALUES
+  ('01', '01D120250115080000', 2, 0, 1, 0, '2025-01-15 09:10:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, 40, 2, 'EUR', 40);
+INSERT INTO PaymentOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, PaymentTypeCode, MainCurrencyCode,
+  Amount, CurrencyCode, CurrencyAmount) VALUES ('01', '01D120250115080000', 3, 1, 2, '2025-01-15 09:11:00', 'CASH', 'EUR', 40, 'EUR', 40);
