@@ -27,7 +27,13 @@ Module Program
             season.EndDate.Value = current.EndDate.Value.AddYears(1)
             season.path.Value = current.path.Value
             season.Status.Value = ESeasonStatus.SeasonStatus_Archived
-            If Not (season.AddNew() AndAlso New GMFileSeason().CreateFrom(season, current)) Then
+            ' the row first: a code that exists already is refused before any file is touched
+            Dim created As Boolean = season.AddNew()
+            If created AndAlso Not New GMFileSeason().CreateFrom(season, current) Then
+                season.Delete()
+                created = False
+            End If
+            If Not created Then
                 Console.Error.WriteLine("Season " & args(0) & " not created: " & GB.Error.ToString())
                 Return 1
             End If

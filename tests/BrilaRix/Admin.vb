@@ -38,4 +38,16 @@ Friend Module Admin
         db.Dispose()
     End Function
 
+    ''' <summary>The season code of a season's data folder (INI\GSeason.ini).</summary>
+    Public Function SeasonCode(ByVal folder As String) As String
+        Dim code As String = ""
+        Assert.True(New GConfig(folder & "\INI\GSeason.ini").ReadString("Season", "Code", "", code))
+        Return code
+    End Function
+
+    ''' <summary>A path as the code writes it (backslashes), as this system names it.</summary>
+    Public Function Native(ByVal path As String) As String
+        Return SqlStandIn.SqliteDb.NativePath(path)
+    End Function
+
 End Module

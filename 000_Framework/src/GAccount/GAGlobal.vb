@@ -36,13 +36,12 @@ Namespace GAccount
 
         ''' <summary>Reads into cashState the accounted cash state of that reference; False when accounting has none.</summary>
         Public Function FindCashState(ByVal companyCode As GBString, ByVal internalRef As GBString, ByRef cashState As GCashState) As Boolean
-            Dim rs As GMDBResultSet = Nothing
-            Dim n As Integer
-            If Not ExecuteQueryWithResult("SELECT Status, PositionNumber, AccountingDate FROM CashState WHERE CompanyCode" & companyCode.VBtoSQLEgal() & "AND InternalRef" & internalRef.VBtoSQLEgal(), rs, n) OrElse n = 0 Then Return False
+            Dim rows As DataTable = Query("SELECT Status, PositionNumber, AccountingDate FROM CashState WHERE CompanyCode=@p0 AND InternalRef=@p1", companyCode.Value, internalRef.Value)
+            If rows Is Nothing OrElse rows.Rows.Count = 0 Then Return False
             If cashState Is Nothing Then cashState = New GCashState
-            cashState.Status = CShort(rs("Status").Value)
-            cashState.PositionNumber = CInt(rs("PositionNumber").Value)
-            cashState.AccountingDate.SQLToVB(rs("AccountingDate"))
+            cashState.Status = CShort(rows.Rows(0)("Status"))
+            cashState.PositionNumber = CInt(rows.Rows(0)("PositionNumber"))
+            cashState.AccountingDate.SQLToVB(rows.Rows(0)("AccountingDate"))
             Return True
         End Function
 
@@ -52,7 +51,7 @@ Namespace GAccount
             If Not ExecuteQueryWithResultNoNbr("SELECT DISTINCT Status FROM CashState", rs) Then Return False
             Do While Not rs.EOF
                 Dim status As Short = CShort(rs("Status").Value)
-                If (status And StatusLocked) <> 0 AndAlso Not ExecuteQuery("UPDATE CashState SET Status = " & (status And Not StatusLocked) & " WHERE Status = " & status) Then Return False
+                If (status And StatusLocked) <> 0 AndAlso Not Execute("UPDATE CashState SET Status=@p0 WHERE Status=@p1", status And Not StatusLocked, status) Then Return False
                 rs.MoveNext()
             Loop
             Return True

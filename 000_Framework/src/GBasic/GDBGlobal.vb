@@ -3,9 +3,12 @@ Namespace GBasic
     ''' <summary>
     ''' A framework global that owns one database, reached through the data source that the
     ''' season's settings name: GPath\INI\&lt;Name&gt;.ini, [Database] &lt;Name&gt;. A database kept per
-    ''' company has the company code after that name. Failures fill GB.Error.
+    ''' company has the company code after that name. Failures fill GB.Error. The database dialog
+    ''' configures it as an IDatabaseConfigurator: scripts &lt;Name&gt;.jpa (creation) and &lt;Name&gt;.G7
+    ''' (copy from Access).
     ''' </summary>
     Public MustInherit Class GDBGlobal
+        Implements IDatabaseConfigurator
 
         Private ReadOnly mName As String
         Private ReadOnly mPerCompany As Boolean
@@ -69,8 +72,36 @@ Namespace GBasic
             Return Nothing
         End Function
 
+        Private Function DSNOf(ByVal companyCode As String) As GDsn Implements IDatabaseConfigurator.GetDSN
+            Return GetDSN(companyCode)
+        End Function
+
+        Private ReadOnly Property HasPhotoPath() As Boolean Implements IDatabaseConfigurator.HasPhotoPath
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private ReadOnly Property ScriptName() As String Implements IDatabaseConfigurator.ScriptName
+            Get
+                Return mName & ".jpa"
+            End Get
+        End Property
+
+        Private ReadOnly Property DataTransfertScriptName() As String Implements IDatabaseConfigurator.DataTransfertScriptName
+            Get
+                Return mName & ".G7"
+            End Get
+        End Property
+
+        Private ReadOnly Property JobType() As GDeclaration.EDBJob Implements IDatabaseConfigurator.JobType
+            Get
+                Return GDeclaration.EDBJob.EDBJUser
+            End Get
+        End Property
+
         ''' <summary>The SQL Server database name of this database for a company and a season.</summary>
-        Public Function SQLServerDBName(ByVal companyCode As String, ByVal seasonCode As String) As String
+        Public Function SQLServerDBName(ByVal companyCode As String, ByVal seasonCode As String) As String Implements IDatabaseConfigurator.SQLServerDBName
             Return mName & "_" & companyCode & "_" & seasonCode
         End Function
 
@@ -103,6 +134,16 @@ Namespace GBasic
                 Return mDB
             End Get
         End Property
+
+        ''' <summary>Runs the framework's own query, its values given as parameters @p0, @p1 ...; Nothing when it fails.</summary>
+        Friend Function Query(ByVal sql As String, ByVal ParamArray values As Object()) As DataTable
+            Return If(DB Is Nothing, Nothing, DB.Query(sql, values))
+        End Function
+
+        ''' <summary>Runs the framework's own statement, its values given as parameters @p0, @p1 ...</summary>
+        Friend Function Execute(ByVal sql As String, ByVal ParamArray values As Object()) As Boolean
+            Return DB IsNot Nothing AndAlso DB.Execute(sql, values)
+        End Function
 
         Public Function ExecuteQuery(ByVal sql As String) As Boolean
             Return DB IsNot Nothing AndAlso DB.ExecuteQuery(sql)

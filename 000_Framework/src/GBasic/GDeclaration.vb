@@ -50,10 +50,10 @@ Namespace GBasic
             eFactor5 = 5
         End Enum
 
-        ''' <summary>Who a database is for.</summary>
+        ''' <summary>Who a database is for: the user's (client) job; the spellings stand at one value.</summary>
         Public Enum EDBJob
             EDBJUser = 0
-            E_JOB_CLIENT = 1
+            E_JOB_CLIENT = 0
         End Enum
 
         ''' <summary>Whether the database dialog creates the database or only asks its parameters.</summary>

@@ -9,6 +9,7 @@ Namespace GBasic
 
         Private mEngine As DAO.DBEngine
         Private mBase As DAO.Database
+        Private mPath As String
 
         ''' <summary>Opens the file; False when it is missing or not a database.</summary>
         Public Function Init(ByVal path As String) As Boolean
@@ -16,6 +17,7 @@ Namespace GBasic
             Try
                 mEngine = New DAO.DBEngine
                 mBase = mEngine.OpenDatabase(path)
+                mPath = path
                 Return True
             Catch ex As Exception
                 GMDB.ReportError(ex)
@@ -34,6 +36,23 @@ Namespace GBasic
                 Return GDeclaration.EDBDriverType.Access
             End Get
         End Property
+
+        ''' <summary>Runs the framework's own query on the file, its values given as parameters @p0, @p1 ...; Nothing when it fails.</summary>
+        Friend Function Query(ByVal sql As String, ByVal ParamArray values As Object()) As DataTable
+            Try
+                Using file As SqlStandIn.SqliteDb = SqlStandIn.SqliteDb.Open(mPath, SqlStandIn.Dialect.Jet)
+                    Return file.Query(sql, values)
+                End Using
+            Catch ex As Exception
+                GMDB.ReportError(ex)
+                Return Nothing
+            End Try
+        End Function
+
+        ''' <summary>Runs the framework's own statement on the file, its values given as parameters @p0, @p1 ...</summary>
+        Friend Function Execute(ByVal sql As String, ByVal ParamArray values As Object()) As Boolean
+            Return Query(sql, values) IsNot Nothing
+        End Function
 
         Public Function ExecuteQuery(ByVal sql As String) As Boolean
             Try

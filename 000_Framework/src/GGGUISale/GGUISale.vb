@@ -22,6 +22,11 @@ Namespace GGGUISale
             Return Connect() AndAlso mDB.ExecuteQuery(sql)
         End Function
 
+        ''' <summary>Runs the framework's own query, its values given as parameters @p0, @p1 ...; Nothing when it fails.</summary>
+        Friend Function Query(ByVal sql As String, ByVal ParamArray values As Object()) As DataTable
+            Return If(Connect(), mDB.Query(sql, values), Nothing)
+        End Function
+
         Private Function Connect() As Boolean
             Dim GB As GBGlobal = GBGlobal.GB
             Dim folder As String = GB.GLocalPath & "\LocalDB\" & GB.ActiveSeasonCode

@@ -24,22 +24,22 @@ Namespace GGGUISale
 
         ''' <summary>Reads the control record of a company's shift into control; False when there is none.</summary>
         Public Shared Function FindSCashStateControlFromInternalRef(ByRef companyCode As GBString, ByRef internalRef As GBString, ByRef control As GSCashStateControl) As Boolean
-            Dim rs As DAO.Recordset = Nothing
-            Dim n As Integer
-            If Not mGUISale.ExecuteQueryWithResult("SELECT CompanyCode, InternalRef, UserCode, CashDeskCode, CashDeskModelCode, AccountingDate, CreationDate, PositionNumber, NumFirstTicket, NumLastTicket, TurnOver FROM SCashStateControl WHERE CompanyCode" & companyCode.VBtoSQLEgal() & "AND InternalRef" & internalRef.VBtoSQLEgal(), rs, n) OrElse n = 0 Then Return False
+            Dim rows As DataTable = mGUISale.Query("SELECT CompanyCode, InternalRef, UserCode, CashDeskCode, CashDeskModelCode, AccountingDate, CreationDate, PositionNumber, NumFirstTicket, NumLastTicket, TurnOver FROM SCashStateControl WHERE CompanyCode=@p0 AND InternalRef=@p1", companyCode.Value, internalRef.Value)
+            If rows Is Nothing OrElse rows.Rows.Count = 0 Then Return False
+            Dim row As DataRow = rows.Rows(0)
             If control Is Nothing Then control = New GSCashStateControl
             With control
-                .mCompanyCode.SQLToVB(rs.Fields("CompanyCode"))
-                .mInternalRef.SQLToVB(rs.Fields("InternalRef"))
-                .mUserCode.SQLToVB(rs.Fields("UserCode"))
-                .mCashDeskCode.SQLToVB(rs.Fields("CashDeskCode"))
-                .mCashDeskModelCode.SQLToVB(rs.Fields("CashDeskModelCode"))
-                .mAccountingDate.SQLToVB(rs.Fields("AccountingDate"))
-                .mCreationDate.SQLToVB(rs.Fields("CreationDate"))
-                .mPositionNumber = CInt(Val(rs.Fields("PositionNumber").Value & ""))
-                .mNumFirstTicket = CInt(Val(rs.Fields("NumFirstTicket").Value & ""))
-                .mNumLastTicket = CInt(Val(rs.Fields("NumLastTicket").Value & ""))
-                .mTurnOver = Val(rs.Fields("TurnOver").Value & "")
+                .mCompanyCode.SQLToVB(row("CompanyCode"))
+                .mInternalRef.SQLToVB(row("InternalRef"))
+                .mUserCode.SQLToVB(row("UserCode"))
+                .mCashDeskCode.SQLToVB(row("CashDeskCode"))
+                .mCashDeskModelCode.SQLToVB(row("CashDeskModelCode"))
+                .mAccountingDate.SQLToVB(row("AccountingDate"))
+                .mCreationDate.SQLToVB(row("CreationDate"))
+                .mPositionNumber = CInt(Val(row("PositionNumber") & ""))
+                .mNumFirstTicket = CInt(Val(row("NumFirstTicket") & ""))
+                .mNumLastTicket = CInt(Val(row("NumLastTicket") & ""))
+                .mTurnOver = Val(row("TurnOver") & "")
             End With
             Return True
         End Function

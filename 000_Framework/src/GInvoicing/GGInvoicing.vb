@@ -2,41 +2,13 @@ Imports GBasic
 
 Namespace GInvoicing
 
-    ''' <summary>The invoicing database as the database dialog configures it (through GI).</summary>
+    ''' <summary>The invoicing database as the database dialog configures it: the same data source as GI's.</summary>
     Public Class GGInvoicing
-        Implements IDatabaseConfigurator
+        Inherits GDBGlobal
 
-        Public ReadOnly Property HasPhotoPath() As Boolean Implements IDatabaseConfigurator.HasPhotoPath
-            Get
-                Return False
-            End Get
-        End Property
-
-        Public Function GetDSN(ByVal companyCode As String) As GDsn Implements IDatabaseConfigurator.GetDSN
-            Return GIGlobal.GI.GetDSN(companyCode)
-        End Function
-
-        Public Function SQLServerDBName(ByVal companyCode As String, ByVal seasonCode As String) As String Implements IDatabaseConfigurator.SQLServerDBName
-            Return GIGlobal.GI.SQLServerDBName(companyCode, seasonCode)
-        End Function
-
-        Public ReadOnly Property ScriptName() As String Implements IDatabaseConfigurator.ScriptName
-            Get
-                Return "GInvoicing.jpa"
-            End Get
-        End Property
-
-        Public ReadOnly Property JobType() As GDeclaration.EDBJob Implements IDatabaseConfigurator.JobType
-            Get
-                Return GDeclaration.EDBJob.EDBJUser
-            End Get
-        End Property
-
-        Public ReadOnly Property DataTransfertScriptName() As String Implements IDatabaseConfigurator.DataTransfertScriptName
-            Get
-                Return "GInvoicing.G7"
-            End Get
-        End Property
+        Public Sub New()
+            MyBase.New("GInvoicing", True)
+        End Sub
 
     End Class
 

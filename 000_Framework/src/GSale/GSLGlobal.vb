@@ -55,14 +55,14 @@ Namespace GSale
 
         ''' <summary>Removes the shared sale data of one cash desk of a company; with GCommit in one transaction.</summary>
         Public Function ResetSharedDBForCashDesk(ByVal companyCode As String, ByVal cashDeskCode As String, ByVal GCommit As Boolean) As Boolean
-            Return ResetShared(" WHERE CompanyCode" & GBString.VBtoSQLEgal(companyCode) & "AND CashDeskCode" & GBString.VBtoSQLEgal(cashDeskCode), GCommit)
+            Return ResetShared(" WHERE CompanyCode=@p0 AND CashDeskCode=@p1", GCommit, companyCode, cashDeskCode)
         End Function
 
-        Private Function ResetShared(ByVal where As String, ByVal GCommit As Boolean) As Boolean
+        Private Function ResetShared(ByVal where As String, ByVal GCommit As Boolean, ByVal ParamArray values As Object()) As Boolean
             Dim base As GMDB = DB
             If base Is Nothing Then Return False
             If GCommit AndAlso Not base.BeginTransaction() Then Return False
-            Dim ok As Boolean = base.ExecuteQuery("DELETE FROM SOperation" & where) AndAlso base.ExecuteQuery("DELETE FROM SCashState" & where)
+            Dim ok As Boolean = base.Execute("DELETE FROM SOperation" & where, values) AndAlso base.Execute("DELETE FROM SCashState" & where, values)
             If GCommit Then base.EndTransaction(ok)
             Return ok
         End Function
@@ -141,7 +141,7 @@ Namespace GSale
             If Not ShiftIsOpen("UnLockAll") Then Return False
             If (mSCashState.Status And StatusLocked) = 0 Then Return True
             Dim status As Short = mSCashState.Status And Not StatusLocked
-            If Not mShift.ExecuteQuery("UPDATE SCashState SET Status = " & status & " WHERE CompanyCode" & mSCashState.CompanyCode.VBtoSQLEgal() & "AND InternalRef" & mSCashState.InternalRef.VBtoSQLEgal()) Then Return False
+            If Not mShift.Execute("UPDATE SCashState SET Status=@p0 WHERE CompanyCode=@p1 AND InternalRef=@p2", status, mSCashState.CompanyCode.Value, mSCashState.InternalRef.Value) Then Return False
             mSCashState.Status = status
             Return True
         End Function
@@ -158,21 +158,20 @@ Namespace GSale
         ''' currency (their CurrencyAmount). withCancellations also counts the cancellations.
         ''' </summary>
         Public Function CalculateTurnOver(ByVal mainCurrency As GData.GCurrency, ByVal secondCurrency As GData.GCurrency, ByRef turnOver As Double, ByRef secondTurnOver As Double, ByVal withCancellations As Boolean) As Boolean
-            Dim rs As DAO.Recordset = Nothing
-            Dim n As Integer
             turnOver = 0
             secondTurnOver = 0
-            If Not ShiftIsOpen("CalculateTurnOver") OrElse Not ExecuteQueryWithResult("SELECT OperationType, Amount, Difference, CurrencyCode, CurrencyAmount FROM SOperation WHERE SCashState_InternalRef" & mSCashState.InternalRef.VBtoSQLEgal(), rs, n) Then Return False
-            Do While Not rs.EOF
-                Dim type As GDeclaration.EOperation = CType(Val(rs.Fields("OperationType").Value & ""), GDeclaration.EOperation)
+            If Not ShiftIsOpen("CalculateTurnOver") Then Return False
+            Dim rows As DataTable = mShift.Query("SELECT OperationType, Amount, Difference, CurrencyCode, CurrencyAmount FROM SOperation WHERE SCashState_InternalRef=@p0", mSCashState.InternalRef.Value)
+            If rows Is Nothing Then Return False
+            For Each row As DataRow In rows.Rows
+                Dim type As GDeclaration.EOperation = CType(Val(row("OperationType") & ""), GDeclaration.EOperation)
                 If IsTurnOverOperation(type) OrElse (withCancellations AndAlso (type = GDeclaration.EOperation.EType_CancelSale OrElse type = GDeclaration.EOperation.EType_CancelOrderSale)) Then
-                    turnOver += Number(rs.Fields("Amount").Value) + Number(rs.Fields("Difference").Value)
-                    If secondCurrency IsNot Nothing AndAlso secondCurrency.Code.Value <> "" AndAlso Trim(GBString.ConvertFromSQL(rs.Fields("CurrencyCode").Value)) = Trim(secondCurrency.Code.Value) Then
-                        secondTurnOver += Number(rs.Fields("CurrencyAmount").Value)
+                    turnOver += Number(row("Amount")) + Number(row("Difference"))
+                    If secondCurrency IsNot Nothing AndAlso secondCurrency.Code.Value <> "" AndAlso Trim(GBString.ConvertFromSQL(row("CurrencyCode"))) = Trim(secondCurrency.Code.Value) Then
+                        secondTurnOver += Number(row("CurrencyAmount"))
                     End If
                 End If
-                rs.MoveNext()
-            Loop
+            Next
             Return True
         End Function
 

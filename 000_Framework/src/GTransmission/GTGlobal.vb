@@ -38,12 +38,11 @@ Namespace GTransmission
 
         ''' <summary>Reads into accountState the received state of the shift of that reference; False when there is none.</summary>
         Public Function FindAccountState(ByVal companyCode As GBString, ByVal internalRef As GBString, ByRef accountState As GAccountState) As Boolean
-            Dim rs As GMDBResultSet = Nothing
-            Dim n As Integer
-            If Not ExecuteQueryWithResult("SELECT PositionNumber, AccountingDate FROM AccountState WHERE CompanyCode" & companyCode.VBtoSQLEgal() & "AND InternalRef" & internalRef.VBtoSQLEgal(), rs, n) OrElse n = 0 Then Return False
+            Dim rows As DataTable = Query("SELECT PositionNumber, AccountingDate FROM AccountState WHERE CompanyCode=@p0 AND InternalRef=@p1", companyCode.Value, internalRef.Value)
+            If rows Is Nothing OrElse rows.Rows.Count = 0 Then Return False
             If accountState Is Nothing Then accountState = New GAccountState
-            accountState.PositionNumber = CInt(rs("PositionNumber").Value)
-            accountState.AccountingDate.SQLToVB(rs("AccountingDate"))
+            accountState.PositionNumber = CInt(rows.Rows(0)("PositionNumber"))
+            accountState.AccountingDate.SQLToVB(rows.Rows(0)("AccountingDate"))
             Return True
         End Function
 
