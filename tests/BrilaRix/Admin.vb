@@ -14,6 +14,18 @@ Friend Module Admin
         Return host
     End Function
 
+    ''' <summary>
+    ''' After a test that empties or rebuilds data: the installation as the setup makes it, and the
+    ''' admin layer reconnected to it.
+    ''' </summary>
+    Public Sub Reinstall(ByVal host As GGAdmin)
+        host.DisconnectAll()
+        host.DisconnectDB()
+        Installation.Rebuild()
+        Assert.True(GB.Init() And GData.GD.Init() And host.ConnectDB())
+        host.ConnectAll()
+    End Sub
+
     ''' <summary>A season a year after the current one, in the seasons' folder, not yet written.</summary>
     Public Function NextSeason(ByVal code As String) As GSeason
         Dim current As New GSeason

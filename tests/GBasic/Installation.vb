@@ -27,6 +27,13 @@ Friend Module Installation
         End Using
     End Function
 
+    ''' <summary>Builds the installation again in its folder: its files and databases as the setup makes them.</summary>
+    Public Sub Rebuild()
+        SyncLock GetType(Installation)
+            RunScript(Path.Combine(RepoRoot, "sample", "setup"), """" & Use() & """", Path.Combine(mFolder, "home"))
+        End SyncLock
+    End Sub
+
     ''' <summary>Builds the installation the first time, sets the folder variables, and gives its folder.</summary>
     Public Function Use() As String
         SyncLock GetType(Installation)
