@@ -87,12 +87,14 @@ Module GGlobal
         EGMFrmDBTransfert = GDeclaration.EGADMDomain.EGADMDfrmDBTransfert
     End Enum
 
-    ' Status flags of a cash state in the control register (CCashState.Status).
+    ' Status flags of a cash state in the control register (CCashState.Status): those of the shift
+    ' (1 not stopped, 4 transmitted; 8 accounted and 16 adjusted, as accounting's CashState has them)
+    ' and 32 received by the central site.
     <Flags()> Public Enum GSTCCashStateStatus
-        ECCSSReceived = 1
         ECCSSTransmitted = 4
         ECCSSAccounted = 8
         ECCSSIsAjusted = 16
+        ECCSSReceived = 32
     End Enum
 
     Public Enum EConfirmationMessage
