@@ -170,9 +170,8 @@ Public Class GMReset
             ret = GBasicGBGlobal_definst.GB.DeleteAllDirectory(GBasicGBGlobal_definst.GB.GLocalPath & "\LocalDB\" & GBasicGBGlobal_definst.GB.ActiveSeasonCode)
             ret = GBasicGBGlobal_definst.GB.DeleteAllDirectory(GBasicGBGlobal_definst.GB.GLocalPath & "\LocalINI\" & GBasicGBGlobal_definst.GB.ActiveSeasonCode)
 
-            ' This cleans the database at the non-season LocalDB path, not the season copy just
-            ' deleted.
-            ret = GGlobal.CleanTransmission(GBasicGBGlobal_definst.GB.GLocalPath & "\LocalDB\GTransmission.MDB")
+            ' This cleans the copy made above in G7Path\LocalDB, not the season copy just deleted.
+            ret = GGlobal.CleanTransmission(GBasicGBGlobal_definst.GB.G7Path & "\LocalDB\GTransmission.MDB")
 
             GGlobal.CleanLastTicketNumber(True)
 
