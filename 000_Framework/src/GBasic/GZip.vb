@@ -31,11 +31,11 @@ Namespace GBasic
 
         ''' <summary>
         ''' Puts in zipFile the files that files names (quoted paths or patterns, space-separated).
-        ''' recursePatterns matches each pattern in every folder below its own; recurseFolders takes
-        ''' whole folders that match; relative stores names from the pattern's folder down, otherwise
-        ''' the full path without its root. exclude holds patterns of names left out. comment is
-        ''' written as the archive comment. append adds to an archive that is there instead of making
-        ''' a new one. The password is not used: System.IO.Compression does not encrypt.
+        ''' recursePatterns matches each pattern in every folder below its own; recurseFolders (zip -r)
+        ''' takes whole folders that match, and a wildcard pattern's files in every folder below;
+        ''' relative stores names from the pattern's folder down, otherwise the full path without its
+        ''' root. exclude holds patterns of names left out. comment is written as the archive comment.
+        ''' append adds to an archive that is there instead of making a new one. The password is not used: System.IO.Compression does not encrypt.
         ''' </summary>
         Public Function ZIPFiles(ByVal comment As String, ByVal files As String, ByVal zipFile As String, ByVal recursePatterns As Boolean, ByVal recurseFolders As Boolean, ByVal relative As Boolean, ByVal exclude As String, ByVal password As String, ByVal factor As GDeclaration.EZipFactor, ByVal append As Boolean) As Short
             Dim names As New List(Of String), sources As New List(Of String)
@@ -44,7 +44,7 @@ Namespace GBasic
                 Dim folder As String = Path.GetDirectoryName(pattern)
                 If folder = "" Then folder = "."
                 Dim mask As String = Path.GetFileName(pattern)
-                Dim found As List(Of String) = GDirectory.ListFiles(folder, mask, recursePatterns)
+                Dim found As List(Of String) = GDirectory.ListFiles(folder, mask, recursePatterns OrElse (recurseFolders AndAlso mask.IndexOfAny("*?".ToCharArray()) >= 0))
                 If recurseFolders Then
                     For Each d As String In GDirectory.SubFolders(folder)
                         If GGBasic.MaskMatches(Path.GetFileName(d), mask) Then found.AddRange(GDirectory.ListFiles(d, "*", True))

@@ -56,4 +56,15 @@ INSERT INTO Message (Domain, Code, Message) VALUES
 (11, 3, 'Coding Type'),
 (12, 1, 'Message 12-1'),
 (12, 3, 'Title'),
-(12, 4, 'Message Text');
+(12, 4, 'Message Text'),
+(14, 1, 'Inventory'),
+(14, 2, 'Shifts'),
+(14, 4, 'Local Data'),
+(14, 8, 'Admin Data'),
+(14, 16, 'Invoicing'),
+(14, 32, 'Accounting'),
+(14, 64, 'Rental'),
+(14, 128, 'CRM'),
+(14, 256, 'DTA'),
+(14, 512, 'Stock'),
+(14, 1024, 'Shared Sale');
