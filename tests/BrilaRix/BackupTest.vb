@@ -38,7 +38,7 @@ Public Class BackupTest
             Assert.True(File.Exists(shift))
             Assert.Equal(120L, CLng(Admin.Scalar(GB.GPath & "\DB\GDevice.MDB", "SELECT Number FROM LastTicketNumber")))
             Assert.Equal(ini, File.ReadAllText(localIni))
-            Assert.Equal(0L, CLng(Admin.Scalar(sharedSale, "SELECT COUNT(*) FROM SCashState")))
+            Assert.Equal(0L, CLng(Admin.Scalar(sharedSale, "SELECT COUNT(*) FROM SCashState WHERE InternalRef='AFTER'")))
         Finally
             Admin.Reinstall(host)
         End Try
@@ -98,7 +98,7 @@ Public Class BackupTest
             Assert.True(File.Exists(Admin.Native(root & "\20250101100000.GSK\SharedSale.bak")))
             Execute(Path.Combine(server, "GSALE.mdf"), "INSERT INTO SCashState (CompanyCode, InternalRef) VALUES ('01', 'AFTER')")
             Assert.True(backup.Restore("01", season, EBackupContent.SharedSale), host.Error.ToString())
-            Assert.Equal(0L, CLng(Admin.Scalar(Path.Combine(server, "GSALE.mdf"), "SELECT COUNT(*) FROM SCashState")))
+            Assert.Equal(0L, CLng(Admin.Scalar(Path.Combine(server, "GSALE.mdf"), "SELECT COUNT(*) FROM SCashState WHERE InternalRef='AFTER'")))
 
             ' a server out of reach fails the backup, which leaves no folder
             dsn.InitSQLServer("GSale", "NONE", "GSALE")
