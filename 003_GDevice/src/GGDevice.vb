@@ -466,7 +466,7 @@ Public Class GGDevice
 
             ' The support list is fetched again for each company and filtered by company code.
             ' Each entry is written as SupportCode=PrinterCode,PaperSource.
-            Dim supports As System.Collections.Generic.List(Of GDSupport) = GDSupport.GetAll(type)
+            Dim supports As System.Collections.Generic.List(Of GDSupport) = New System.Collections.Generic.List(Of GDSupport)(GDSupport.GetAll(type))
             For Each supp As GDSupport In supports
                 If supp.CompanyCode = company Then
                     TextLine = TextLine & supp.SupportCode & "=" & CStr(supp.PrinterCode)
@@ -489,7 +489,7 @@ Public Class GGDevice
             Dim TextLine = "[ViewCompany" & count & "]" & vbCrLf
             TextLine = TextLine & "Company=" & company & vbCrLf
 
-            Dim supports As System.Collections.Generic.List(Of GDSupportView) = GDSupportView.GetAll()
+            Dim supports As System.Collections.Generic.List(Of GDSupportView) = New System.Collections.Generic.List(Of GDSupportView)(GDSupportView.GetAll())
             For Each supp As GDSupportView In supports
                 If supp.CompanyCode = company Then
                     ' View supports are written as SupportCode=ReaderCode,PaperSource under

@@ -73,7 +73,7 @@ Public Class GPaymentTerminal
     ''' </summary>
     Public Property Description As String
 
-    <NonSerialized()> Private _Terminal As ITerminal
+    Private _Terminal As ITerminal
 
     ''' <summary>
     ''' The terminal object as communcation interface (defined in FEL)

@@ -2,7 +2,7 @@ Namespace GBasic
 
     ''' <summary>
     ''' The last error of a component: where it happened (Class, Method), its text (message), its
-    ''' level and what goes with it (Info, Details, ErrNumber, Source). GB.Error is the one object
+    ''' level and what goes with it (Info, Details, ErrNumber, ErrSource). GB.Error is the one object
     ''' the components share; each failing call fills it for the caller to show or log.
     ''' </summary>
     Public Class GError
@@ -11,7 +11,7 @@ Namespace GBasic
         Public Method As String = ""
         Public Info As String = ""
         Public Details As String = ""
-        Public Source As String = ""
+        Public ErrSource As String = ""
         Public ErrNumber As Integer
         Public Level As GDeclaration.EErrorLevel
         ''' <summary>The text, with the group (Domain) and number it was taken from.</summary>
@@ -40,7 +40,7 @@ Namespace GBasic
             Me.Info = If(info, "")
             Me.Details = If(details, "")
             Me.ErrNumber = errNumber
-            Me.Source = If(source, "")
+            ErrSource = If(source, "")
         End Sub
 
         ''' <summary>One line for a log: "Class.Method: message (info) [details] #number".</summary>

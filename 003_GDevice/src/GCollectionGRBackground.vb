@@ -1,0 +1,4 @@
+Public Class GCollectionGRBackground
+    Inherits GBasic.GGenericCollection(Of GRBackground)
+
+End Class

@@ -1,0 +1,4 @@
+Public Class GCollectionGRField
+    Inherits GBasic.GGenericCollection(Of GRField)
+
+End Class

@@ -1,0 +1,4 @@
+Public Class GCollectionGRRental
+    Inherits GBasic.GGenericCollection(Of GRRental)
+
+End Class
