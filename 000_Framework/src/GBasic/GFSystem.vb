@@ -42,6 +42,15 @@ Namespace GBasic
             For Each p As Process In Process.GetProcessesByName(name)
                 Return p.Id
             Next
+            ' a program run by Mono is a process of mono: its command line (Linux's /proc) names the program
+            For Each p As Process In Process.GetProcesses()
+                Dim args() As String = {}
+                Try
+                    args = IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0))
+                Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException
+                End Try
+                If args.Skip(1).Any(Function(a) String.Equals(IO.Path.GetFileName(a), name & ".exe", StringComparison.OrdinalIgnoreCase)) Then Return p.Id
+            Next
             Return 0
         End Function
 

@@ -1,6 +1,35 @@
--- Message file GMGDevice.mdb: the numbered texts (group, number) the code asks for.
+-- Message file GMGDevice.mdb: the numbered texts (group, number) the device layer (003) asks for.
+-- Groups: 0 request status, 1 display types, 2 request types, 3 printer types (255: all printers), 4 paper
+-- sources, 5 chips, 6 reader types, 7 manufacturers, 8 printer errors, 14 the wait for the print task,
+-- 15 the print task's start, 16 media kinds, 17 the payment terminal's modes.
 CREATE TABLE Message (Domain INTEGER NOT NULL, Code INTEGER NOT NULL, Message TEXT NOT NULL, PRIMARY KEY (Domain, Code));
 INSERT INTO Message (Domain, Code, Message) VALUES
-(3, 255, 'Message 3-255'),
-(14, 0, 'Title'),
-(14, 1, 'Question');
+(0, 0, 'Not treated'), (0, 1, 'Waiting'), (0, 2, 'Printing'), (0, 3, 'In use'), (0, 4, 'Sale cancelled'),
+(0, 5, 'Sale retried'), (0, 6, 'Printed'), (0, 7, 'Control code accepted'), (0, 8, 'Cancel error'),
+(0, 9, 'Control code error'), (0, 10, 'Control ticket not found'), (0, 11, 'Ticket exists already'),
+(0, 12, 'End of validity not found'), (0, 13, 'Wrong key card'), (0, 14, 'Paper jam'), (0, 15, 'Receive error'),
+(0, 16, 'Low paper'), (0, 17, 'Technical fault'), (0, 18, 'Field out of the ticket'), (0, 19, 'Print head up'),
+(0, 20, 'Low ribbon'), (0, 21, 'Setup lost'), (0, 22, 'Printer not found'), (0, 23, 'Cancelled'),
+(1, 1, 'Citizen'), (1, 2, 'Epson'), (1, 3, 'KC350'),
+(2, 0, 'None'), (2, 1, 'Print'),
+(3, 0, 'None'), (3, 1, 'Thomson'), (3, 2, 'IER 411'), (3, 3, 'Intermec F4'), (3, 4, 'SD360'), (3, 5, 'Onit'),
+(3, 6, 'SD370 MX'), (3, 7, 'SD370 TX'), (3, 8, 'SD360 3 stacks'), (3, 9, 'SD370 TX 3 stacks'), (3, 10, 'KeyDuo'),
+(3, 11, 'Evolis SB'), (3, 12, 'Barcode scanner'), (3, 13, 'Garsalix'), (3, 14, 'Onit encoder'), (3, 15, 'Linio 256'),
+(3, 16, 'SD550'), (3, 17, 'PIXO Light'), (3, 18, 'SD805'), (3, 19, 'Key 805'), (3, 20, 'Key detector gate'),
+(3, 21, 'Duo 805'), (3, 22, 'Light 805'), (3, 23, 'Mobile reader gate'), (3, 24, 'CO Unlimited 1 stack'),
+(3, 25, 'CO Unlimited 3 stacks'), (3, 26, 'CO Unlimited leporello'), (3, 255, 'All printers'),
+(4, 1, 'Paper'), (4, 2, 'Paper 1'), (4, 3, 'Paper 2'), (4, 4, 'Paper, back'), (4, 5, 'Paper, front'),
+(4, 6, 'Key card, front'), (4, 7, 'Key card stack'), (4, 8, 'Key card stack 1'), (4, 9, 'Key card stack 2'),
+(4, 10, 'Key card stack 3'), (4, 11, 'Key card stacks 1+2'), (4, 12, 'Key card stacks 1+3'), (4, 13, 'Key card stacks 2+3'),
+(4, 14, 'Key card stacks 1+2+3'), (4, 15, 'Paper stack 1'), (4, 16, 'Paper stack 2'), (4, 17, 'Paper stack 3'),
+(4, 18, 'Paper stacks 1+2'), (4, 19, 'Paper stacks 1+3'), (4, 20, 'Paper stacks 2+3'), (4, 21, 'Paper stacks 1+2+3'),
+(4, 22, 'Contactless station'), (4, 23, 'Disk'),
+(5, 1, 'Key card chip'), (5, 2, 'Key ticket chip'), (5, 3, 'Drinks chip'),
+(6, 1, 'Barcode reader'), (6, 2, 'TC42 reader'), (6, 3, 'Reader of the printer'),
+(7, 1, 'Maker one'), (7, 2, 'Maker two'),
+(8, 1, 'Printer error'), (8, 2, 'Paper out'), (8, 3, 'Paper partly out'), (8, 4, 'Printer error, waiting'),
+(8, 5, 'Paper out, waiting'), (8, 6, 'Paper partly out, waiting'),
+(14, 0, 'Printing'), (14, 1, 'The print task has not taken the request. Wait again?'),
+(15, 0, 'The print task did not start'),
+(16, 1, 'Paper ticket'), (16, 2, 'Key ticket'), (16, 3, 'Key card'), (16, 4, 'Gloves'),
+(17, 0, 'Undefined payment mode');
