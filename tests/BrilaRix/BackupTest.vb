@@ -29,14 +29,14 @@ Public Class BackupTest
 
             ' the season's data, this machine's and the shared sale change after the backup
             File.Delete(shift)
-            Execute(GB.GPath & "\DB\GDevice.MDB", "UPDATE LastTicketNumber SET Number=0")
+            Execute(GB.GPath & "\DB\GDevice.MDB", "UPDATE LastTicketNumber SET TicketNumber=0")
             Dim ini As String = File.ReadAllText(localIni)
             File.WriteAllText(localIni, "")
             Execute(sharedSale, "INSERT INTO SCashState (CompanyCode, InternalRef) VALUES ('01', 'AFTER')")
 
             Assert.True(backup.Restore("01", season, Unlicensed), host.Error.ToString())
             Assert.True(File.Exists(shift))
-            Assert.Equal(120L, CLng(Admin.Scalar(GB.GPath & "\DB\GDevice.MDB", "SELECT Number FROM LastTicketNumber")))
+            Assert.Equal(120L, CLng(Admin.Scalar(GB.GPath & "\DB\GDevice.MDB", "SELECT TicketNumber FROM LastTicketNumber")))
             Assert.Equal(ini, File.ReadAllText(localIni))
             Assert.Equal(0L, CLng(Admin.Scalar(sharedSale, "SELECT COUNT(*) FROM SCashState WHERE InternalRef='AFTER'")))
         Finally

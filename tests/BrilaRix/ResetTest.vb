@@ -12,6 +12,7 @@ Public Class ResetTest
     <Fact>
     Public Sub ResetSaleOnTheCentralEmptiesTheSaleDataButTheInvoicingSettings()
         Dim host As GGAdmin = Admin.Start()
+        Queue()
         Try
             ' the company's accounting on a SQL Server (driver type 2): its database is dropped
             Dim server As New GSQLServer, script As String = Path.GetTempFileName()
@@ -49,6 +50,7 @@ Public Class ResetTest
     Public Sub ResetSaleOnACashDeskEmptiesItsOwnSharedSalesAndTheWholeCompanyFolder()
         Dim host As GGAdmin = Admin.Start()
         host.IsCentral = False
+        Queue()
         Try
             Assert.True(New GMReset().ResetSale("01", "D1"), GB.Error.ToString())
             Assert.Equal(1L, Count(SharedSale, "SCashState"))
@@ -69,6 +71,7 @@ Public Class ResetTest
     Public Sub InitSaleRebuildsTheSeasonDataFromTheModelsAndMovesTheTransmissionOutOfTheSeason()
         Dim host As GGAdmin = Admin.Start()
         host.IsCentral = False
+        Queue()
         Try
             Assert.True(New GMReset().InitSale("01", "D1"))
             Assert.Equal(1L, Count(SharedSale, "SCashState"))
@@ -161,6 +164,12 @@ Public Class ResetTest
         Next
         Assert.True(db.ExecuteQuery("DROP TABLE Bloat"))
         db.Dispose()
+    End Sub
+
+    ''' <summary>A print request waiting and one in process, as the print queue holds them.</summary>
+    Private Shared Sub Queue()
+        File.WriteAllText(Admin.Native(GB.GLocalPath & "\PRINT\WAIT\C1_1-1-1.1"), "")
+        File.WriteAllText(Admin.Native(GB.GLocalPath & "\PRINT\INPROCESS\C1_2-1-1.1"), "")
     End Sub
 
 End Class

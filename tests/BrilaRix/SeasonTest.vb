@@ -84,7 +84,7 @@ Public Class SeasonTest
         Dim start As Date = CDate(Admin.Scalar(folder & "\DB\GData.mdb", "SELECT StartDate FROM Period WHERE Code='HS'"))
         Assert.Equal(New Date(2026, 12, 20), start)
         Assert.Equal(0L, CLng(Admin.Scalar(folder & "\DB\GDevice.MDB", "SELECT COUNT(*) FROM LastTicketNumber")))
-        Assert.Equal(120L, CLng(Admin.Scalar(GB.GPath & "\DB\GDevice.MDB", "SELECT Number FROM LastTicketNumber")))
+        Assert.Equal(120L, CLng(Admin.Scalar(GB.GPath & "\DB\GDevice.MDB", "SELECT TicketNumber FROM LastTicketNumber")))
         Assert.True(File.Exists(Admin.Native(GB.GLocalPath & "\LocalDB\N2026\GuiSale.mdb")))
 
         Assert.True(New GMFileSeason().Delete(season))

@@ -1,2 +1,3 @@
 -- Model of the device database GDevice.MDB: no ticket printed yet.
-CREATE TABLE LastTicketNumber (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PrinterCode varchar(10) COLLATE NOCASE NOT NULL, Number integer, PRIMARY KEY (CompanyCode, PrinterCode));
+CREATE TABLE LastTicketNumber (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashDeskCode varchar(5) COLLATE NOCASE NOT NULL,
+  TicketNumber integer, FirstDate datetime, LastDate datetime, PRIMARY KEY (CompanyCode, CashDeskCode));
