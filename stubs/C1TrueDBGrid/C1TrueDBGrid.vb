@@ -2,7 +2,9 @@
 ' DataGridView: it shows the rows of its DataSource (a GUI.GXArray binds it), keeps per column a
 ' caption and display settings (Columns, Splits(0).DisplayColumns), raises FetchCellStyle /
 ' FetchRowStyle as cells are formatted and RowColChange when the current cell moves.
-' The design layout in PropBag (ComponentOne's format) is kept, not read.
+' PropBag, the design layout, is in a plain format of our own (the forms' .resx hold it), one line
+' a column: "<index>;<caption>[;<flags>]", flags any of H (the display column is hidden) and F
+' (FetchStyle: FetchCellStyle is raised for its cells), e.g. "0;Path;H F"; other lines are ignored.
 Imports System.Collections.Generic
 Imports System.Drawing
 Imports System.Windows.Forms
@@ -32,8 +34,7 @@ Namespace C1.Win.C1TrueDBGrid
         Public ReadOnly Images As New List(Of Image)
         Public ReadOnly PreviewInfo As New PreviewInfo
         Public ReadOnly PrintInfo As New PrintInfo
-        ''' <summary>The design layout, in ComponentOne's format: kept, not read.</summary>
-        Public PropBag As String = ""
+        Private mPropBag As String = ""
 
         Public Event FetchCellStyle(ByVal sender As Object, ByVal e As FetchCellStyleEventArgs)
         Public Event FetchRowStyle(ByVal sender As Object, ByVal e As FetchRowStyleEventArgs)
@@ -62,6 +63,25 @@ Namespace C1.Win.C1TrueDBGrid
             Set(ByVal value As Object)
                 CurrentCell = Nothing
                 MyBase.DataSource = value
+            End Set
+        End Property
+
+        ''' <summary>The design layout (format at the top of this file): each column's caption, visibility and FetchStyle.</summary>
+        Public Property PropBag() As String
+            Get
+                Return mPropBag
+            End Get
+            Set(ByVal value As String)
+                mPropBag = If(value, "")
+                For Each line As String In mPropBag.Split(New Char() {ChrW(10), ChrW(13)}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim parts() As String = line.Split(";"c)
+                    Dim index As Integer
+                    If parts.Length < 2 OrElse Not Integer.TryParse(parts(0).Trim(), index) OrElse index < 0 Then Continue For
+                    Dim flags As String = If(parts.Length > 2, parts(2).ToUpperInvariant(), "")
+                    mColumns(index).Caption = parts(1)
+                    mSplits(0).DisplayColumns(index).FetchStyle = flags.Contains("F")
+                    mSplits(0).DisplayColumns(index).Visible = Not flags.Contains("H")
+                Next
             End Set
         End Property
 

@@ -29,10 +29,10 @@ Namespace C1.Win.C1TrueDBGrid
             End Set
         End Property
 
-        ''' <summary>The text of this column in the current row ("" without a current row).</summary>
+        ''' <summary>The text of this column in the current row (the first row until one is chosen; "" without rows).</summary>
         Public ReadOnly Property Text() As String
             Get
-                Return mGrid.CellText(mGrid.CurrentCellAddress.Y, mIndex)
+                Return mGrid.CellText(Math.Max(0, mGrid.CurrentCellAddress.Y), mIndex)
             End Get
         End Property
 

@@ -446,6 +446,7 @@ Namespace SqlStandIn
             Next
             For Each i As Integer In pairs
                 Blank(t, i)
+                t(i).Text = " " ' keeps ")UNION(" apart
             Next
         End Sub
 

@@ -10,6 +10,10 @@ CREATE TABLE CashDesk (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varc
   TypeCode integer NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, Code));
 CREATE TABLE Config (StartDate datetime, EndDate datetime, TermPayment_Code varchar(5) COLLATE NOCASE, MainCurrencyCode varchar(5) COLLATE NOCASE, SecondCurrencyCode varchar(5) COLLATE NOCASE);
 CREATE TABLE Currency (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, CodeAlpha varchar(3) COLLATE NOCASE, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE Ticket (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Usage int NOT NULL DEFAULT 1, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code, Usage));
+CREATE TABLE PriceGroup (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE PaymentType (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE ContractCustomer (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Name varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
 CREATE TABLE Period (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, StartDate datetime, EndDate datetime, PRIMARY KEY (CompanyCode, Code));
 INSERT INTO Company (Code, Name, WithDongle) VALUES ('01', 'Company 1', 0);
 INSERT INTO Cashier (CompanyCode, Code, Name, Surname, Password, Administrator) VALUES ('01', 'ADMIN', 'Administrator', '', 'admin', 1);
@@ -17,4 +21,7 @@ INSERT INTO CashierRight (CompanyCode, CashierCode, RightCode) VALUES ('01', 'AD
 INSERT INTO CashDesk (CompanyCode, Code, Label, LockKey, TypeCode) VALUES ('01', 'C1', 'Central desk', NULL, 1);
 INSERT INTO Config (StartDate, EndDate, TermPayment_Code, MainCurrencyCode, SecondCurrencyCode) VALUES ('2025-10-01 00:00:00', '2026-05-31 23:59:59', 'TP', 'EUR', NULL);
 INSERT INTO Currency (CompanyCode, Code, CodeAlpha, Label) VALUES ('01', 'EUR', 'EUR', 'Euro');
+INSERT INTO Ticket (CompanyCode, Code, Usage, Label) VALUES ('01', 'DAY', 1, 'Day pass');
+INSERT INTO PriceGroup (CompanyCode, Code, Label) VALUES ('01', 'ADULT', 'Adult');
+INSERT INTO PaymentType (CompanyCode, Code, Label) VALUES ('01', 'CASH', 'Cash'), ('01', 'TP', 'Term payment');
 INSERT INTO Period (CompanyCode, Code, Label, StartDate, EndDate) VALUES ('01', 'HS', 'High season', '2025-12-20 00:00:00', '2026-01-05 23:59:59'), ('01', 'LS', 'Low season', '2026-01-06 00:00:00', '2026-04-30 23:59:59');
