@@ -435,6 +435,7 @@ Public Class GGAdmin
 
         frm = New frmDBConfig
         frm.ShowMe(id, CompanyCode, Component, CreateMode, AllowChangeAccessLocation, DBTitle, BackupLocation)
+        frm.Dispose() ' disposed at once: left to the finalizer, an owned dialog lays out its owner there (Mono)
 
     End Sub
 
@@ -463,6 +464,7 @@ Public Class GGAdmin
         frm.ShowMe(companyCode, True, "", Title, Message, GDeclaration.EDBCreateMode.EDBCCreate, 0, NewCode)
         ' The company code is copied back, so Cashier keeps whatever code the dialog leaves in it.
         creator.CompanyCode = companyCode
+        frm.Dispose() ' disposed at once: left to the finalizer, an owned dialog lays out its owner there (Mono)
     End Sub
 
     Public Sub ShowDBTransfert()
@@ -475,6 +477,7 @@ Public Class GGAdmin
         System.Windows.Forms.Application.DoEvents()
 
         frm.ShowMe(True, "", "", "", "")
+        frm.Dispose() ' disposed at once: left to the finalizer, an owned dialog lays out its owner there (Mono)
 
     End Sub
 
@@ -485,6 +488,7 @@ Public Class GGAdmin
         frm = New frmEncryption
 
         frm.ShowDialog()
+        frm.Dispose() ' disposed at once: left to the finalizer, an owned dialog lays out its owner there (Mono)
     End Sub
 
     Public Sub Trace()

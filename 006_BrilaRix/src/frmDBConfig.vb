@@ -104,6 +104,7 @@ Friend Class frmDBConfig
                 DBSQLServerName.Value = DSN.SQLServer
                 Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
                 frm.ShowMe(CompanyCode, False, Component.ScriptName, OldPass, DBSQLServerName, GDeclaration.EDBCreateMode.EDBCAskParam, Component.JobType, cancel)
+                frm.Dispose() ' disposed at once: left to the finalizer, an owned dialog lays out its owner there (Mono)
                 Me.Cursor = System.Windows.Forms.Cursors.Default
                 If cancel.Value = False Then
                     DSN.InitSQLServer(DSN.Name, DBSQLServerName.Value, OldPass.Value)
@@ -201,6 +202,7 @@ Friend Class frmDBConfig
         frm.ShowMe(False, Component.DataTransfertScriptName, DSN.SQLServer, _
                 Component.SQLServerDBName(CompanyCode.Value, GBasicGBGlobal_definst.GB.ActiveSeasonCode), _
                 Access_Db_File.Path)
+        frm.Dispose() ' disposed at once: left to the finalizer, an owned dialog lays out its owner there (Mono)
 
         Me.Cursor = System.Windows.Forms.Cursors.Default
     End Sub
@@ -338,6 +340,7 @@ Friend Class frmDBConfig
         OldPass.Value = Component.SQLServerDBName(CompanyCode.Value, GBasicGBGlobal_definst.GB.ActiveSeasonCode)
 
         frm.ShowMe(CompanyCode, False, Component.ScriptName, OldPass, DBSQLServerName, CreateMode, Component.JobType, cancel)
+        frm.Dispose() ' disposed at once: left to the finalizer, an owned dialog lays out its owner there (Mono)
         Me.Refresh()
 
         ' The old DSN is deleted and added again under the same name with the SQL Server settings.

@@ -143,7 +143,7 @@ Friend Class frmDBTransfert
     End Sub
     Private Sub cmdShowLog_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdShowLog.Click
 
-        Shell("Notepad " & New GBasicCS.GTrace(GBasicCS.TraceSourceEnum.DataTransfert).TraceFilename)
+        Shell("Notepad " & New GBasicCS.GTrace(GBasicCS.TraceSourceEnum.Tool).TraceFilename)
 
     End Sub
     Private Sub cmdTransfert_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdTransfert.Click
@@ -812,8 +812,8 @@ Friend Class frmDBTransfert
         Me.Cursor = Cursors.WaitCursor
     End Sub
     Private Sub UpdateContext()
-        ' Show Log is enabled only while the trace file is accessible.
-        cmdShowLog.Enabled = UpgradeSupport.GBasicGBGlobal_definst.GB.FileIsAccessible((New GBasicCS.GTrace(GBasicCS.TraceSourceEnum.DataTransfert)).TraceFilename, False)
+        ' Show Log is enabled only while the trace file the transfer writes (LogFile's, the tool's) is accessible.
+        cmdShowLog.Enabled = UpgradeSupport.GBasicGBGlobal_definst.GB.FileIsAccessible((New GBasicCS.GTrace(GBasicCS.TraceSourceEnum.Tool)).TraceFilename, False)
 
         ' Picking a database requires a server name and an editable database box.
         cmdDatabaseName.Enabled = (Trim(cmbDBSQLServerName.Text) <> "") And (txtDatabaseName.Enabled)

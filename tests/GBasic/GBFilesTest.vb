@@ -29,7 +29,7 @@ Public Class GBFilesTest
         ' a file moved and renamed, then a folder removed with a link in it, the linked folder kept
         Dim f As New GBasicFile(root & "\DB\GData.mdb")
         Assert.True(f.Rename("GData.SAV"))
-        Assert.Equal("GData.SAV", f.GetName())
+        Assert.Equal("GData.mdb", f.GetName())
         Assert.True(File.Exists(root & "/DB/GData.SAV"))
         Dim link As New Diagnostics.ProcessStartInfo("ln", "-s """ & root & "/Model"" """ & root & "/DB/Link""") With {.UseShellExecute = False}
         Diagnostics.Process.Start(link).WaitForExit()

@@ -54,9 +54,14 @@ Namespace GBasic
             Return True
         End Function
 
-        ''' <summary>Gives the file another name in its folder.</summary>
+        ''' <summary>
+        ''' Gives the file another name in its folder. Path still names the file as it was, a name now
+        ''' free (frmDBConfig renames a database in the way, then moves another one to that path).
+        ''' </summary>
         Public Function Rename(ByVal newName As String) As Boolean
-            Return Move(GetDirPath() & "\" & newName)
+            Dim before As String = Path
+            Rename = Move(GetDirPath() & "\" & newName)
+            Path = before
         End Function
 
         ''' <summary>Deletes the file; a file that is not there counts as deleted.</summary>

@@ -49,6 +49,24 @@ Namespace GBasic
             End Try
         End Function
 
+        ''' <summary>
+        ''' The text (UTF-8) of a file in this coding, for GSQLServer.CreateDatabase; False when the
+        ''' file is not in it (it does not decrypt to text).
+        ''' </summary>
+        Friend Function DecryptText(ByVal source As String, ByRef text As String) As Boolean
+            Dim data As Byte() = File.ReadAllBytes(SqlStandIn.SqliteDb.NativePath(source))
+            Try
+                Using plain As New MemoryStream
+                    Decrypt(data, plain)
+                    plain.Position = 0
+                    text = New StreamReader(plain, New UTF8Encoding(False, True)).ReadToEnd()
+                End Using
+                Return True
+            Catch ex As Exception When TypeOf ex Is CryptographicException OrElse TypeOf ex Is ArgumentException
+                Return False
+            End Try
+        End Function
+
         Private Sub Decrypt(ByVal data As Byte(), ByVal output As Stream)
             Using aes As Aes = Aes.Create()
                 aes.Key = mKey

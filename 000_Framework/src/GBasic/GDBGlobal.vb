@@ -76,7 +76,7 @@ Namespace GBasic
             Return GetDSN(companyCode)
         End Function
 
-        Private ReadOnly Property HasPhotoPath() As Boolean Implements IDatabaseConfigurator.HasPhotoPath
+        Protected Overridable ReadOnly Property HasPhotoPath() As Boolean Implements IDatabaseConfigurator.HasPhotoPath
             Get
                 Return False
             End Get

@@ -31,9 +31,16 @@ Namespace GBasic
             Return mServer IsNot Nothing AndAlso mServer.DatabaseExists(name)
         End Function
 
-        ''' <summary>Creates the database and runs the SQL script file in it.</summary>
+        ''' <summary>
+        ''' Creates the database and runs the SQL script file in it: a script in GCryptor's coding 1
+        ''' (an encrypted .jpa) is decrypted first; any other is read as plain SQL.
+        ''' </summary>
         Public Function CreateDatabase(ByVal name As String, ByVal scriptPath As String) As Boolean
-            Return Run(Sub() mServer.CreateDatabase(name, IO.File.ReadAllText(SqliteDb.NativePath(scriptPath))))
+            Return Run(Sub()
+                           Dim script As String = Nothing
+                           If Not New GCryptor(1).DecryptText(scriptPath, script) Then script = IO.File.ReadAllText(SqliteDb.NativePath(scriptPath))
+                           mServer.CreateDatabase(name, script)
+                       End Sub)
         End Function
 
         Public Function DeleteDatabase(ByVal name As String) As Boolean

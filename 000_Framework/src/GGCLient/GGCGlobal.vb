@@ -52,6 +52,13 @@ Namespace GGCLient
             End Set
         End Property
 
+        ''' <summary>The clients' database keeps the clients' photos (GClientPhotoPath) beside it.</summary>
+        Protected Overrides ReadOnly Property HasPhotoPath() As Boolean
+            Get
+                Return True
+            End Get
+        End Property
+
         ''' <summary>
         ''' Empties, in one transaction, what sales wrote for the clients (their orders, payment orders
         ''' and miles); with all, the clients and their badges as well.

@@ -8,6 +8,8 @@ CREATE TABLE Cashier (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varch
 CREATE TABLE CashierRight (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashierCode varchar(5) COLLATE NOCASE NOT NULL, RightCode varchar(50) COLLATE NOCASE NOT NULL, PRIMARY KEY (CompanyCode, CashierCode, RightCode));
 CREATE TABLE CashDesk (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, LockKey varchar(20) COLLATE NOCASE,
   TypeCode integer NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, Code));
+-- the cash desks whose site profile fixes their databases' settings (none)
+CREATE TABLE SiteProfile (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashDeskCode varchar(5) COLLATE NOCASE NOT NULL, PRIMARY KEY (CompanyCode, CashDeskCode));
 CREATE TABLE Config (StartDate datetime, EndDate datetime, TermPayment_Code varchar(5) COLLATE NOCASE, MainCurrencyCode varchar(5) COLLATE NOCASE, SecondCurrencyCode varchar(5) COLLATE NOCASE);
 CREATE TABLE Currency (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, CodeAlpha varchar(3) COLLATE NOCASE, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
 CREATE TABLE Period (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, StartDate datetime, EndDate datetime, PRIMARY KEY (CompanyCode, Code));
