@@ -112,6 +112,14 @@ Namespace GBasic
             Return ConnectDB()
         End Function
 
+        ''' <summary>Starts GB when it has not been started, then opens the database of the company (GB.Error filled when it cannot).</summary>
+        Protected Function InitCompany(ByVal companyCode As String) As Boolean
+            If Not GBGlobal.GB.Initialized AndAlso Not GBGlobal.GB.Init() Then Return False
+            If InitDB(companyCode) Then Return True
+            GetDSN(companyCode) ' an unknown data source fills GB.Error
+            Return False
+        End Function
+
         Public Function ConnectDB() As Boolean
             DisconnectDB()
             Dim db As New GMDB

@@ -24,10 +24,7 @@ Namespace GInvoicing
 
         ''' <summary>Starts GB when it has not been started, then opens the invoicing database of the company.</summary>
         Public Function Init(ByVal companyCode As GBString) As Boolean
-            If Not GBGlobal.GB.Initialized AndAlso Not GBGlobal.GB.Init() Then Return False
-            If InitDB(companyCode.Value) Then Return True
-            GetDSN(companyCode.Value) ' an unknown data source fills GB.Error
-            Return False
+            Return InitCompany(companyCode.Value)
         End Function
 
     End Class
