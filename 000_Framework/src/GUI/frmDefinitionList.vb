@@ -17,7 +17,7 @@ Namespace GUI
         Private ReadOnly mTable As String
         Private ReadOnly mKeys As Integer
         Private ReadOnly mRun As Func(Of String, String)
-        Private ReadOnly grdList As New DataGridView With {.Dock = DockStyle.Fill, .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells}
+        Private ReadOnly grdList As New DataGridView With {.Dock = DockStyle.Fill}
         Private mRows As DataTable
 
         ''' <summary>The list of table (its first keys columns identify a row); run gives the outcome of a run of a code, Nothing for no run.</summary>

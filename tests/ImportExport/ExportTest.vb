@@ -1,0 +1,90 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports GBasic
+Imports GGExport
+
+''' <summary>005 GUIGExport and its engine GGExport: login, main window and lists, a batch run, the unattended runs.</summary>
+<Collection("Installation")>
+Public Class ExportTest
+
+    <Fact>
+    Public Sub LoginOpensTheExportDatabaseAndTheMainWindowItsListsWhereADefinitionIsAddedAndFoundAgain()
+        Dim frm As Form = Login("GUIGExport", "ADMIN", "admin")
+        Assert.Equal(DialogResult.OK, frm.DialogResult)
+        Assert.True(GGEXP.IsConnected)
+        Dim main As Form = MainWindow("GUIGExport")
+        Try
+            Dim mnuLimit As MenuItem = CType(Item(main, "mnuLimit"), MenuItem)
+            mnuLimit.PerformClick()
+            Dim list As GUI.frmDefinitionList = main.MdiChildren.OfType(Of GUI.frmDefinitionList)().Single()
+            list.Rows.Rows.Add("DAY", "Day passes", "TicketCode", "DAY")
+            Assert.True(list.Save(), GB.Error.ToString())
+            list.Close()
+            mnuLimit.PerformClick()
+            list = main.MdiChildren.OfType(Of GUI.frmDefinitionList)().Single()
+            Dim row As DataRow = list.Rows.Select("Code='DAY'").Single()
+            Assert.Equal("TicketCode", row("ColumnName"))
+            row.Delete()
+            Assert.True(list.Save())
+        Finally
+            CloseMainWindow(main)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The sample batch from the day after its last run to yesterday: the cash sales of those days,
+    ''' formatted and translated, in the file its counter numbers; the counter and last run advance.
+    ''' </summary>
+    <Fact>
+    Public Sub TheSampleBatchWritesItsFileAndAdvancesItsCounterAndLastRun()
+        Installation.Use()
+        Assert.True(GGEXP.Init(True))
+        GGEXP.Cashier.CompanyCode.Value = "01"
+        Assert.True(GGEXP.ConnectDBUnderCompany())
+        Dim batch As New GBatch
+        Assert.True(batch.Find(New GBString("01"), New GBString("EXP1")))
+        Assert.True(batch.AllowAutomatic.Value And batch.NeedDates)
+        GGEXP.SetDefaultRunningDates(batch)
+        Assert.True(batch.Run(), GB.Error.ToString())
+        Assert.Equal(New String() {"20250116;W01;150.00", "20250117;D01;30.00"}, File.ReadAllLines(GB.GPath & "/Export/Sales1.txt"))
+        Dim db As String = GB.GPath & "/DB/01/GGExport.mdb"
+        Assert.Equal(1L, CLng(Sql(db, "SELECT Value FROM NumCounter WHERE Code='N1'")))
+        Assert.Equal(Today.AddDays(-1), CDate(Sql(db, "SELECT LastRun FROM ExportBatch WHERE Code='EXP1'")))
+    End Sub
+
+    <Fact>
+    Public Sub TheUnattendedRunWritesTheFile()
+        Dim folder As String = NewInstallation()
+        Try
+            RunProgram("GUIGExport.exe", "01,EXP1", folder)
+            Assert.Equal(2, File.ReadAllLines(folder & "/Data/Current/Export/Sales1.txt").Length)
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheUnattendedRunRefusesABatchNotAllowedToRunAutomatically()
+        Dim folder As String = NewInstallation()
+        Try
+            RunProgram("GUIGExport.exe", "01,MAN", folder)
+            Assert.False(Directory.Exists(folder & "/Data/Current/Export"))
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheUnattendedRunStopsAndLogsWhenTheActiveSeasonIsNotTheCurrentOne()
+        Dim folder As String = NewInstallation()
+        Try
+            Sql(folder & "/Local/Admin/BrilaRix.mdb", "UPDATE Season SET Status=3")
+            RunProgram("GUIGExport.exe", "01,EXP1", folder)
+            Assert.False(Directory.Exists(folder & "/Data/Current/Export"))
+            Assert.Contains("le traitement d'export EXP1 est stoppé", File.ReadAllText(folder & "/G7/log/GUIGGExport.log"))
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,106 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports GBasic
+Imports GGImport
+
+''' <summary>004 GUIGImport and its engine GGImport: login, main window and lists, import runs, the unattended start.</summary>
+<Collection("Installation")>
+Public Class ImportTest
+
+    Private ReadOnly GGIMP As GGImportEngine = New GGImportGlobal().GGIMP
+
+    ''' <summary>The engine started as the unattended run starts it, for the sample company's ADMIN.</summary>
+    Private Function Connect() As String
+        Installation.Use()
+        Assert.True(GGIMP.Init(True))
+        Dim cashier As New GData.GCashier
+        Dim company As New GData.GCompany
+        cashier.Code.Value = "ADMIN"
+        Assert.True(GData.GD.FindCompany(New GBString("01"), company))
+        GGIMP.InitAfterConnect(cashier, New GData.GCashDesk, company)
+        Return GB.GPath & "/DB/01/GGImport.mdb"
+    End Function
+
+    <Fact>
+    Public Sub LoginOpensTheImportDatabaseAndTheMainWindowItsListsWhereADefinitionIsAddedAndFoundAgain()
+        Dim frm As Form = Login("GUIGImport", "ADMIN", "admin")
+        Assert.Equal(DialogResult.OK, frm.DialogResult)
+        Assert.True(GGIMP.IsConnected)
+        Dim main As Form = MainWindow("GUIGImport")
+        Try
+            Dim mnuBatch As MenuItem = CType(Item(main, "mnuBatch"), MenuItem)
+            Assert.Equal("Batches", mnuBatch.Text)
+            mnuBatch.PerformClick()
+            Dim list As GUI.frmDefinitionList = main.MdiChildren.OfType(Of GUI.frmDefinitionList)().Single()
+            list.Rows.Rows.Add("B2", "Tariffs again", "TARIFF")
+            Assert.True(list.Save(), GB.Error.ToString())
+            list.Close()
+            mnuBatch.PerformClick()
+            list = main.MdiChildren.OfType(Of GUI.frmDefinitionList)().Single()
+            Dim row As DataRow = list.Rows.Select("Code='B2'").Single()
+            Assert.Equal("TARIFF", row("Imports"))
+            row.Delete()
+            Assert.True(list.Save())
+            Assert.Empty(list.Rows.Select("Code='B2'"))
+        Finally
+            CloseMainWindow(main)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AWrongPasswordIsShownAndTheLoginStaysOpen()
+        Dim frm As Form = Nothing
+        Dim text As String = CloseNextBox(Sub() frm = Login("GUIGImport", "ADMIN", "wrong"))
+        Assert.Contains("Wrong password", text)
+        Assert.True(frm.Visible)
+        frm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub TheSampleBatchWritesItsRowsTranslatedAndBuiltAndLogsIt()
+        Dim db As String = Connect()
+        Dim before As Long = CLng(Sql(db, "SELECT COUNT(*) FROM Tariff"))
+        Assert.True(GGIMP.RunAutomatic("B1"), GB.Error.ToString())
+        Assert.Equal(before + 3, CLng(Sql(db, "SELECT COUNT(*) FROM Tariff")))
+        Assert.Equal("Adult", Sql(db, "SELECT Category FROM Tariff WHERE Label='WEEK ADULT'"))
+        Assert.Equal(30.0, CDbl(Sql(db, "SELECT Price FROM Tariff WHERE Label='DAY CHILD' AND Category='Child'")))
+        Assert.Contains("Import B1: 3 rows written.", File.ReadAllText(GB.G7Path & "/log/GUIGGImport.log"))
+    End Sub
+
+    <Fact>
+    Public Sub ARecordThatDoesNotConvertRollsTheImportBackAndIsReported()
+        Dim db As String = Connect()
+        Dim source As String = GB.GPath & "/Import/Tariff.csv"
+        Dim sample As String = File.ReadAllText(source)
+        Dim before As Long = CLng(Sql(db, "SELECT COUNT(*) FROM Tariff"))
+        File.WriteAllText(source, "DAY;ADULT;45.50;A" & vbLf & "DAY;CHILD;thirty;C" & vbLf)
+        Try
+            Assert.False(GGIMP.RunAutomatic("B1"))
+            Assert.Contains("Line 2, field 3: 'thirty' is not a number.", GB.Error.ToString())
+            Assert.Equal(before, CLng(Sql(db, "SELECT COUNT(*) FROM Tariff")))
+        Finally
+            File.WriteAllText(source, sample)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnUnknownCodeIsRefused()
+        Connect()
+        Assert.False(GGIMP.RunAutomatic("NONE"))
+        Assert.Contains("Unknown import NONE", GB.Error.ToString())
+    End Sub
+
+    ''' <summary>The unattended start stops at the lock key check: the stand-in finds no key, so no import runs.</summary>
+    <Fact>
+    Public Sub TheUnattendedStartStopsWithoutALockKey()
+        Dim folder As String = NewInstallation()
+        Try
+            RunProgram("GUIGImport.exe", "01,B1", folder)
+            Assert.Equal(0L, CLng(Sql(folder & "/Data/Current/DB/01/GGImport.mdb", "SELECT COUNT(*) FROM Tariff")))
+            Assert.False(File.Exists(folder & "/G7/log/GUIGGImport.log"))
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+End Class
