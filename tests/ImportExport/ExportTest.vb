@@ -31,6 +31,29 @@ Public Class ExportTest
         End Try
     End Sub
 
+    ''' <summary>Without the right SEUpdate a list is only shown: read-only, Save disabled.</summary>
+    <Fact>
+    Public Sub WithoutTheRightToUpdateAListIsReadOnly()
+        Installation.Use()
+        Assert.True(GGEXP.Init(True))
+        Dim admin As GData.GCashier = GGEXP.Cashier
+        GGEXP.Cashier = New GData.GCashier
+        GGEXP.Cashier.CompanyCode.Value = "01"
+        Try
+            Assert.True(GGEXP.ConnectDBUnderCompany())
+            GGEXP.ShowNumCounterList()
+            Dim list As GUI.frmDefinitionList = Application.OpenForms.OfType(Of GUI.frmDefinitionList)().Single()
+            Dim grid As DataGridView = list.Controls.OfType(Of DataGridView)().Single()
+            Assert.True(grid.ReadOnly)
+            Assert.False(grid.AllowUserToAddRows)
+            Assert.False(list.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().Single(Function(b) b.Text = "Save").Enabled)
+            Assert.Equal("N1", list.Rows.Rows(0)("Code"))
+            list.Close()
+        Finally
+            GGEXP.Cashier = admin
+        End Try
+    End Sub
+
     ''' <summary>
     ''' The sample batch from the day after its last run to yesterday: the cash sales of those days,
     ''' formatted and translated, in the file its counter numbers; the counter and last run advance.

@@ -68,6 +68,23 @@ Public Class ImportTest
     End Sub
 
     <Fact>
+    Public Sub TheBatchListRunsTheSelectedBatchAndShowsTheOutcome()
+        Dim db As String = Connect()
+        Dim before As Long = CLng(Sql(db, "SELECT COUNT(*) FROM Tariff"))
+        GGIMP.ShowBatchList()
+        Dim list As GUI.frmDefinitionList = Application.OpenForms.OfType(Of GUI.frmDefinitionList)().Single()
+        Try
+            Dim grid As DataGridView = list.Controls.OfType(Of DataGridView)().Single()
+            grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "B1").Cells(0)
+            Dim cmdRun As Button = list.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().Single(Function(b) b.Text = "Run")
+            Assert.Equal("Import B1: 3 rows written.", CloseNextBox(AddressOf cmdRun.PerformClick))
+            Assert.Equal(before + 3, CLng(Sql(db, "SELECT COUNT(*) FROM Tariff")))
+        Finally
+            list.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ARecordThatDoesNotConvertRollsTheImportBackAndIsReported()
         Dim db As String = Connect()
         Dim source As String = GB.GPath & "/Import/Tariff.csv"

@@ -68,9 +68,9 @@ Namespace GGImport
         End Sub
 
         Private Sub ShowList(ByVal what As GDeclaration.EObjectName, ByVal table As String, ByVal keys As Integer, ByVal withRun As Boolean)
-            Dim run As Func(Of String, String) = Nothing
-            If withRun Then run = Function(code As String) If(Run(code), mOutcome, mOutcome & vbCrLf & GBGlobal.GB.Error.ToString())
-            Call New GUI.frmDefinitionList(Me, GetPluralObjectName(what), table, keys, mCashier.Allow("SEUpdate"), run).ShowInMain()
+            Dim runner As Func(Of String, String) = Nothing
+            If withRun Then runner = Function(code As String) If(Run(code), mOutcome, mOutcome & vbCrLf & GBGlobal.GB.Error.ToString())
+            Call New GUI.frmDefinitionList(Me, GetPluralObjectName(what), table, keys, mCashier.Allow("SEUpdate"), runner).ShowInMain()
         End Sub
 
         ''' <summary>Runs the batch or import of that code and logs the outcome (G7Path\log\GUIGGImport.log).</summary>
