@@ -47,6 +47,34 @@ Public Class ImportTest
         End Try
     End Sub
 
+    ''' <summary>The config dialog writes the background picture into GUIGImport.ini, and the main window shows it.</summary>
+    <Fact>
+    Public Sub TheConfigDialogWritesThePictureAndTheMainWindowShowsIt()
+        Login("GUIGImport", "ADMIN", "admin")
+        Dim main As Form = MainWindow("GUIGImport")
+        Dim picture As String = Path.Combine(Path.GetTempPath(), "gbie-" & Guid.NewGuid().ToString("N") & ".png")
+        Dim ini As New GConfig(GB.GPath & "\INI\GUIGImport.ini")
+        Try
+            Using bmp As New Drawing.Bitmap(4, 4)
+                bmp.Save(picture, Drawing.Imaging.ImageFormat.Png)
+            End Using
+            Dim frm As Form = CType(Activator.CreateInstance(Reflection.Assembly.Load("GUIGImport").GetType("GUIGImport.frmConfig"), True), Form)
+            frm.Show()
+            Item(frm, "mskLogo").Text = picture
+            CType(Item(frm, "cmdOK"), Button).PerformClick()
+            Dim value As String = ""
+            Assert.True(ini.ReadString("Parameters", "Picture", "", value))
+            Assert.Equal(picture, value)
+            Assert.NotNull(main.BackgroundImage)
+            Assert.False(frm.Visible)
+        Finally
+            ini.WriteString("Parameters", "Picture", "")
+            CloseMainWindow(main)
+            main.BackgroundImage = Nothing
+            File.Delete(picture)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AWrongPasswordIsShownAndTheLoginStaysOpen()
         Dim frm As Form = Nothing
