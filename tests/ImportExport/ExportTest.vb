@@ -75,6 +75,33 @@ Public Class ExportTest
         Assert.Equal(Today.AddDays(-1), CDate(Sql(db, "SELECT LastRun FROM ExportBatch WHERE Code='EXP1'")))
     End Sub
 
+    ''' <summary>The batch list runs the selected batch on demand for the dates asked, and shows the outcome.</summary>
+    <Fact>
+    Public Sub TheBatchListRunsTheSelectedBatchForTheDatesAsked()
+        Installation.Use()
+        Assert.True(GGEXP.Init(True))
+        GGEXP.Cashier.CompanyCode.Value = "01"
+        Assert.True(GGEXP.ConnectDBUnderCompany())
+        Dim db As String = GB.GPath & "/DB/01/GGExport.mdb"
+        Dim lastRun As Object = Sql(db, "SELECT LastRun FROM ExportBatch WHERE Code='EXP1'")
+        Dim counter As Object = Sql(db, "SELECT Value FROM NumCounter WHERE Code='N1'")
+        GGEXP.ShowBatchList()
+        Dim list As GUI.frmDefinitionList = Application.OpenForms.OfType(Of GUI.frmDefinitionList)().Single()
+        Try
+            Dim grid As DataGridView = list.Controls.OfType(Of DataGridView)().Single()
+            grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "EXP1").Cells(0)
+            Dim cmdRun As Button = list.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().Single(Function(b) b.Text = "Run")
+            AnswerInputBoxes(New Date(2025, 1, 17).ToShortDateString(), New Date(2025, 1, 17).ToShortDateString())
+            Assert.Equal("Batch EXP1 run: 1 rows written.", CloseNextBox(AddressOf cmdRun.PerformClick))
+            Assert.Equal(New Date(2025, 1, 17), CDate(Sql(db, "SELECT LastRun FROM ExportBatch WHERE Code='EXP1'")))
+        Finally
+            list.Close()
+            ' the batch as it was, for the other runs of this installation
+            Sql(db, "UPDATE ExportBatch SET LastRun='" & CStr(lastRun) & "' WHERE Code='EXP1'")
+            Sql(db, "UPDATE NumCounter SET Value=" & CStr(counter) & " WHERE Code='N1'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TheUnattendedRunWritesTheFile()
         Dim folder As String = NewInstallation()

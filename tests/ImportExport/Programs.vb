@@ -74,6 +74,33 @@ Friend Module Programs
         Return text
     End Function
 
+    ''' <summary>Answers, from another thread, the next input boxes with those texts (OK).</summary>
+    Public Sub AnswerInputBoxes(ByVal ParamArray answers As String())
+        Dim answerer As New Thread(
+            Sub()
+                Dim n As Integer = 0
+                Dim last As Form = Nothing
+                For i As Integer = 1 To 200
+                    Thread.Sleep(100)
+                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                        If f IsNot last AndAlso f.AcceptButton IsNot Nothing AndAlso Not TypeOf f Is GUI.frmDefinitionList Then
+                            Dim box As TextBox = f.Controls.OfType(Of TextBox)().FirstOrDefault()
+                            If box Is Nothing Then Continue For
+                            Dim answer As String = answers(n)
+                            f.BeginInvoke(New MethodInvoker(Sub()
+                                                                box.Text = answer
+                                                                CType(f.AcceptButton, Button).PerformClick()
+                                                            End Sub))
+                            last = f
+                            n += 1
+                            If n = answers.Length Then Exit Sub
+                        End If
+                    Next
+                Next
+            End Sub) With {.IsBackground = True}
+        answerer.Start()
+    End Sub
+
     ''' <summary>A fresh installation in a folder of its own.</summary>
     Public Function NewInstallation() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "gbie-" & Guid.NewGuid().ToString("N"))
