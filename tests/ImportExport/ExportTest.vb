@@ -102,6 +102,29 @@ Public Class ExportTest
         End Try
     End Sub
 
+    ''' <summary>An export without a separator writes each field cut or padded to its width; without dates, limit or counter, every row.</summary>
+    <Fact>
+    Public Sub AFixedWidthExportPadsEachFieldToItsWidth()
+        Installation.Use()
+        Assert.True(GGEXP.Init(True))
+        GGEXP.Cashier.CompanyCode.Value = "01"
+        Assert.True(GGEXP.ConnectDBUnderCompany())
+        Dim db As String = GB.GPath & "/DB/01/GGExport.mdb"
+        Sql(db, "INSERT INTO ExportDef VALUES ('FIX', 'Fixed', 'Export\Fixed.txt', 'SALE', NULL, NULL, NULL)")
+        Sql(db, "INSERT INTO ExportLine VALUES ('FIX', 1, 'TicketCode', 4, NULL, 'TCK'), ('FIX', 2, 'PaymentCode', 1, NULL, NULL), ('FIX', 3, 'Amount', 7, '0.00', NULL)")
+        Sql(db, "INSERT INTO ExportBatch VALUES ('FIXB', 'Fixed', 0, 0, NULL, 'FIX')")
+        Try
+            Dim batch As New GBatch
+            Assert.True(batch.Find(New GBString("01"), New GBString("FIXB")))
+            Assert.True(batch.Run(), GB.Error.ToString())
+            Assert.Equal(New String() {"D01 C45.50  ", "D01 T45.50  ", "W01 C150.00 ", "D01 C30.00  "}, File.ReadAllLines(GB.GPath & "/Export/Fixed.txt"))
+        Finally
+            Sql(db, "DELETE FROM ExportBatch WHERE Code='FIXB'")
+            Sql(db, "DELETE FROM ExportLine WHERE ExportCode='FIX'")
+            Sql(db, "DELETE FROM ExportDef WHERE Code='FIX'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TheUnattendedRunWritesTheFile()
         Dim folder As String = NewInstallation()

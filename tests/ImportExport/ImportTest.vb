@@ -75,6 +75,40 @@ Public Class ImportTest
         End Try
     End Sub
 
+    ''' <summary>A fixed-width import cuts each field at its start and length.</summary>
+    <Fact>
+    Public Sub AFixedWidthImportCutsEachFieldAtItsPlace()
+        Dim db As String = Connect()
+        Dim source As String = GB.GPath & "/Import/Fixed.txt"
+        File.WriteAllText(source, "SEASONCHILD 0120.5C" & vbLf)
+        Sql(db, "INSERT INTO ImportDef VALUES ('FIX', 'Fixed', 'Import\Fixed.txt', 'FIXED', NULL, 'Tariff')")
+        Sql(db, "INSERT INTO ImportLine VALUES ('FIX', 1, 'TicketCode', 1, 6, 'TEXT', NULL), ('FIX', 2, 'PriceGroupCode', 7, 6, 'TEXT', NULL), ('FIX', 3, 'Price', 13, 6, 'NUMBER', NULL), ('FIX', 4, 'Category', 19, 1, 'TEXT', 'CAT')")
+        Try
+            Assert.True(GGIMP.RunAutomatic("FIX"), GB.Error.ToString())
+            Assert.Equal(120.5, CDbl(Sql(db, "SELECT Price FROM Tariff WHERE TicketCode='SEASON' AND PriceGroupCode='CHILD' AND Category='Child'")))
+        Finally
+            Sql(db, "DELETE FROM ImportLine WHERE ImportCode='FIX'")
+            Sql(db, "DELETE FROM ImportDef WHERE Code='FIX'")
+            File.Delete(source)
+        End Try
+    End Sub
+
+    ''' <summary>A user without the right SImport is refused at login, and told why.</summary>
+    <Fact>
+    Public Sub AUserWithoutTheImportRightIsRefused()
+        Installation.Use()
+        Dim data As String = GB.GPath & "/DB/GData.mdb"
+        Sql(data, "INSERT INTO Cashier (CompanyCode, Code, Name, Surname, Password, Administrator) VALUES ('01', 'CLERK', 'Clerk', '', 'clerk', 0)")
+        Try
+            Dim frm As Form = Nothing
+            Assert.Contains("does not have the right SImport", CloseNextBox(Sub() frm = Login("GUIGImport", "CLERK", "clerk")))
+            Assert.True(frm.Visible)
+            frm.Close()
+        Finally
+            Sql(data, "DELETE FROM Cashier WHERE Code='CLERK'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AWrongPasswordIsShownAndTheLoginStaysOpen()
         Dim frm As Form = Nothing
