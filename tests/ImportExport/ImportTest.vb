@@ -109,6 +109,25 @@ Public Class ImportTest
         End Try
     End Sub
 
+    ''' <summary>On a company that needs a dongle, a user who is not an administrator is refused: the stand-in finds no key.</summary>
+    <Fact>
+    Public Sub ADongleCompanyRefusesAUserWhoIsNotAnAdministratorWithoutTheKey()
+        Installation.Use()
+        Dim data As String = GB.GPath & "/DB/GData.mdb"
+        Sql(data, "INSERT INTO Cashier (CompanyCode, Code, Name, Surname, Password, Administrator) VALUES ('01', 'CLERK', 'Clerk', '', 'clerk', 0)")
+        Sql(data, "INSERT INTO CashierRight (CompanyCode, CashierCode, RightCode) VALUES ('01', 'CLERK', 'SImport')")
+        Sql(data, "UPDATE Company SET WithDongle=1 WHERE Code='01'")
+        Try
+            Dim frm As Form = Nothing
+            Assert.Contains("No licence key (dongle) found for company 1", CloseNextBox(Sub() frm = Login("GUIGImport", "CLERK", "clerk")))
+            Assert.Equal(DialogResult.Cancel, frm.DialogResult)
+        Finally
+            Sql(data, "UPDATE Company SET WithDongle=0 WHERE Code='01'")
+            Sql(data, "DELETE FROM CashierRight WHERE CashierCode='CLERK'")
+            Sql(data, "DELETE FROM Cashier WHERE Code='CLERK'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AWrongPasswordIsShownAndTheLoginStaysOpen()
         Dim frm As Form = Nothing
