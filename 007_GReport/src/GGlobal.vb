@@ -333,7 +333,7 @@ Module GGlobal
             req = "SELECT P.StartDate, P.EndDate, PT.Label as PLabel"
             req = req & " FROM Period as P, PeriodType as PT"
             req = req & " WHERE P.CompanyCode " & Company.VBtoSQLEgal
-            req = req & " AND P.Calendar_Type=" & CStr(GDeclaration.EPeriodCalendarType.EPCTUser)
+            req = req & " AND P.Calendar_Type=" & CStr(GData.GDeclaration.EPeriodCalendarType.EPCTUser)
             req = req & " AND P.Calendar_Code " & CalendarCode.VBtoSQLEgal
             req = req & " AND P.CompanyCode=PT.CompanyCode"
             req = req & " AND P.Calendar_Type=PT.Calendar_Type"
@@ -859,7 +859,7 @@ GerError:
         req = req & " WHERE PT.CompanyCode " & Company.VBtoSQLEgal
         req = req & " AND MI.CompanyCode " & Company.VBtoSQLEgal
         req = req & " AND PT.Calendar_Code= MI.InfoListCode"
-        req = req & " AND PT.Calendar_Type=" & CStr(GDeclaration.EPeriodCalendarType.EPCTIndiviualCustom)
+        req = req & " AND PT.Calendar_Type=" & CStr(GData.GDeclaration.EPeriodCalendarType.EPCTIndiviualCustom)
 
         ret = GD.ExecuteQueryWithResultNoNbr(req, rs)
 
@@ -1608,7 +1608,7 @@ GerError:
 
     Public Sub DisplayStatus(ByVal StatusBar As GUI.GStatusBar, ByVal status As String)
         If Not StatusBar Is Nothing Then
-            StatusBar.State(GDeclaration.StatusPanels.PalNull, status)
+            StatusBar.State(GUI.GDeclaration.StatusPanels.PalNull, status)
         End If
     End Sub
 
@@ -1651,7 +1651,7 @@ GerError:
                     If Not String.IsNullOrEmpty(Label) Then
                         Label &= ", "
                     End If
-                    Label &= GD.MMessage.FindMessage(GDeclaration.DefMsg.DCompanyContractType, CInt(Trim(strArray(i))))
+                    Label &= GD.MMessage.FindMessage(GData.GDeclaration.DefMsg.DCompanyContractType, CInt(Trim(strArray(i))))
                 Next
             End If
         End If

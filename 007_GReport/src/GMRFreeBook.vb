@@ -36,7 +36,7 @@ Imports GUI
     ''' <param name="FreeBook"></param>
     ''' <remarks></remarks>
     Public Function AddNewGRFreeBook( _
-        ByVal FreeBook As GData.GDataDTO.GMR.GRFreeBook, _
+        ByVal FreeBook As GRFreeBook, _
         ByVal GCommit As Boolean) As Boolean
         Dim sSQL As String
         Dim lRes As Boolean = True

@@ -119,7 +119,7 @@ Public Class GRSSaleBook
     ''' Hands this row to the sales store and returns that store's result unchanged. GCommit is
     ''' ByRef, so the store can overwrite the caller's variable.
     ''' </summary>
-    Public Function AddNew(ByRef GCommit As Boolean) As Boolean
+    Public Function AddNew(Optional ByRef GCommit As Boolean = True) As Boolean
         AddNew = GGlobal.MRSSaleBook.AddNewGRSSaleBook(Me, GCommit)
     End Function
 

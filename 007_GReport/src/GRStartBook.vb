@@ -106,7 +106,7 @@ Public Class GRStartBook
     ''' Passes this row to the opening-cash store and returns its result. GCommit is ByRef, so the
     ''' store's changes to it reach the caller.
     ''' </summary>
-    Public Function AddNew(ByRef GCommit As Boolean) As Boolean
+    Public Function AddNew(Optional ByRef GCommit As Boolean = True) As Boolean
         AddNew = GGlobal.MRStartBook.AddNewGRStartBook(Me, GCommit)
     End Function
     Private Sub Class_Initialize_Renamed()

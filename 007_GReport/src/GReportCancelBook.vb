@@ -1118,7 +1118,7 @@ Public Class GReportCancelBook
 
         ' Graph settings and the report footer section format are set only when a graph type is
         ' chosen. FGraph tells the report which case applies.
-        If Graph <> EGraphicType.ENone Then
+        If Graph <> EGraphicType.EGTNone Then
             Select Case Graph
                 Case EGraphicType.EGTBars
                     'Bar type

@@ -54,7 +54,7 @@ Public Class GReportSSaleBook
 		Request = Request & " FROM SOperation AS S"
 		' Only sale, receipt, return and deposit-sale operations count. Every other operation type
 		' stays out of the totals.
-		Request = Request & " WHERE (S.OperationType=" & CStr(EOperationType.ESale) & " OR S.OperationType=" & CStr(eoperationtype.EReceipt) & " OR S.OperationType=" & CStr(eoperationtype.EReturn) & " OR S.OperationType=" & CStr(EOperationType.EDepositSale) & ")"
+		Request = Request & " WHERE (S.OperationType=" & CStr(GSale.EOperation.ESale) & " OR S.OperationType=" & CStr(GSale.EOperation.EReceipt) & " OR S.OperationType=" & CStr(GSale.EOperation.EReturn) & " OR S.OperationType=" & CStr(GSale.EOperation.EDepositSale) & ")"
 		' Each distinct price or price group forms its own row, so one ticket can yield several
 		' rows.
 		Request = Request & " GROUP BY S.TicketCompanyCode,S.TicketCode,S.Usage,S.TicketLabel,S.TicketPrice,S.PriceGroupCode"

@@ -75,6 +75,11 @@ Namespace GBasic
         End Function
 
         ''' <summary>The date as sortable text yyyy-mm-dd.</summary>
+        ''' <summary>Date and time as the databases sort them: yyyy-MM-dd HH:mm:ss.</summary>
+        Public Function DateTimeFormatStringDB() As String
+            Return Value.ToString("yyyy-MM-dd HH:mm:ss")
+        End Function
+
         Public Function DateFormatStringDB() As String
             Return Value.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
         End Function

@@ -12,6 +12,22 @@ Namespace GData
         Public Code As New GBString
         Public Name As New GBString
         Public WithDongle As New GBBoolean
+        ' the more infos that the free-ticket and term books print, and the discount of free sales
+        Public FreeBookSaleDiscount_Code As New GBString
+        Public FreeBookInfo1_Code As New GBString
+        Public FreeBookInfo1_CompanyCode As New GBString
+        Public FreeBookInfo2_Code As New GBString
+        Public FreeBookInfo2_CompanyCode As New GBString
+        Public TermBookInfo_Code As New GBString
+        Public TermBookInfo_CompanyCode As New GBString
+        Public IsOtherConfigSuppliers As Boolean
+        ' the mail server reports are sent by
+        Public MailServerName As New GBString
+        Public MailServerPort As Integer
+        Public Mail As New GBString
+        Public MailServerLogin As New GBString
+        Public MailServerPwd As New GBString
+        Public MailSSL As New GBBoolean
 
         Private mRights As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 

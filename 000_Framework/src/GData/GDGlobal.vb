@@ -178,11 +178,12 @@ Namespace GData
         Public ReadOnly Property GDConfig() As GDConfig
             Get
                 Dim config As New GDConfig
-                Dim rows As DataTable = Query("SELECT StartDate, EndDate, TermPayment_Code FROM Config")
+                Dim rows As DataTable = Query("SELECT * FROM Config")
                 If rows IsNot Nothing AndAlso rows.Rows.Count > 0 Then
                     config.StartDate.SQLToVB(rows.Rows(0)("StartDate"))
                     config.EndDate.SQLToVB(rows.Rows(0)("EndDate"))
                     config.TermPayment_Code.SQLToVB(rows.Rows(0)("TermPayment_Code"))
+                    If rows.Columns.Contains("UseControlTicketNumber") Then config.UseControlTicketNumber.SQLToVB(rows.Rows(0)("UseControlTicketNumber"))
                 End If
                 Return config
             End Get
@@ -211,11 +212,12 @@ Namespace GData
         ''' <summary>The currency that a column of Config names; an empty one when it names none.</summary>
         Private Function ConfigCurrency(ByVal column As String) As GCurrency
             Dim currency As New GCurrency
-            Dim rows As DataTable = Query("SELECT c.Code, c.CodeAlpha, c.Label FROM Currency c INNER JOIN Config f ON c.Code = f." & column)
+            Dim rows As DataTable = Query("SELECT c.* FROM Currency c INNER JOIN Config f ON c.Code = f." & column)
             If rows IsNot Nothing AndAlso rows.Rows.Count > 0 Then
                 currency.Code.SQLToVB(rows.Rows(0)("Code"))
                 currency.CodeAlpha.SQLToVB(rows.Rows(0)("CodeAlpha"))
                 currency.Label.SQLToVB(rows.Rows(0)("Label"))
+                Fill(rows.Rows(0), currency)
             End If
             Return currency
         End Function
@@ -236,6 +238,115 @@ Namespace GData
             Loop
             Return list
         End Function
+
+        ' ---- what the reports read --------------------------------------------------------
+
+        Public Function ExecuteQueryWithResult(ByVal sql As String, ByRef result As GMDBResultSet, ByRef nbr As Integer) As Boolean
+            Return mDB.ExecuteQueryWithResult(sql, result, nbr)
+        End Function
+
+        Public Function ExecuteQueryWithResultNoNbr(ByVal sql As String, ByRef result As GMDBResultSet) As Boolean
+            Return mDB.ExecuteQueryWithResultNoNbr(sql, result)
+        End Function
+
+        ''' <summary>The databases of the bed-day, commission and ride companies; Nothing: this installation has none.</summary>
+        Public GDCBedDay As GDGlobal
+        Public GDCComm As GDGlobal
+        Public GDCRide As GDGlobal
+
+        ''' <summary>Product codes are at most 5 characters here (Ticket.Code varchar(5)).</summary>
+        Public ReadOnly IsLongProductCode As Boolean = False
+
+        Private mMessages As GMMessage
+
+        ''' <summary>GData's message file (G7Path\Message\GData.msg: section 60 names the contract types).</summary>
+        Public ReadOnly Property MMessage() As GMMessage
+            Get
+                If mMessages Is Nothing Then
+                    mMessages = New GMMessage
+                    mMessages.Init(GBGlobal.GB.G7Path & "\Message\GData.msg")
+                End If
+                Return mMessages
+            End Get
+        End Property
+
+        ''' <summary>The code of a kind of ticket group in TGroup.GroupType_Code: ACC, SKI, STAT, TYPE.</summary>
+        Public Function GetGroupTypeCode(ByVal type As GDeclaration.EGroupTypeCode) As GBString
+            Return New GBString({"ACC", "SKI", "STAT", "TYPE"}(CInt(type)))
+        End Function
+
+        ''' <summary>A system info list: its code is FREE or CCTYPE.</summary>
+        Public Function GetSystemInfoList(ByVal type As GDeclaration.EInfoListType) As GInfoList
+            Dim list As New GInfoList
+            list.Code = If(type = GDeclaration.EInfoListType.EILTFree, "FREE", "CCTYPE")
+            Return list
+        End Function
+
+        ''' <summary>Fills the fields of item named like the columns of row; False when there is no row.</summary>
+        Friend Shared Function Fill(ByVal row As DataRow, ByVal item As Object) As Boolean
+            If row Is Nothing Then Return False
+            For Each c As DataColumn In row.Table.Columns
+                Dim f = item.GetType().GetField(c.ColumnName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
+                If f Is Nothing Then Continue For
+                Dim v As Object = f.GetValue(item)
+                If v IsNot Nothing AndAlso v.GetType().GetMethod("SQLToVB") IsNot Nothing Then
+                    CallByName(v, "SQLToVB", CallType.Method, row(c))
+                ElseIf Not IsDBNull(row(c)) Then
+                    f.SetValue(item, System.Convert.ChangeType(row(c), f.FieldType))
+                End If
+            Next
+            Return True
+        End Function
+
+        Public Function FindMoreInfo(ByVal companyCode As GBString, ByVal code As GBString, ByRef info As GMoreInfo) As Boolean
+            info = New GMoreInfo
+            Return Fill(GDataProxy.Find("MoreInfo", "CompanyCode", companyCode, "Code", code), info)
+        End Function
+
+        Public Function FindPriceGroup(ByVal companyCode As GBString, ByVal code As GBString, ByRef group As GPriceGroup) As Boolean
+            group = New GPriceGroup
+            Return Fill(GDataProxy.Find("PriceGroup", "CompanyCode", companyCode, "Code", code), group)
+        End Function
+
+        Public Function FindPaymentType(ByVal companyCode As GBString, ByVal code As GBString, ByRef type As GPaymentType) As Boolean
+            type = New GPaymentType
+            Return Fill(GDataProxy.Find("PaymentType", "CompanyCode", companyCode, "Code", code), type)
+        End Function
+
+        Public Function FindContractCustomer(ByVal companyCode As GBString, ByVal code As GBString, ByRef customer As GContractCustomer) As Boolean
+            customer = New GContractCustomer
+            Return Fill(GDataProxy.Find("ContractCustomer", "CompanyCode", companyCode, "Code", code), customer)
+        End Function
+
+        Public Function FindTicket(ByVal companyCode As GBString, ByVal code As GBString, ByVal minUnit As Short, ByRef ticket As GTicket) As Boolean
+            ticket = New GTicket
+            Return Fill(GDataProxy.Find("Ticket", "CompanyCode", companyCode, "Code", code, "MinUnit", minUnit), ticket)
+        End Function
+
+        ''' <summary>The ticket of that code and usage, whatever its unit.</summary>
+        Public Function FindTicketWithoutKey(ByVal companyCode As GBString, ByVal code As GBString, ByVal usage As Short, ByRef ticket As GTicket) As Boolean
+            ticket = GDataProxy.GetTicket(companyCode, code, usage)
+            Return ticket IsNot Nothing
+        End Function
+
+        Public Function FindInfoListItem(ByVal companyCode As GBString, ByVal listCode As GBString, ByVal code As GBString, ByRef item As GInfoListItem) As Boolean
+            item = New GInfoListItem
+            Return Fill(GDataProxy.Find("InfoListItem", "CompanyCode", companyCode, "InfoList_Code", listCode, "Code", code), item)
+        End Function
+
+        Public Function FindCurrency(ByVal companyCode As GBString, ByVal code As GBString, ByRef currency As GCurrency) As Boolean
+            currency = New GCurrency
+            Return Fill(GDataProxy.GetCurrency(companyCode, code), currency)
+        End Function
+
+        ''' <summary>The euro (currency EUR).</summary>
+        Public ReadOnly Property EuroCurrency() As GCurrency
+            Get
+                Dim currency As New GCurrency
+                Fill(GDataProxy.Find("Currency", "Code", "EUR"), currency)
+                Return currency
+            End Get
+        End Property
 
     End Class
 

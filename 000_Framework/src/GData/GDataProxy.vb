@@ -31,8 +31,22 @@ Namespace GData
             Return Find("PaymentType", "CompanyCode", companyCode, "Code", code)
         End Function
 
-        Public Shared Function GetTicket(ByVal companyCode As GBString, ByVal code As GBString, ByVal usage As Integer) As DataRow
-            Return Find("Ticket", "CompanyCode", companyCode, "Code", code, "Usage", usage)
+        Public Shared Function GetTicket(ByVal companyCode As GBString, ByVal code As GBString, ByVal usage As Integer) As GTicket
+            Dim ticket As New GTicket
+            If Not GDGlobal.Fill(Find("Ticket", "CompanyCode", companyCode, "Code", code, "Usage", usage), ticket) Then Return Nothing
+            Return ticket
+        End Function
+
+        Public Shared Function GetValidity(ByVal companyCode As GBString, ByVal code As GBString, ByVal usage As Integer) As GValidity
+            Dim validity As New GValidity
+            If Not GDGlobal.Fill(Find("Validity", "CompanyCode", companyCode, "Code", code, "Usage", usage), validity) Then Return Nothing
+            Return validity
+        End Function
+
+        Public Shared Function GetUnit(ByVal companyCode As GBString, ByVal code As GBString) As GUnit
+            Dim unit As New GUnit
+            If Not GDGlobal.Fill(Find("Unit", "CompanyCode", companyCode, "Code", code), unit) Then Return Nothing
+            Return unit
         End Function
 
         Public Shared Function GetPriceGroup(ByVal companyCode As GBString, ByVal code As GBString) As DataRow

@@ -18,6 +18,65 @@ Namespace GData
             EDIGlobal = 4
         End Enum
 
+        ''' <summary>The kinds of ticket group (TGroup.GroupType_Code through GD.GetGroupTypeCode), under every name the parts use.</summary>
+        Public Enum EGroupTypeCode
+            EGECTicket = 0
+            TicketAcc = 0
+            TRTicketAccGrp = 0
+            EGCTicketAcc = 0
+            EGTCTicketAcc = 0
+            EGTCTickettacc = 0
+            Acc = 0
+            ESkiCardGroup = 1
+            EGECStatTicket = 2
+            Statistical = 2
+            EGCStats = 2
+            EGTCStatGroup = 2
+            ETGroupStat = 2
+            Stat = 2
+            ETicketType = 3
+            TicketType = 3
+            TRTicketType = 3
+            EGCTicketType = 3
+            EGTCTicketType = 3
+            [Type] = 3
+        End Enum
+
+        ''' <summary>The system info lists (GD.GetSystemInfoList).</summary>
+        Public Enum EInfoListType
+            EILTFreeCode = 0
+            EILTFree = 0
+            Free = 0
+            EILTContractCustomerType = 1
+        End Enum
+
+        ''' <summary>The reference units a unit counts in (Unit.RefUnit).</summary>
+        Public Enum ERefUnit
+            USIdentic = 0
+        End Enum
+
+        ''' <summary>The kind of a currency.</summary>
+        Public Enum ECurrencyType
+            ECTOther = 0
+            ECTEuro = 1
+        End Enum
+
+        ''' <summary>The kinds of calendar a period belongs to (Period.Calendar_Type).</summary>
+        Public Enum EPeriodCalendarType
+            EPCTUser = 0
+            EPCTIndiviualCustom = 1
+        End Enum
+
+        ''' <summary>Sections of GData's message file.</summary>
+        Public Enum DefMsg
+            DCompanyContractType = 60
+        End Enum
+
+        ''' <summary>The kind of an extra information (MoreInfo.MIType).</summary>
+        Public Enum EMoreInfoType
+            EMITFree = 0
+        End Enum
+
     End Module
 
 End Namespace

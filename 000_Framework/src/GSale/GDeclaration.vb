@@ -22,6 +22,11 @@ Namespace GSale
             EType_VoucherSale = 10
             ''' <summary>A ticket given with a main sale (MainInternalRef, LinkQuantity per main ticket).</summary>
             EType_ExemptedSale = 13
+            ESale = 0
+            ECompensation = 4
+            EReceipt = 4
+            EReturn = 7
+            EDepositSale = 10
         End Enum
 
         ''' <summary>Flag of a cash state's Status (shift files, and CashState in accounting) set once the shift is closed.</summary>

@@ -33,6 +33,11 @@ Namespace GUI
             EGMPath = 11
         End Enum
 
+        ''' <summary>The panels of a status bar (GStatusBar.State).</summary>
+        Public Enum StatusPanels
+            PalNull = 1
+        End Enum
+
     End Module
 
 End Namespace
