@@ -27,3 +27,5 @@ INSERT INTO Ticket (CompanyCode, Code, Usage, Label) VALUES ('01', 'DAY', 1, 'Da
 INSERT INTO PriceGroup (CompanyCode, Code, Label) VALUES ('01', 'ADULT', 'Adult');
 INSERT INTO PaymentType (CompanyCode, Code, Label) VALUES ('01', 'CASH', 'Cash'), ('01', 'TP', 'Term payment');
 INSERT INTO Period (CompanyCode, Code, Label, StartDate, EndDate) VALUES ('01', 'HS', 'High season', '2025-12-20 00:00:00', '2026-01-05 23:59:59'), ('01', 'LS', 'Low season', '2026-01-06 00:00:00', '2026-04-30 23:59:59');
+-- what the reports (007) read besides: a ticket's smallest unit
+ALTER TABLE Ticket ADD COLUMN MinUnit smallint NOT NULL DEFAULT 1;

@@ -33,3 +33,17 @@ INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSal
   ('01', '01D120250115080000', 2, 0, 1, 0, '2025-01-15 09:10:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, 40, 2, 'EUR', 40);
 INSERT INTO PaymentOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, PaymentTypeCode, MainCurrencyCode,
   Amount, CurrencyCode, CurrencyAmount) VALUES ('01', '01D120250115080000', 3, 1, 2, '2025-01-15 09:11:00', 'CASH', 'EUR', 40, 'EUR', 40);
+-- What the reports (007) read besides: the ticket numbers of each sale, and the sale anomalies
+-- (SErrors: one ticket printed once for two sold).
+ALTER TABLE SaleOperation ADD COLUMN NumFirstTicket int;
+ALTER TABLE SaleOperation ADD COLUMN NumControlTicket int;
+ALTER TABLE SaleOperation ADD COLUMN RealNumberOfPrinted smallint NOT NULL DEFAULT 0;
+UPDATE SaleOperation SET NumFirstTicket = 101, NumControlTicket = 101, RealNumberOfPrinted = 1;
+CREATE TABLE SErrors (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, SCashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL, TransactionCode int NOT NULL,
+  InternalRef float NOT NULL, ErrorInternalRef int NOT NULL, ErrorCode int NOT NULL, Label varchar(255) COLLATE NOCASE, TicketNumber int, ErrorDate datetime,
+  PRIMARY KEY (CompanyCode, SCashState_InternalRef, ErrorInternalRef));
+INSERT INTO SErrors VALUES ('01', '01D120250115080000', 1, 2, 1, 3, 'Ticket not printed', 102, '2025-01-15 09:10:30');
+-- one of the two day passes cancelled (OperationType 4) in the same shift
+INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSaleOperation_InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode,
+  TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, MainCurrencyCode, TicketPrice, Amount, TicketQuantity, CurrencyCode, CurrencyAmount, NumFirstTicket, NumControlTicket, RealNumberOfPrinted) VALUES
+  ('01', '01D120250115080000', 4, 2, 2, 4, '2025-01-15 09:30:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, -20, -1, 'EUR', -20, 101, 101, 0);

@@ -1,0 +1,31 @@
+-- Work database GReport.mdb (data source GReport): the tables the reports fill before the report
+-- engine prints them, the filter lines and the calendar periods of a run.
+CREATE TABLE TMP_ReportFilter (FName varchar(50), FValue varchar(200));
+CREATE TABLE TMP_Periods (StartDate datetime, EndDate datetime, Label varchar(50));
+CREATE TABLE AnomaliesBook (CompanyCode varchar(5), CashDeskModelCode varchar(5), CashDeskCode varchar(5), UserCode varchar(5), PositionNumber int, TransactionCode int,
+  SOperation_InternalRef float, TicketQuantity smallint, TicketNumber int, NumFirstTicket int, RealNumberOfPrinted smallint, ErrorInternalRef int, ErrorDate datetime,
+  ErrorCode int, ErrorLabel varchar(255), Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255), Col6 varchar(255),
+  PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
+CREATE TABLE CancelBook (CompanyCode varchar(5), Ticket varchar(20), Label varchar(255), Quantity int, Price float, EuroPrice float, Amount float, EuroAmount float,
+  Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255), Col6 varchar(255), NumTicket int, PriceGroup varchar(50),
+  PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
+CREATE TABLE CardBook (CompanyCode varchar(5), CompanyName varchar(50), Ticket varchar(20), PriceGroupCode varchar(5), Label varchar(255), Quantity int, Price float,
+  EuroPrice float, Amount float, EuroAmount float, DiscountPrice float, DiscountAmount float, CardNumber varchar(50),
+  Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255), Col6 varchar(255));
+CREATE TABLE RCashState (PaymentTypeCode varchar(5), Label varchar(50), NbOperation int, Amount float, Difference float, CurrencyAmount float, Format varchar(50),
+  CodeAlpha varchar(5), OrderPaymentType int);
+CREATE TABLE CheckTicketNumber (Usercode varchar(5), CashDeskModelCode varchar(5), cashdeskcode varchar(5), PositionNumber int, AccountingDate datetime,
+  NumFirstTicket int, NumLastTicket int, StartDate datetime, CheckNumber varchar(50), Col1 varchar(255), col2 varchar(255));
+CREATE TABLE CrowdsBook (CrowdsCodeCompany varchar(5), CrowdsTime varchar(20), CrowdsCol1 varchar(255), CrowdsCol2 varchar(255), CrowdsCol3 varchar(255),
+  CrowdsCol4 varchar(255), CrowdsCol5 varchar(255), CrowdsCol6 varchar(255), CrowdsNbTrans int, PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
+CREATE TABLE ModelStockStateBook (Code varchar(5), PaperCode varchar(5), PaperLabel varchar(50), QuantityTotal int, QuantityUsed int, QuantitySend int,
+  QuantityUnused int, CurrencyCode varchar(5), StockValue float);
+CREATE TABLE ModelStockStateBook2 (Code varchar(5), PaperCode varchar(5), PaperLabel varchar(50), QuantityTotal int, QuantityUsed int, QuantitySend int,
+  QuantityUnused int, CurrencyCode varchar(5), StockValue float);
+CREATE TABLE FreeBook (CompanyCode varchar(5), Ticket varchar(20), PriceGroupCode varchar(5), NumTicket int, Label varchar(255), InfoQte int, Info varchar(255),
+  InfoLabel varchar(255), Info1 varchar(255), Info2 varchar(255), Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255),
+  Col6 varchar(255), PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50), PictureInfo1 blob, PictureInfo2 blob);
+CREATE TABLE ListPayment (PaymentTypeCode varchar(5), Label varchar(50), OrderPaymentType int, NbOperation int, Amount float, EuroAmount float, Difference float,
+  OperationDate datetime, CurrencyAmount float, CurrencyFormat varchar(50), CurrencyCodeAlpha varchar(5), Col1 varchar(255), Col2 varchar(255), Col3 varchar(255),
+  Col4 varchar(255), Col5 varchar(255), Col6 varchar(255), PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
+CREATE TABLE DTAOrder (AccountingDate datetime, ConfirmationNumber varchar(50), DTAAmount decimal(18,2), AccountAmount decimal(18,2), CRMAmount decimal(18,2));
