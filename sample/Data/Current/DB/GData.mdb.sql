@@ -29,3 +29,10 @@ INSERT INTO PaymentType (CompanyCode, Code, Label) VALUES ('01', 'CASH', 'Cash')
 INSERT INTO Period (CompanyCode, Code, Label, StartDate, EndDate) VALUES ('01', 'HS', 'High season', '2025-12-20 00:00:00', '2026-01-05 23:59:59'), ('01', 'LS', 'Low season', '2026-01-06 00:00:00', '2026-04-30 23:59:59');
 -- what the reports (007) read besides: a ticket's smallest unit
 ALTER TABLE Ticket ADD COLUMN MinUnit smallint NOT NULL DEFAULT 1;
+-- and a payment type's place in the lists and its kind
+ALTER TABLE PaymentType ADD COLUMN DisplayOrder int NOT NULL DEFAULT 0;
+ALTER TABLE PaymentType ADD COLUMN PrincipalCurrency bit NOT NULL DEFAULT 1;
+ALTER TABLE PaymentType ADD COLUMN Sale bit NOT NULL DEFAULT 1;
+ALTER TABLE PaymentType ADD COLUMN SelectCurrency bit NOT NULL DEFAULT 0;
+UPDATE PaymentType SET DisplayOrder = 1 WHERE Code = 'CASH';
+UPDATE PaymentType SET DisplayOrder = 2 WHERE Code = 'TP';

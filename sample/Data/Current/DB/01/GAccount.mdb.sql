@@ -43,7 +43,3 @@ CREATE TABLE SErrors (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, SCashState
   InternalRef float NOT NULL, ErrorInternalRef int NOT NULL, ErrorCode int NOT NULL, Label varchar(255) COLLATE NOCASE, TicketNumber int, ErrorDate datetime,
   PRIMARY KEY (CompanyCode, SCashState_InternalRef, ErrorInternalRef));
 INSERT INTO SErrors VALUES ('01', '01D120250115080000', 1, 2, 1, 3, 'Ticket not printed', 102, '2025-01-15 09:10:30');
--- one of the two day passes cancelled (OperationType 4) in the same shift
-INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSaleOperation_InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode,
-  TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, MainCurrencyCode, TicketPrice, Amount, TicketQuantity, CurrencyCode, CurrencyAmount, NumFirstTicket, NumControlTicket, RealNumberOfPrinted) VALUES
-  ('01', '01D120250115080000', 4, 2, 2, 4, '2025-01-15 09:30:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, -20, -1, 'EUR', -20, 101, 101, 0);

@@ -1,0 +1,42 @@
+Imports GBasic
+Imports GReport.GDeclaration
+
+<Collection("Installation")>
+Public Class CancelBookTest
+
+    Private Shared Function Make(ByVal book As GReport.GReportCancelBook, ByVal tickets As GCollectionGCriteria, ByVal g1 As ESaleBookGrpCriteria) As Boolean
+        Return book.Make(New GBString("01"), Nothing, Nothing, Nothing, Nothing, Nothing, tickets, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                         Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Report.Day("2025-01-01"), Report.Day("2025-01-31"), Nothing, g1, g1, g1, True, True, Report.Bar())
+    End Function
+
+    <Fact>
+    Public Sub MakeHeaderEditPrintsTheCancelledTicketsByUser()
+        Report.Start()
+        ' one of the two day passes of the sample's shift cancelled (the sample holds none: 006's analyser counts the shift's operations)
+        Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSaleOperation_InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode, TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, TicketPrice, Amount, TicketQuantity, NumFirstTicket) VALUES ('01', '01D120250115080000', 4, 2, 2, 4, '2025-01-15 09:30:00', '01', 'DAY', 1, 1, 'ADULT', 20, -20, -1, 101)"))
+        Try
+            Run()
+        Finally
+            Installation.Rebuild()
+        End Try
+    End Sub
+
+    Private Sub Run()
+        Dim book As New GReport.GReportCancelBook
+        Dim company As New GData.GCompany
+        Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
+        Assert.True(Make(book, Nothing, ESaleBookGrpCriteria.ESBGCUser), GB.Error.ToString())
+        Assert.Equal({"ADMIN|DAY01|Day pass|1|20"}, Report.Rows("SELECT Col1, Ticket, Label, Quantity, Amount FROM CancelBook"))
+        book.Header(company, "01", Nothing, Nothing, Nothing, Nothing, Nothing, Report.Crit("DAY"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                    Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Report.Day("2025-01-01"), Report.Day("2025-01-31"), Nothing)
+        book.Edit(GUI.GReportViewer.DestinationEnum.eFile, ESaleBookGrpCriteria.ESBGCUser, ESaleBookGrpCriteria.ESBGCUser, ESaleBookGrpCriteria.ESBGCUser, True, True, New GBString("Cancellations"), Nothing, EGraphicType.EGTNone)
+        Dim printed = Report.Printed("CancelBookEuro")
+        Assert.StartsWith("Cancelled tickets", printed)
+        Assert.Contains("FRHEditComp='Company 1 (01)'", printed)
+        Assert.Contains("| DAY01 | Day pass | ADULT | 101 |", printed)
+        ' a ticket criterion that excludes the day pass leaves nothing
+        Assert.True(Make(book, Report.Crit("DAY", False), ESaleBookGrpCriteria.ESBGCUser), GB.Error.ToString())
+        Assert.Empty(Report.Rows("SELECT * FROM CancelBook"))
+    End Sub
+
+End Class
