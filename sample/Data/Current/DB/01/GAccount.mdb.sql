@@ -43,3 +43,8 @@ CREATE TABLE SErrors (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, SCashState
   InternalRef float NOT NULL, ErrorInternalRef int NOT NULL, ErrorCode int NOT NULL, Label varchar(255) COLLATE NOCASE, TicketNumber int, ErrorDate datetime,
   PRIMARY KEY (CompanyCode, SCashState_InternalRef, ErrorInternalRef));
 INSERT INTO SErrors VALUES ('01', '01D120250115080000', 1, 2, 1, 3, 'Ticket not printed', 102, '2025-01-15 09:10:30');
+-- a shift's ticket numbers and the time it was opened (the ticket-number check)
+ALTER TABLE CashState ADD COLUMN NumFirstTicket int NOT NULL DEFAULT 0;
+ALTER TABLE CashState ADD COLUMN NumLastTicket int NOT NULL DEFAULT 0;
+ALTER TABLE CashState ADD COLUMN CreationDate datetime;
+UPDATE CashState SET NumFirstTicket = 101, NumLastTicket = 102, CreationDate = '2025-01-15 08:00:00';
