@@ -135,9 +135,10 @@ Namespace GBasic
             End If
         End Sub
 
-        ''' <summary>The open connection; connects first when it is closed.</summary>
+        ''' <summary>The open connection; connects first when it is closed (a database not kept per company to its data source, also before Init).</summary>
         Protected ReadOnly Property DB() As GMDB
             Get
+                If mDB Is Nothing AndAlso mDSN = "" AndAlso Not mPerCompany AndAlso GBGlobal.GB.Initialized Then mDSN = DSNName("")
                 If mDB Is Nothing Then ConnectDB()
                 Return mDB
             End Get

@@ -10,3 +10,6 @@ CREATE TABLE MileHisto (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Client_C
 INSERT INTO Client VALUES ('01', 'C0000001', 'Martin', 'Anne');
 INSERT INTO CurrentOrder VALUES ('01', 'O1', 'C0000001', 40);
 INSERT INTO SOOrder VALUES ('01', 'O1', 1, 'DAY', 2);
+-- the online order a client's order came from (the DTA order check)
+ALTER TABLE CurrentOrder ADD COLUMN ExternalRef varchar(20) COLLATE NOCASE;
+UPDATE CurrentOrder SET ExternalRef = 'DTA2';

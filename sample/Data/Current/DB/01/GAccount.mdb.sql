@@ -48,3 +48,6 @@ ALTER TABLE CashState ADD COLUMN NumFirstTicket int NOT NULL DEFAULT 0;
 ALTER TABLE CashState ADD COLUMN NumLastTicket int NOT NULL DEFAULT 0;
 ALTER TABLE CashState ADD COLUMN CreationDate datetime;
 UPDATE CashState SET NumFirstTicket = 101, NumLastTicket = 102, CreationDate = '2025-01-15 08:00:00';
+-- the online order a sale came from (the DTA order check)
+ALTER TABLE SaleOperation ADD COLUMN ExternalRef varchar(20) COLLATE NOCASE;
+UPDATE SaleOperation SET ExternalRef = 'DTA1';
