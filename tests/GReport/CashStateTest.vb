@@ -1,0 +1,34 @@
+Imports GBasic
+
+<Collection("Installation")>
+Public Class CashStateTest
+
+    <Fact>
+    Public Sub MakeEditPrintsTheShiftsPaymentsUnderTheSessionHeader()
+        Dim gr = Report.Start()
+        Assert.True(GSale.GSLGlobal.GSL.GetSCashStateFromFile(GB.GPath & "\DB\01\20250115\01-ADMIN-M1-D1-1.mdb"), GB.Error.ToString())
+        Try
+            gr.RSHeader.CompanyCodes = New GCollectionString
+            gr.RSHeader.CompanyCodes.Add("01", "01")
+            gr.RSHeader.AccountingBeginDate = Report.Day("2025-01-15")
+            gr.RSHeader.AccountingEndDate = Report.Day("2025-01-15")
+            gr.RSHeader.ConnectCompanyCode = New GBString("01")
+            gr.RSHeader.Make()
+            Dim state As New GReport.GReportCashState
+            state.Make()
+            ' the shift's cash payment (40), and the term payment type with none
+            Assert.Equal({"CASH|1|40", "TP|0|0"}, Report.Rows("SELECT PaymentTypeCode, NbOperation, Amount FROM RCashState ORDER BY PaymentTypeCode"))
+            ' the cash desk reads the same rows back
+            Dim rows As New List(Of GReport.GRCashState)
+            Assert.True(gr.GetReportCashStates(rows), GB.Error.ToString())
+            Assert.Equal({"CASH:40", "TP:0"}, rows.Select(Function(r) r.PaymentTypeCode.Value & ":" & r.Amount.Value).OrderBy(Function(x) x).ToArray())
+            state.Edit(GUI.GReportViewer.DestinationEnum.eFile, 0, "Cash state")
+            Dim printed = Report.Printed("CashState")
+            Assert.Contains("FRHCashDesk=", printed)
+            Assert.Contains("CASH | Cash | 1 | 40 | 0 | EUR", printed)
+        Finally
+            GSale.GSLGlobal.GSL.DisconnectSCashState()
+        End Try
+    End Sub
+
+End Class
