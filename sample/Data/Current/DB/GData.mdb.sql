@@ -36,3 +36,7 @@ ALTER TABLE PaymentType ADD COLUMN Sale bit NOT NULL DEFAULT 1;
 ALTER TABLE PaymentType ADD COLUMN SelectCurrency bit NOT NULL DEFAULT 0;
 UPDATE PaymentType SET DisplayOrder = 1 WHERE Code = 'CASH';
 UPDATE PaymentType SET DisplayOrder = 2 WHERE Code = 'TP';
+-- the ticket paper kept in stock at the cash desks
+CREATE TABLE Paper (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, Price float NOT NULL DEFAULT 0,
+  CurrencyCode varchar(5) COLLATE NOCASE, CashDeskStock bit NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, Code));
+INSERT INTO Paper VALUES ('01', 'P1', 'Ticket card', 0.5, 'EUR', 1);

@@ -51,3 +51,10 @@ UPDATE CashState SET NumFirstTicket = 101, NumLastTicket = 102, CreationDate = '
 -- the online order a sale came from (the DTA order check)
 ALTER TABLE SaleOperation ADD COLUMN ExternalRef varchar(20) COLLATE NOCASE;
 UPDATE SaleOperation SET ExternalRef = 'DTA1';
+-- the paper a shift used (Stock) and the paper given to its desk (PaperManagement): the desk stock book
+CREATE TABLE Stock (CashState_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL,
+  PaperCompanyCode varchar(5) COLLATE NOCASE NOT NULL, PaperCode varchar(5) COLLATE NOCASE NOT NULL, Quantity int NOT NULL DEFAULT 0);
+CREATE TABLE PaperManagement (CashState_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL,
+  PaperCompanyCode varchar(5) COLLATE NOCASE NOT NULL, PaperCode varchar(5) COLLATE NOCASE NOT NULL, Quantity int NOT NULL DEFAULT 0);
+INSERT INTO Stock VALUES ('01', '01D120250115080000', '01', 'P1', 2);
+INSERT INTO PaperManagement VALUES ('01', '01D120250115080000', '01', 'P1', 100);
