@@ -776,7 +776,7 @@ INSERT INTO Message (Domain, Code, Message) VALUES
 (37, 31, 'Total'),
 (37, 32, 'General'),
 (37, 35, 'Message 37-35'),
-(38, 0, 'Message 38-0'),
+(38, 0, 'A ticket is in two statistic groups'),
 (38, 1, 'Message 38-1'),
 (40, 0, 'Report Title'),
 (40, 1, 'General'),

@@ -40,3 +40,10 @@ UPDATE PaymentType SET DisplayOrder = 2 WHERE Code = 'TP';
 CREATE TABLE Paper (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, Price float NOT NULL DEFAULT 0,
   CurrencyCode varchar(5) COLLATE NOCASE, CashDeskStock bit NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, Code));
 INSERT INTO Paper VALUES ('01', 'P1', 'Ticket card', 0.5, 'EUR', 1);
+-- ticket groups (TGroup, GroupType_Code ACC, SKI, STAT or TYPE) and the tickets in them: the day pass is in two ski-card groups
+CREATE TABLE TGroup (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE,
+  GroupType_Code varchar(5) COLLATE NOCASE NOT NULL, PRIMARY KEY (CompanyCode, GroupType_Code, Code));
+CREATE TABLE GroupTicket (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Ticket_Code varchar(5) COLLATE NOCASE NOT NULL, Ticket_MinUnit smallint NOT NULL DEFAULT 1,
+  Group_Type varchar(5) COLLATE NOCASE NOT NULL, Group_Code varchar(5) COLLATE NOCASE NOT NULL, PRIMARY KEY (CompanyCode, Ticket_Code, Ticket_MinUnit, Group_Type, Group_Code));
+INSERT INTO TGroup VALUES ('01', 'SKI1', 'Ski area 1', 'SKI'), ('01', 'SKI2', 'Ski area 2', 'SKI');
+INSERT INTO GroupTicket VALUES ('01', 'DAY', 1, 'SKI', 'SKI1'), ('01', 'DAY', 1, 'SKI', 'SKI2');
