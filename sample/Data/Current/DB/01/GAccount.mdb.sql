@@ -58,3 +58,10 @@ CREATE TABLE PaperManagement (CashState_CompanyCode varchar(5) COLLATE NOCASE NO
   PaperCompanyCode varchar(5) COLLATE NOCASE NOT NULL, PaperCode varchar(5) COLLATE NOCASE NOT NULL, Quantity int NOT NULL DEFAULT 0);
 INSERT INTO Stock VALUES ('01', '01D120250115080000', '01', 'P1', 2);
 INSERT INTO PaperManagement VALUES ('01', '01D120250115080000', '01', 'P1', 100);
+-- the extra informations of a sale (SaleMoreInfo): the two day passes were sold on a card: card type 4 (MCTYP), number (MCNUM), issuer (MCOWN); and a sale's discount rate
+ALTER TABLE SaleOperation ADD COLUMN discountrate float NOT NULL DEFAULT 0;
+CREATE TABLE SaleMoreInfo (SaleOperation_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, SaleOperation_CashStateRef varchar(34) COLLATE NOCASE NOT NULL,
+  SaleOperation_InternalRef float NOT NULL, NumOrder int NOT NULL DEFAULT 1, MoreInfoCompanyCode varchar(5) COLLATE NOCASE, MoreInfoCode varchar(5) COLLATE NOCASE NOT NULL,
+  Info varchar(255) COLLATE NOCASE, Quantity int NOT NULL DEFAULT 0, PRIMARY KEY (SaleOperation_CompanyCode, SaleOperation_CashStateRef, SaleOperation_InternalRef, MoreInfoCode, NumOrder));
+INSERT INTO SaleMoreInfo VALUES ('01', '01D120250115080000', 2, 1, '01', 'MCTYP', '4', 2), ('01', '01D120250115080000', 2, 1, '01', 'MCNUM', '1234567', 2),
+  ('01', '01D120250115080000', 2, 1, '01', 'MCOWN', 'BANK', 2);
