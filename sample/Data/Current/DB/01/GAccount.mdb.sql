@@ -65,3 +65,7 @@ CREATE TABLE SaleMoreInfo (SaleOperation_CompanyCode varchar(5) COLLATE NOCASE N
   Info varchar(255) COLLATE NOCASE, Quantity int NOT NULL DEFAULT 0, PRIMARY KEY (SaleOperation_CompanyCode, SaleOperation_CashStateRef, SaleOperation_InternalRef, MoreInfoCode, NumOrder));
 INSERT INTO SaleMoreInfo VALUES ('01', '01D120250115080000', 2, 1, '01', 'MCTYP', '4', 2), ('01', '01D120250115080000', 2, 1, '01', 'MCNUM', '1234567', 2),
   ('01', '01D120250115080000', 2, 1, '01', 'MCOWN', 'BANK', 2);
+-- free tickets (the free book): a sale's flag that it carries the company's free-sale info (BMoreInfo), and the free infos of sales (query QSaleMoreInfoFree)
+ALTER TABLE SaleOperation ADD COLUMN BMoreInfo bit NOT NULL DEFAULT 0;
+CREATE VIEW QSaleMoreInfoFree AS SELECT SaleOperation_CompanyCode AS CC, SaleOperation_CashStateRef AS CI, SaleOperation_InternalRef AS I, MoreInfoCode AS MIC, Quantity AS Q
+  FROM SaleMoreInfo;

@@ -1,0 +1,37 @@
+Imports GBasic
+Imports GReport.GDeclaration
+
+<Collection("Installation")>
+Public Class FreeBookTest
+
+    <Fact>
+    Public Sub MakeHeaderEditPrintsTheFreeTicketsByUser()
+        Report.Start()
+        ' a day pass given free to the staff (free reason in the company's free-sale info FREE); the sample holds none: 006's analyser counts the shift's operations
+        Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode, TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, TicketPrice, Amount, TicketQuantity, NumFirstTicket) VALUES ('01', '01D120250115080000', 5, 3, 0, '2025-01-15 10:00:00', '01', 'DAY', 1, 1, 'ADULT', 0, 0, 1, 103)"))
+        Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO SaleMoreInfo VALUES ('01', '01D120250115080000', 5, 1, '01', 'FREE', 'STAFF', 1)"))
+        Try
+            Dim company As New GData.GCompany
+            Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
+            company.FreeBookSaleDiscount_Code.Value = "FREE"
+            Dim book As New GReport.GReportFreeBook
+            Dim g = ESaleBookGrpCriteria.ESBGCUser
+            Assert.True(book.Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                                  Report.Day("2025-01-01"), Report.Day("2025-01-31"), Nothing, g, g, g, True, True, Report.Bar()), GB.Error.ToString())
+            Assert.Equal({"ADMIN|DAY01|103|1|STAFF"}, Report.Rows("SELECT Col1, Ticket, NumTicket, InfoQte, Info FROM FreeBook"))
+            book.Header(company, "01", Nothing, Nothing, Report.Crit("ADMIN"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                        Report.Day("2025-01-01"), Report.Day("2025-01-31"), Nothing)
+            book.Edit(company, GUI.GReportViewer.DestinationEnum.eFile, g, g, g, New GBString("01"), True, True, New GBString(""), Nothing, EGraphicType.EGTNone)
+            Dim printed = Report.Printed("FreeBook")
+            Assert.Contains("FRHEditComp='Company 1 (01)'", printed)
+            Assert.Contains("| DAY01 | Day pass | ADULT | 103 | 1 | STAFF", printed)
+            ' a user criterion that excludes the only cashier leaves nothing
+            Assert.True(book.Make(company, Nothing, Nothing, Report.Crit("ADMIN", False), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                                  Report.Day("2025-01-01"), Report.Day("2025-01-31"), Nothing, g, g, g, True, True, Report.Bar()), GB.Error.ToString())
+            Assert.Empty(Report.Rows("SELECT * FROM FreeBook"))
+        Finally
+            Installation.Rebuild()
+        End Try
+    End Sub
+
+End Class
