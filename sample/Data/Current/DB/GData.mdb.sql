@@ -27,3 +27,23 @@ INSERT INTO Ticket (CompanyCode, Code, Usage, Label) VALUES ('01', 'DAY', 1, 'Da
 INSERT INTO PriceGroup (CompanyCode, Code, Label) VALUES ('01', 'ADULT', 'Adult');
 INSERT INTO PaymentType (CompanyCode, Code, Label) VALUES ('01', 'CASH', 'Cash'), ('01', 'TP', 'Term payment');
 INSERT INTO Period (CompanyCode, Code, Label, StartDate, EndDate) VALUES ('01', 'HS', 'High season', '2025-12-20 00:00:00', '2026-01-05 23:59:59'), ('01', 'LS', 'Low season', '2026-01-06 00:00:00', '2026-04-30 23:59:59');
+-- what the reports (007) read besides: a ticket's smallest unit
+ALTER TABLE Ticket ADD COLUMN MinUnit smallint NOT NULL DEFAULT 1;
+-- and a payment type's place in the lists and its kind
+ALTER TABLE PaymentType ADD COLUMN DisplayOrder int NOT NULL DEFAULT 0;
+ALTER TABLE PaymentType ADD COLUMN PrincipalCurrency bit NOT NULL DEFAULT 1;
+ALTER TABLE PaymentType ADD COLUMN Sale bit NOT NULL DEFAULT 1;
+ALTER TABLE PaymentType ADD COLUMN SelectCurrency bit NOT NULL DEFAULT 0;
+UPDATE PaymentType SET DisplayOrder = 1 WHERE Code = 'CASH';
+UPDATE PaymentType SET DisplayOrder = 2 WHERE Code = 'TP';
+-- the ticket paper kept in stock at the cash desks
+CREATE TABLE Paper (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, Price float NOT NULL DEFAULT 0,
+  CurrencyCode varchar(5) COLLATE NOCASE, CashDeskStock bit NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, Code));
+INSERT INTO Paper VALUES ('01', 'P1', 'Ticket card', 0.5, 'EUR', 1);
+-- ticket groups (TGroup, GroupType_Code ACC, SKI, STAT or TYPE) and the tickets in them: the day pass is in two ski-card groups
+CREATE TABLE TGroup (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE,
+  GroupType_Code varchar(5) COLLATE NOCASE NOT NULL, PRIMARY KEY (CompanyCode, GroupType_Code, Code));
+CREATE TABLE GroupTicket (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Ticket_Code varchar(5) COLLATE NOCASE NOT NULL, Ticket_MinUnit smallint NOT NULL DEFAULT 1,
+  Group_Type varchar(5) COLLATE NOCASE NOT NULL, Group_Code varchar(5) COLLATE NOCASE NOT NULL, PRIMARY KEY (CompanyCode, Ticket_Code, Ticket_MinUnit, Group_Type, Group_Code));
+INSERT INTO TGroup VALUES ('01', 'SKI1', 'Ski area 1', 'SKI'), ('01', 'SKI2', 'Ski area 2', 'SKI');
+INSERT INTO GroupTicket VALUES ('01', 'DAY', 1, 'SKI', 'SKI1'), ('01', 'DAY', 1, 'SKI', 'SKI2');

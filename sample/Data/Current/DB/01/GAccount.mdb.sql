@@ -33,3 +33,39 @@ INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSal
   ('01', '01D120250115080000', 2, 0, 1, 0, '2025-01-15 09:10:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, 40, 2, 'EUR', 40);
 INSERT INTO PaymentOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, PaymentTypeCode, MainCurrencyCode,
   Amount, CurrencyCode, CurrencyAmount) VALUES ('01', '01D120250115080000', 3, 1, 2, '2025-01-15 09:11:00', 'CASH', 'EUR', 40, 'EUR', 40);
+-- What the reports (007) read besides: the ticket numbers of each sale, and the sale anomalies
+-- (SErrors: one ticket printed once for two sold).
+ALTER TABLE SaleOperation ADD COLUMN NumFirstTicket int;
+ALTER TABLE SaleOperation ADD COLUMN NumControlTicket int;
+ALTER TABLE SaleOperation ADD COLUMN RealNumberOfPrinted smallint NOT NULL DEFAULT 0;
+UPDATE SaleOperation SET NumFirstTicket = 101, NumControlTicket = 101, RealNumberOfPrinted = 1;
+CREATE TABLE SErrors (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, SCashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL, TransactionCode int NOT NULL,
+  InternalRef float NOT NULL, ErrorInternalRef int NOT NULL, ErrorCode int NOT NULL, Label varchar(255) COLLATE NOCASE, TicketNumber int, ErrorDate datetime,
+  PRIMARY KEY (CompanyCode, SCashState_InternalRef, ErrorInternalRef));
+INSERT INTO SErrors VALUES ('01', '01D120250115080000', 1, 2, 1, 3, 'Ticket not printed', 102, '2025-01-15 09:10:30');
+-- a shift's ticket numbers and the time it was opened (the ticket-number check)
+ALTER TABLE CashState ADD COLUMN NumFirstTicket int NOT NULL DEFAULT 0;
+ALTER TABLE CashState ADD COLUMN NumLastTicket int NOT NULL DEFAULT 0;
+ALTER TABLE CashState ADD COLUMN CreationDate datetime;
+UPDATE CashState SET NumFirstTicket = 101, NumLastTicket = 102, CreationDate = '2025-01-15 08:00:00';
+-- the online order a sale came from (the DTA order check)
+ALTER TABLE SaleOperation ADD COLUMN ExternalRef varchar(20) COLLATE NOCASE;
+UPDATE SaleOperation SET ExternalRef = 'DTA1';
+-- the paper a shift used (Stock) and the paper given to its desk (PaperManagement): the desk stock book
+CREATE TABLE Stock (CashState_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL,
+  PaperCompanyCode varchar(5) COLLATE NOCASE NOT NULL, PaperCode varchar(5) COLLATE NOCASE NOT NULL, Quantity int NOT NULL DEFAULT 0);
+CREATE TABLE PaperManagement (CashState_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL,
+  PaperCompanyCode varchar(5) COLLATE NOCASE NOT NULL, PaperCode varchar(5) COLLATE NOCASE NOT NULL, Quantity int NOT NULL DEFAULT 0);
+INSERT INTO Stock VALUES ('01', '01D120250115080000', '01', 'P1', 2);
+INSERT INTO PaperManagement VALUES ('01', '01D120250115080000', '01', 'P1', 100);
+-- the extra informations of a sale (SaleMoreInfo): the two day passes were sold on a card: card type 4 (MCTYP), number (MCNUM), issuer (MCOWN); and a sale's discount rate
+ALTER TABLE SaleOperation ADD COLUMN discountrate float NOT NULL DEFAULT 0;
+CREATE TABLE SaleMoreInfo (SaleOperation_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, SaleOperation_CashStateRef varchar(34) COLLATE NOCASE NOT NULL,
+  SaleOperation_InternalRef float NOT NULL, NumOrder int NOT NULL DEFAULT 1, MoreInfoCompanyCode varchar(5) COLLATE NOCASE, MoreInfoCode varchar(5) COLLATE NOCASE NOT NULL,
+  Info varchar(255) COLLATE NOCASE, Quantity int NOT NULL DEFAULT 0, PRIMARY KEY (SaleOperation_CompanyCode, SaleOperation_CashStateRef, SaleOperation_InternalRef, MoreInfoCode, NumOrder));
+INSERT INTO SaleMoreInfo VALUES ('01', '01D120250115080000', 2, 1, '01', 'MCTYP', '4', 2), ('01', '01D120250115080000', 2, 1, '01', 'MCNUM', '1234567', 2),
+  ('01', '01D120250115080000', 2, 1, '01', 'MCOWN', 'BANK', 2);
+-- free tickets (the free book): a sale's flag that it carries the company's free-sale info (BMoreInfo), and the free infos of sales (query QSaleMoreInfoFree)
+ALTER TABLE SaleOperation ADD COLUMN BMoreInfo bit NOT NULL DEFAULT 0;
+CREATE VIEW QSaleMoreInfoFree AS SELECT SaleOperation_CompanyCode AS CC, SaleOperation_CashStateRef AS CI, SaleOperation_InternalRef AS I, MoreInfoCode AS MIC, Quantity AS Q
+  FROM SaleMoreInfo;
