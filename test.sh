@@ -6,7 +6,7 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
 dotnet build BackOffice.slnx -c Release -nologo -v quiet
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
-mkdir -p out
+mkdir -p out && rm -f out/tests.xml
 status=0
 # the GUI tests need an X display: without one, they run on a virtual one (Xvfb)
 x=""; [ -n "${DISPLAY:-}" ] || x="xvfb-run -a"
