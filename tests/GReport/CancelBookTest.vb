@@ -39,4 +39,26 @@ Public Class CancelBookTest
         Assert.Empty(Report.Rows("SELECT * FROM CancelBook"))
     End Sub
 
+    <Fact>
+    Public Sub TestRunsItsGroupingCombinationsIntoItsLog()
+        Report.Start()
+        Dim grps As New GCollectionGMessage
+        For Each g In {ESaleBookGrpCriteria.ESBGCUser, ESaleBookGrpCriteria.ESBGCDate, ESaleBookGrpCriteria.ESBGCCashdesk}
+            grps.Add(New GMessage With {.Code = g}, CStr(CInt(g)))
+        Next
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "cancelbook-test-" & Guid.NewGuid().ToString("N") & ".log")
+        Dim log As New GLogFile
+        Assert.True(log.Init(path))
+        Try
+            Assert.True(New GReport.GReportCancelBook().Test(New GBString("01"), Report.Day("2025-01-01"), Report.Day("2025-01-31"), grps, log, Report.Bar()), GB.Error.ToString())
+            log.CloseLog()
+            Dim text As String = IO.File.ReadAllText(path)
+            Assert.Contains("ESBGCUser, ESBGCDate, ESBGCCashdesk", text)
+            Assert.Contains("ESBGCCashdesk, ESBGCUser, ESBGCDate", text)
+            Assert.Equal(3, text.Split({"Fin de traitement: True"}, StringSplitOptions.None).Length - 1)
+        Finally
+            IO.File.Delete(path)
+        End Try
+    End Sub
+
 End Class

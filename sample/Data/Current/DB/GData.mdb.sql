@@ -47,3 +47,7 @@ CREATE TABLE GroupTicket (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Ticket
   Group_Type varchar(5) COLLATE NOCASE NOT NULL, Group_Code varchar(5) COLLATE NOCASE NOT NULL, PRIMARY KEY (CompanyCode, Ticket_Code, Ticket_MinUnit, Group_Type, Group_Code));
 INSERT INTO TGroup VALUES ('01', 'SKI1', 'Ski area 1', 'SKI'), ('01', 'SKI2', 'Ski area 2', 'SKI');
 INSERT INTO GroupTicket VALUES ('01', 'DAY', 1, 'SKI', 'SKI1'), ('01', 'DAY', 1, 'SKI', 'SKI2');
+-- a contract customer's type and contract
+ALTER TABLE ContractCustomer ADD COLUMN CustomerType varchar(5) COLLATE NOCASE;
+ALTER TABLE ContractCustomer ADD COLUMN ContractType int NOT NULL DEFAULT 0;
+ALTER TABLE ContractCustomer ADD COLUMN Contract_Code varchar(5) COLLATE NOCASE;
