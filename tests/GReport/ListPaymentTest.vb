@@ -27,4 +27,25 @@ Public Class ListPaymentTest
         Assert.Empty(Report.Rows("SELECT * FROM ListPayment"))
     End Sub
 
+    <Fact>
+    Public Sub TestRunsItsGroupingCombinationsIntoItsLog()
+        Report.Start()
+        Dim grps As New GCollectionGMessage
+        For Each g In {ESaleBookGrpCriteria.ESBGCUser, ESaleBookGrpCriteria.ESBGCPaymentType}
+            grps.Add(New GMessage With {.Code = g}, CStr(CInt(g)))
+        Next
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "listpayment-test-" & Guid.NewGuid().ToString("N") & ".log")
+        Dim log As New GLogFile
+        Assert.True(log.Init(path))
+        Try
+            Assert.True(New GReport.GReportListPayment().Test(New GBString("01"), Report.Day("2025-01-01"), Report.Day("2025-01-31"), grps, log, Report.Bar()), GB.Error.ToString())
+            log.CloseLog()
+            Dim text As String = IO.File.ReadAllText(path)
+            Assert.Contains("ESBGCUser, ESBGCPaymentType", text)
+            Assert.Contains("ESBGCPaymentType, ESBGCUser", text)
+        Finally
+            IO.File.Delete(path)
+        End Try
+    End Sub
+
 End Class
