@@ -24,4 +24,15 @@ Public Class AnomaliesBookTest
         Assert.Empty(Report.Rows("SELECT * FROM AnomaliesBook"))
     End Sub
 
+    <Fact>
+    Public Sub MakeOverACalendarPutsEachRowInItsPeriod()
+        Report.Start()
+        Dim book As New GReport.GReportAnomaliesBook
+        Dim g = ESaleBookGrpCriteria.ESBGCUser
+        ' no dates: the periods of calendar C1 (January 2025) bound the run
+        Assert.True(book.Make(New GBString("01"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, New GBString("C1"), g, g, g, Report.Bar()), GB.Error.ToString())
+        Assert.Equal({"January|3"}, Report.Rows("SELECT PeriodLabel, ErrorCode FROM AnomaliesBook"))
+        Assert.Equal({"January"}, Report.Rows("SELECT Label FROM TMP_Periods"))
+    End Sub
+
 End Class

@@ -51,3 +51,12 @@ INSERT INTO GroupTicket VALUES ('01', 'DAY', 1, 'SKI', 'SKI1'), ('01', 'DAY', 1,
 ALTER TABLE ContractCustomer ADD COLUMN CustomerType varchar(5) COLLATE NOCASE;
 ALTER TABLE ContractCustomer ADD COLUMN ContractType int NOT NULL DEFAULT 0;
 ALTER TABLE ContractCustomer ADD COLUMN Contract_Code varchar(5) COLLATE NOCASE;
+-- the calendars the reports can run over: a period's calendar (Calendar_Type 0: a user calendar) and its period type (PeriodType);
+-- calendar C1 holds January 2025 as period type M01
+ALTER TABLE Period ADD COLUMN Calendar_Type int NOT NULL DEFAULT 0;
+ALTER TABLE Period ADD COLUMN Calendar_Code varchar(5) COLLATE NOCASE;
+ALTER TABLE Period ADD COLUMN PeriodType_Code varchar(5) COLLATE NOCASE;
+CREATE TABLE PeriodType (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Calendar_Type int NOT NULL DEFAULT 0, Calendar_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Calendar_Type, Calendar_Code, Code));
+INSERT INTO Period (CompanyCode, Code, Label, StartDate, EndDate, Calendar_Type, Calendar_Code, PeriodType_Code) VALUES ('01', 'JAN25', 'January 2025', '2025-01-01 00:00:00', '2025-01-31 23:59:59', 0, 'C1', 'M01');
+INSERT INTO PeriodType VALUES ('01', 0, 'C1', 'M01', 'January');
