@@ -7,6 +7,30 @@ Public Class FreeBookTest
     <Fact>
     Public Sub MakeHeaderEditPrintsTheFreeTicketsByUser()
         Report.Start()
+        Run()
+    End Sub
+
+    ''' <summary>The same on a SQL Server accounting database, where the flagging UPDATE takes its joined tables in FROM.</summary>
+    <Fact>
+    Public Sub OnSQLServerTheFreeTicketsAreFlaggedToo()
+        Report.Start()
+        Dim name As String = GAccount.GA.SQLServerDBName("01", "S2025")
+        Dim server As String = Installation.Use() & "/G7/SQLServer/(local)"
+        IO.Directory.CreateDirectory(server)
+        IO.File.Copy(SqlStandIn.SqliteDb.NativePath(GAccount.GA.GetDSN("01").AccessDBQ), server & "/" & name & ".mdf", True)
+        Dim source As New GDsn
+        source.InitSQLServer("GAccount01", "(local)", name)
+        Assert.True(source.Save() And GAccount.GA.Init(New GBString("01")))
+        Assert.Equal(GDeclaration.EDBDriverType.ESQLServer, GAccount.GA.BaseType)
+        Try
+            Run()
+        Finally
+            Installation.Rebuild()
+            Assert.True(GAccount.GA.Init(New GBString("01")))
+        End Try
+    End Sub
+
+    Private Shared Sub Run()
         ' a day pass given free to the staff (free reason in the company's free-sale info FREE); the sample holds none: 006's analyser counts the shift's operations
         Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode, TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, TicketPrice, Amount, TicketQuantity, NumFirstTicket) VALUES ('01', '01D120250115080000', 5, 3, 0, '2025-01-15 10:00:00', '01', 'DAY', 1, 1, 'ADULT', 0, 0, 1, 103)"))
         Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO SaleMoreInfo VALUES ('01', '01D120250115080000', 5, 1, '01', 'FREE', 'STAFF', 1)"))
