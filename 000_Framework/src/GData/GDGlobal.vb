@@ -209,16 +209,15 @@ Namespace GData
             End Get
         End Property
 
-        ''' <summary>The currency that a column of Config names; an empty one when it names none.</summary>
+        ''' <summary>The currency that a column of Config names; Nothing when it names none (no second currency).</summary>
         Private Function ConfigCurrency(ByVal column As String) As GCurrency
-            Dim currency As New GCurrency
             Dim rows As DataTable = Query("SELECT c.* FROM Currency c INNER JOIN Config f ON c.Code = f." & column)
-            If rows IsNot Nothing AndAlso rows.Rows.Count > 0 Then
-                currency.Code.SQLToVB(rows.Rows(0)("Code"))
-                currency.CodeAlpha.SQLToVB(rows.Rows(0)("CodeAlpha"))
-                currency.Label.SQLToVB(rows.Rows(0)("Label"))
-                Fill(rows.Rows(0), currency)
-            End If
+            If rows Is Nothing OrElse rows.Rows.Count = 0 Then Return Nothing
+            Dim currency As New GCurrency
+            currency.Code.SQLToVB(rows.Rows(0)("Code"))
+            currency.CodeAlpha.SQLToVB(rows.Rows(0)("CodeAlpha"))
+            currency.Label.SQLToVB(rows.Rows(0)("Label"))
+            Fill(rows.Rows(0), currency)
             Return currency
         End Function
 
