@@ -21,6 +21,23 @@ Public Class CancelBookTest
         End Try
     End Sub
 
+    ''' <summary>With a second currency in GData's config, the amounts are also given in it, at its rate to the main currency.</summary>
+    <Fact>
+    Public Sub WithASecondCurrencyTheAmountsAreConverted()
+        Report.Start()
+        Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSaleOperation_InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode, TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, TicketPrice, Amount, TicketQuantity, NumFirstTicket) VALUES ('01', '01D120250115080000', 4, 2, 2, 4, '2025-01-15 09:30:00', '01', 'DAY', 1, 1, 'ADULT', 20, -20, -1, 101)"))
+        Dim data As New GMDBDAO
+        Assert.True(data.Init(GB.GPath & "\DB\GData.mdb"))
+        Assert.True(data.ExecuteQuery("INSERT INTO Currency (CompanyCode, Code, CodeAlpha, Label, Rate) VALUES ('01', 'CHF', 'CHF', 'Franc', 0.5)") And data.ExecuteQuery("UPDATE Config SET SecondCurrencyCode='CHF'"))
+        data.Dispose()
+        Try
+            Assert.True(Make(New GReport.GReportCancelBook, Nothing, ESaleBookGrpCriteria.ESBGCUser), GB.Error.ToString())
+            Assert.Equal({"20|10|20|10"}, Report.Rows("SELECT Price, EuroPrice, Amount, EuroAmount FROM CancelBook"))
+        Finally
+            Installation.Rebuild()
+        End Try
+    End Sub
+
     Private Sub Run()
         Dim book As New GReport.GReportCancelBook
         Dim company As New GData.GCompany

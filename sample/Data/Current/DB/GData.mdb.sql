@@ -11,7 +11,8 @@ CREATE TABLE CashDesk (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varc
 -- the cash desks whose site profile fixes their databases' settings (none)
 CREATE TABLE SiteProfile (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashDeskCode varchar(5) COLLATE NOCASE NOT NULL, PRIMARY KEY (CompanyCode, CashDeskCode));
 CREATE TABLE Config (StartDate datetime, EndDate datetime, TermPayment_Code varchar(5) COLLATE NOCASE, MainCurrencyCode varchar(5) COLLATE NOCASE, SecondCurrencyCode varchar(5) COLLATE NOCASE);
-CREATE TABLE Currency (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, CodeAlpha varchar(3) COLLATE NOCASE, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE Currency (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, CodeAlpha varchar(3) COLLATE NOCASE, Label varchar(50) COLLATE NOCASE,
+  Rate float NOT NULL DEFAULT 1, PRIMARY KEY (CompanyCode, Code));
 CREATE TABLE Ticket (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Usage int NOT NULL DEFAULT 1, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code, Usage));
 CREATE TABLE PriceGroup (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
 CREATE TABLE PaymentType (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
