@@ -210,9 +210,9 @@ Public Class AnalyserTest
         d.Add("frmCSAnalyserDetail", Sub(f)
                                          Dim g As Grid = Activate(f)
                                          ' accounting holds no openings: a header is put above each transaction and after the last
-                                         Assert.Equal({"004", "003", "002", "001"}, Column(g, DIREF))
-                                         Assert.Equal({"Transaction 2", "", "", "Transaction 1"}, Column(g, DTRANSACTION))
-                                         Assert.Equal({"", "", "", ""}, Column(g, DCOMMENT))
+                                         Assert.Equal({"007", "006", "006", "005", "004", "004", "003", "002", "001"}, Column(g, DIREF))
+                                         Assert.Equal({"Transaction 4", "", "Transaction 3", "", "", "Transaction 2", "", "", "Transaction 1"}, Column(g, DTRANSACTION))
+                                         Assert.Equal({"", "", "", "", "", "", "", "", ""}, Column(g, DCOMMENT))
                                          Assert.False(FormDriver.Find(Of Button)(f, "cmdNextErr").Enabled)
                                          f.Close()
                                      End Sub)

@@ -12,20 +12,14 @@ Public Class CancelBookTest
     <Fact>
     Public Sub MakeHeaderEditPrintsTheCancelledTicketsByUser()
         Report.Start()
-        ' one of the two day passes of the sample's shift cancelled (the sample holds none: 006's analyser counts the shift's operations)
-        Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSaleOperation_InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode, TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, TicketPrice, Amount, TicketQuantity, NumFirstTicket) VALUES ('01', '01D120250115080000', 4, 2, 2, 4, '2025-01-15 09:30:00', '01', 'DAY', 1, 1, 'ADULT', 20, -20, -1, 101)"))
-        Try
-            Run()
-        Finally
-            Installation.Rebuild()
-        End Try
+        ' one of the two day passes of the sample's shift cancelled
+        Run()
     End Sub
 
     ''' <summary>With a second currency in GData's config, the amounts are also given in it, at its rate to the main currency.</summary>
     <Fact>
     Public Sub WithASecondCurrencyTheAmountsAreConverted()
         Report.Start()
-        Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSaleOperation_InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode, TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, TicketPrice, Amount, TicketQuantity, NumFirstTicket) VALUES ('01', '01D120250115080000', 4, 2, 2, 4, '2025-01-15 09:30:00', '01', 'DAY', 1, 1, 'ADULT', 20, -20, -1, 101)"))
         Dim data As New GMDBDAO
         Assert.True(data.Init(GB.GPath & "\DB\GData.mdb"))
         Assert.True(data.ExecuteQuery("INSERT INTO Currency (CompanyCode, Code, CodeAlpha, Label, Rate) VALUES ('01', 'CHF', 'CHF', 'Franc', 0.5)") And data.ExecuteQuery("UPDATE Config SET SecondCurrencyCode='CHF'"))

@@ -31,9 +31,7 @@ Public Class FreeBookTest
     End Sub
 
     Private Shared Sub Run()
-        ' a day pass given free to the staff (free reason in the company's free-sale info FREE); the sample holds none: 006's analyser counts the shift's operations
-        Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode, TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, TicketPrice, Amount, TicketQuantity, NumFirstTicket) VALUES ('01', '01D120250115080000', 5, 3, 0, '2025-01-15 10:00:00', '01', 'DAY', 1, 1, 'ADULT', 0, 0, 1, 103)"))
-        Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO SaleMoreInfo VALUES ('01', '01D120250115080000', 5, 1, '01', 'FREE', 'STAFF', 1)"))
+        ' the sample's day pass given free to the staff (free reason in the company's free-sale info FREE)
         Try
             Dim company As New GData.GCompany
             Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))

@@ -16,7 +16,7 @@ Public Class ListPaymentTest
         Dim company As New GData.GCompany
         Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
         Assert.True(Make(list, Nothing), GB.Error.ToString())
-        Assert.Equal({"ADMIN|CASH|Cash|1|40"}, Report.Rows("SELECT Col1, PaymentTypeCode, Label, NbOperation, Amount FROM ListPayment"))
+        Assert.Equal({"ADMIN|CASH|Cash|1|40", "ADMIN|CASH|Cash|1|-20"}, Report.Rows("SELECT Col1, PaymentTypeCode, Label, NbOperation, Amount FROM ListPayment"))
         list.Header(company, Nothing, Nothing, Nothing, Nothing, Report.Crit("CASH"), Nothing, Nothing, Nothing, Report.Day("2025-01-01"), Report.Day("2025-01-31"), Nothing)
         list.Edit(GUI.GReportViewer.DestinationEnum.eFile, ESaleBookGrpCriteria.ESBGCUser, ESaleBookGrpCriteria.ESBGCUser, ESaleBookGrpCriteria.ESBGCUser, True, True, New GBString(""), Nothing, EGraphicType.EGTNone)
         Dim printed = Report.Printed("ListPaymentEuro")

@@ -1,7 +1,7 @@
 -- Accounting database of company 01 (data source GAccount01): the shifts loaded into accounting
 -- (CashState; Status flags 1 locked, 2 stopped, 4 transmitted, 8 accounted) and their sale, order and
 -- payment operations. One shift, stopped and accounted: that of the shift file DB\01\20250115\01-ADMIN-M1-D1-1.mdb
--- (two day passes sold, paid in cash).
+-- (two day passes sold, paid in cash; one cancelled, one given free: see the end).
 CREATE TABLE CashState (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, InternalRef varchar(34) COLLATE NOCASE NOT NULL, AccountingDate datetime,
   CashDeskModelCode varchar(5) COLLATE NOCASE, CashDeskCode varchar(5) COLLATE NOCASE, UserCode varchar(5) COLLATE NOCASE,
   PositionNumber smallint NOT NULL DEFAULT 0, Status smallint NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, InternalRef));
@@ -69,3 +69,12 @@ INSERT INTO SaleMoreInfo VALUES ('01', '01D120250115080000', 2, 1, '01', 'MCTYP'
 ALTER TABLE SaleOperation ADD COLUMN BMoreInfo bit NOT NULL DEFAULT 0;
 CREATE VIEW QSaleMoreInfoFree AS SELECT SaleOperation_CompanyCode AS CC, SaleOperation_CashStateRef AS CI, SaleOperation_InternalRef AS I, MoreInfoCode AS MIC, Quantity AS Q
   FROM SaleMoreInfo;
+-- a cancellation and a free ticket (the cancel and free books): one of the two day passes cancelled and refunded in cash (transaction 2),
+-- and a day pass given free to the staff (transaction 3; free reason in the company's free-sale info FREE)
+INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSaleOperation_InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode,
+  TicketCode, TicketMinUnit, TicketUsage, PriceGroupCode, MainCurrencyCode, TicketPrice, Amount, TicketQuantity, CurrencyCode, CurrencyAmount, NumFirstTicket) VALUES
+  ('01', '01D120250115080000', 4, 2, 2, 4, '2025-01-15 09:30:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, -20, -1, 'EUR', -20, 101),
+  ('01', '01D120250115080000', 6, NULL, 3, 0, '2025-01-15 10:00:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 0, 0, 1, 'EUR', 0, 103);
+INSERT INTO PaymentOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, PaymentTypeCode, MainCurrencyCode,
+  Amount, CurrencyCode, CurrencyAmount) VALUES ('01', '01D120250115080000', 5, 2, 2, '2025-01-15 09:31:00', 'CASH', 'EUR', -20, 'EUR', -20);
+INSERT INTO SaleMoreInfo VALUES ('01', '01D120250115080000', 6, 1, '01', 'FREE', 'STAFF', 1);
