@@ -20,6 +20,9 @@ Namespace GSale
             EType_OrderExchangeSale = 7
             EType_FirstTransaction = 8
             EType_VoucherSale = 10
+            EType_VoucherSaleCancel = 11
+            EType_CreditVoucherSale = 12
+            EType_CreditVoucherSaleCancel = 15
             ''' <summary>A ticket given with a main sale (MainInternalRef, LinkQuantity per main ticket).</summary>
             EType_ExemptedSale = 13
             ESale = 0

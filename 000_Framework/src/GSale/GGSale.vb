@@ -32,15 +32,15 @@ Namespace GSale
         End Function
 
         Public Function GetOperationVoucherSaleCancel() As Integer
-            Return 11
+            Return GDeclaration.EOperation.EType_VoucherSaleCancel
         End Function
 
         Public Function GetOperationCreditVoucherSale() As Integer
-            Return 12
+            Return GDeclaration.EOperation.EType_CreditVoucherSale
         End Function
 
         Public Function GetOperationCreditVoucherSaleCancel() As Integer
-            Return 15
+            Return GDeclaration.EOperation.EType_CreditVoucherSaleCancel
         End Function
 
         Public Function GetOperationCheckPayment() As Integer

@@ -29,6 +29,13 @@ Namespace GUI
         Public Destination As Short
         Public WindowState As FormWindowState
         Public MSMail_Subject As String = ""
+        Public MailServer As String = ""
+        Public MailPort As Object
+        Public MailAddress As String = ""
+        Public MailAttachment As String = ""
+        Public MailLogin As String = ""
+        Public MailPassword As String = ""
+        Public MailSSL As Object
 
         Public Sub set_FFormulas(ByVal i As Short, ByVal s As String)
             FFormulas(i) = s
@@ -56,8 +63,15 @@ Namespace GUI
             SubreportToChange = ""
         End Sub
 
-        ''' <summary>The mail the report is sent by when it goes to mail (kept for the engine; the stand-in prints only).</summary>
+        ''' <summary>The mail the report is sent by when it goes to mail: its server, address, attachment and account.</summary>
         Public Sub SetMailParam(ByVal server As String, ByVal port As Object, ByVal mail As String, ByVal attachment As String, ByVal login As String, ByVal password As String, ByVal ssl As Object)
+            MailServer = server
+            MailPort = port
+            MailAddress = mail
+            MailAttachment = attachment
+            MailLogin = login
+            MailPassword = password
+            MailSSL = ssl
         End Sub
 
         ''' <summary>1 prints the report (see the class); any other value does nothing.</summary>
