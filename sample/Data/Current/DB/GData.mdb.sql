@@ -61,3 +61,9 @@ CREATE TABLE PeriodType (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Calenda
   Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Calendar_Type, Calendar_Code, Code));
 INSERT INTO Period (CompanyCode, Code, Label, StartDate, EndDate, Calendar_Type, Calendar_Code, PeriodType_Code) VALUES ('01', 'JAN25', 'January 2025', '2025-01-01 00:00:00', '2025-01-31 23:59:59', 0, 'C1', 'M01');
 INSERT INTO PeriodType VALUES ('01', 0, 'C1', 'M01', 'January');
+-- the paper stock (Stock) and the paper each cash desk model is given (CashDeskModelPaper): the stock books
+CREATE TABLE Stock (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Paper_Code varchar(5) COLLATE NOCASE NOT NULL, Quantity int NOT NULL DEFAULT 0);
+CREATE TABLE CashDeskModelPaper (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashDeskModel_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Paper_Code varchar(5) COLLATE NOCASE NOT NULL, Quantity int NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, CashDeskModel_Code, Paper_Code));
+INSERT INTO Stock VALUES ('01', 'P1', 1000);
+INSERT INTO CashDeskModelPaper VALUES ('01', 'M1', 'P1', 100);

@@ -22,6 +22,27 @@ CREATE TABLE ModelStockStateBook (Code varchar(5), PaperCode varchar(5), PaperLa
   QuantityUnused int, CurrencyCode varchar(5), StockValue float);
 CREATE TABLE ModelStockStateBook2 (Code varchar(5), PaperCode varchar(5), PaperLabel varchar(50), QuantityTotal int, QuantityUsed int, QuantitySend int,
   QuantityUnused int, CurrencyCode varchar(5), StockValue float);
+CREATE TABLE StockOnDeskBook (Code varchar(5), PaperCode varchar(5), PaperLabel varchar(50), Quantity int, QuantityUnprinted int, StartNum int, EndNum int,
+  InputDate datetime, Remark varchar(255));
+CREATE TABLE StockStateBook (PaperCode varchar(5), PaperLabel varchar(50), QuantityTotal int, QuantityUsed int, QuantitySend int, QuantityUnused int,
+  CurrencyCode varchar(5), StockValue float);
+CREATE TABLE StockControlBook (PaperCode varchar(5), PaperLabel varchar(50), QuantityUsed int, QuantityPrinted int, NPrQty int, StartNum int, EndNum int,
+  Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255));
+CREATE TABLE RecycledKeycard (CompanyCode varchar(5), SCashState_InternalRef varchar(34), InternalRef varchar(34), SerialNumber varchar(50), RecycledDate datetime,
+  Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255), Col6 varchar(255), NbOfTimes int, FirstTimeDate datetime,
+  LastTimeDate datetime);
+CREATE TABLE TempoBook (CompanyCode varchar(5), CompanyName varchar(50), CardNumber varchar(20), QuantityS float, Send float, QuantityR float, Receive float,
+  Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255), Col6 varchar(255));
+CREATE TABLE TempoDoublon (TempoDate varchar(20), Usercode varchar(5), cashdeskcode varchar(5), CashDeskModelCode varchar(5), CardNumber int, BarCode varchar(50),
+  Credit float);
+CREATE TABLE TermBook (CompanyCode varchar(5), ContractCustomerCode varchar(5), ContractCustomerName varchar(50), StartValidityDate datetime, Voucher varchar(20),
+  OperationType int, Ticket varchar(20), Label varchar(255), SaleDate datetime, Price float, EuroPrice float, Quantity int, OrderQuantity int, TermAmount float,
+  EuroTermAmount float, CashAmount float, EuroCashAmount float, Amount float, EuroAmount float, OrderAmount float, EuroOrderAmount float, Col1 varchar(255),
+  Col2 varchar(255), pricegroupcode varchar(5), Info varchar(255), UserCode varchar(5), CashDeskCode varchar(5), CashDeskModelCode varchar(5),
+  PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
+CREATE TABLE TermPayment (CompanyCode varchar(5), ContractCustomerCode varchar(5), ContractCustomerLabel varchar(50), OrderPaymentType int, NbOperation int,
+  Amount float, EuroAmount float, Voucher varchar(20), PDate datetime, CashierCode varchar(5), CashierName varchar(50), PeriodStartDate datetime,
+  PeriodEndDate datetime, PeriodLabel varchar(50));
 CREATE TABLE FreeBook (CompanyCode varchar(5), Ticket varchar(20), PriceGroupCode varchar(5), NumTicket int, Label varchar(255), InfoQte int, Info varchar(255),
   InfoLabel varchar(255), Info1 varchar(255), Info2 varchar(255), Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255),
   Col6 varchar(255), PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50), PictureInfo1 blob, PictureInfo2 blob);

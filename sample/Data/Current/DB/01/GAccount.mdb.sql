@@ -78,3 +78,19 @@ INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSal
 INSERT INTO PaymentOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, PaymentTypeCode, MainCurrencyCode,
   Amount, CurrencyCode, CurrencyAmount) VALUES ('01', '01D120250115080000', 5, 2, 2, '2025-01-15 09:31:00', 'CASH', 'EUR', -20, 'EUR', -20);
 INSERT INTO SaleMoreInfo VALUES ('01', '01D120250115080000', 6, 1, '01', 'FREE', 'STAFF', 1);
+-- the stock books: the ticket numbers of the paper a shift used (one card spoiled, not printed) and of the paper given to its desk; the paper each sale
+-- printed on (SaleSupport); the key cards the shift took back for recycling (RecycledKeycard)
+ALTER TABLE Stock ADD COLUMN StartNum int NOT NULL DEFAULT 0;
+ALTER TABLE Stock ADD COLUMN EndNum int NOT NULL DEFAULT 0;
+ALTER TABLE Stock ADD COLUMN NoPrintedQuantity int NOT NULL DEFAULT 0;
+ALTER TABLE Stock ADD COLUMN NPPQRemark varchar(255) COLLATE NOCASE;
+UPDATE Stock SET StartNum = 101, EndNum = 102, NoPrintedQuantity = 1, NPPQRemark = 'Jammed';
+ALTER TABLE PaperManagement ADD COLUMN StartNum int NOT NULL DEFAULT 0;
+ALTER TABLE PaperManagement ADD COLUMN EndNum int NOT NULL DEFAULT 0;
+UPDATE PaperManagement SET StartNum = 101, EndNum = 200;
+CREATE TABLE SaleSupport (SaleOperation_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, SaleOperation_CashStateRef varchar(34) COLLATE NOCASE NOT NULL,
+  SaleOperation_InternalRef float NOT NULL, PaperCompanyCode varchar(5) COLLATE NOCASE NOT NULL, PaperCode varchar(5) COLLATE NOCASE NOT NULL, Quantity int NOT NULL DEFAULT 0);
+INSERT INTO SaleSupport VALUES ('01', '01D120250115080000', 2, '01', 'P1', 1);
+CREATE TABLE RecycledKeycard (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, SCashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL,
+  InternalRef varchar(34) COLLATE NOCASE NOT NULL, SerialNumber varchar(50) COLLATE NOCASE, RecycledDate datetime, PRIMARY KEY (CompanyCode, SCashState_InternalRef, InternalRef));
+INSERT INTO RecycledKeycard VALUES ('01', '01D120250115080000', '1', 'KC0001', '2025-01-15 11:00:00'), ('01', '01D120250115080000', '2', 'KC0002', '2025-01-15 11:05:00');
