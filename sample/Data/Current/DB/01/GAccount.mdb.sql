@@ -94,3 +94,9 @@ INSERT INTO SaleSupport VALUES ('01', '01D120250115080000', 2, '01', 'P1', 1);
 CREATE TABLE RecycledKeycard (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, SCashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL,
   InternalRef varchar(34) COLLATE NOCASE NOT NULL, SerialNumber varchar(50) COLLATE NOCASE, RecycledDate datetime, PRIMARY KEY (CompanyCode, SCashState_InternalRef, InternalRef));
 INSERT INTO RecycledKeycard VALUES ('01', '01D120250115080000', '1', 'KC0001', '2025-01-15 11:00:00'), ('01', '01D120250115080000', '2', 'KC0002', '2025-01-15 11:05:00');
+-- the prepaid card's credits (CreditTemposki: the tempo books): card 1234567 credited twice with the same bar code (a double), then once more
+CREATE TABLE CreditTemposki (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL, InternalRef float NOT NULL,
+  OperationDate datetime, CardNumber varchar(7) COLLATE NOCASE, BarCode varchar(50) COLLATE NOCASE, Credit float NOT NULL DEFAULT 0,
+  PRIMARY KEY (CompanyCode, CashState_InternalRef, InternalRef));
+INSERT INTO CreditTemposki VALUES ('01', '01D120250115080000', 1, '2025-01-15 09:20:00', '1234567', 'BC0001', 20), ('01', '01D120250115080000', 2, '2025-01-15 09:25:00', '1234567', 'BC0001', 20),
+  ('01', '01D120250115080000', 3, '2025-01-15 09:40:00', '1234567', 'BC0002', 10);

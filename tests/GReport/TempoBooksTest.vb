@@ -1,0 +1,37 @@
+Imports GBasic
+Imports GReport.GDeclaration
+
+''' <summary>The prepaid card books: the card's credits against its sales, and the credits given twice.</summary>
+<Collection("Installation")>
+Public Class TempoBooksTest
+
+    <Fact>
+    Public Sub MakeHeaderEditShowTheSampleCardCreditsAndSales()
+        Report.Start()
+        Dim company As New GData.GCompany
+        Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
+        Dim first As GBDate = Report.Day("2025-01-01"), last As GBDate = Report.Day("2025-01-31")
+
+        ' card 1234567: three credits (50) given, two day passes (40) sold on it (GTempo's card ticket), by user and card
+        Dim book As New GReport.GReportTempoBook
+        Dim g1 = ETempoBookGrpCriteria.ETBGCUser, g2 = ETempoBookGrpCriteria.ETBGCCardNumber
+        Assert.True(book.Make(New GBString("01"), Nothing, Nothing, Nothing, Nothing, Nothing, first, last, g1, g2, g2, False), GB.Error.ToString())
+        Assert.Equal({"ADMIN|1234567|3|50|2|-40"}, Report.Rows("SELECT Col1, Col3, QuantityS, Send, QuantityR, Receive FROM TempoBook"))
+        book.Header(company, "01", Nothing, Nothing, Nothing, Nothing, Report.Crit("1234567"), first, last)
+        book.Edit(0, g1, g2, g2, False, New GBString(""))
+        Dim text As String = Report.Window()
+        Assert.Contains("PNbGrp;2;TRUE", text)
+        Assert.Contains("ADMIN | Administrator  | 1234567 |  |  |  |  | 3 | 50 | 2 | -40", text)
+
+        ' the two credits of bar code BC0001
+        Dim doubles As New GReport.GReportTempoDoublon
+        doubles.Make(New GBString("01"), first, Report.Day("2025-01-31 23:59:59"), True)
+        Assert.Equal({"BC0001|09:20:00|20", "BC0001|09:25:00|20"}, Report.Rows("SELECT BarCode, substr(TempoDate, 12), Credit FROM TempoDoublon ORDER BY TempoDate"))
+        doubles.Header(company, "01", first, last, True)
+        doubles.Edit(0, True)
+        text = Report.Window()
+        Assert.Contains("FGHCardNumber='Card Number'", text)
+        Assert.Contains("BC0001 | 01/15/2025 09:25:00 | ADMIN | D1 | M1 | 1234567 | 20", text)
+    End Sub
+
+End Class
