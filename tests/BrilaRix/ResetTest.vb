@@ -131,7 +131,7 @@ Public Class ResetTest
                 Assert.True(New FileInfo(Admin.Native(files(i))).Length < before(i), files(i))
             Next
             Assert.Equal(1L, Count(files(0), "Company"))
-            Assert.Equal(1L, Count(files(1), "CashState"))
+            Assert.Equal(2L, Count(files(1), "CashState"))
         Finally
             Admin.Reinstall(host)
         End Try

@@ -67,3 +67,5 @@ CREATE TABLE CashDeskModelPaper (CompanyCode varchar(5) COLLATE NOCASE NOT NULL,
   Paper_Code varchar(5) COLLATE NOCASE NOT NULL, Quantity int NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, CashDeskModel_Code, Paper_Code));
 INSERT INTO Stock VALUES ('01', 'P1', 1000);
 INSERT INTO CashDeskModelPaper VALUES ('01', 'M1', 'P1', 100);
+-- a contract customer (the term books)
+INSERT INTO ContractCustomer (CompanyCode, Code, Name) VALUES ('01', 'HOTEL', 'Hotel Alpina');

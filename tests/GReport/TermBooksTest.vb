@@ -1,0 +1,40 @@
+Imports GBasic
+Imports GReport.GDeclaration
+
+''' <summary>The term books: a contract customer's sales, orders and payments, and its term payments.</summary>
+<Collection("Installation")>
+Public Class TermBooksTest
+
+    <Fact>
+    Public Sub MakeHeaderEditPrintTheSampleTermCustomer()
+        Report.Start()
+        Dim company As New GData.GCompany
+        Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
+        Dim file As Short = GUI.GReportViewer.DestinationEnum.eFile
+        Dim first As GBDate = Report.Day("2024-12-01"), last As GBDate = Report.Day("2024-12-31")
+
+        ' HOTEL's day: its sale on voucher V100 (1), its payments on term and in cash (2), its order on V101 (3, with the detail)
+        Dim book As New GReport.GReportTermBook
+        Assert.True(book.Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                              first, last, True, Nothing, Report.Bar()), GB.Error.ToString())
+        Assert.Equal({"HOTEL|V100|1|DAY01|3|60|0|0|0|0", "HOTEL|V100|2||0|0|0|0|0|20", "HOTEL|V100|2||0|0|0|0|40|0", "HOTEL|V101|3|DAY1|0|0|1|20|0|0"},
+                     Report.Rows("SELECT ContractCustomerCode, Voucher, OperationType, Ticket, Quantity, Amount, OrderQuantity, OrderAmount, TermAmount, CashAmount FROM TermBook ORDER BY Voucher, OperationType, TermAmount"))
+        book.Header(company, "01", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Report.Crit("HOTEL"), Nothing, Nothing, Nothing, first, last, Nothing)
+        book.Edit(company, file, True, True, New GBString(""), Nothing, EGraphicType.EGTNone)
+        Dim text As String = Report.Printed("TermBookEuro")
+        Assert.Contains("FGF3TotalVoucher='Total Voucher'", text)
+        Assert.Contains("HOTEL | Hotel Alpina | V100 | 1 | DAY01 | Day pass | 12/20/2024 00:00:00 | 3 | 20 | 60", text)
+
+        ' the term part of its payments, per day and cashier
+        Dim payments As New GReport.GReportTermPayment
+        Dim grp = EListPayGrpCriteria.ELPGCDateCashier
+        Assert.True(payments.Make(New GBString("01"), Nothing, Nothing, Nothing, Nothing, Nothing, first, last, Nothing, grp, True, True, Report.Bar()), GB.Error.ToString())
+        Assert.Equal({"HOTEL|Hotel Alpina|V100|ADMIN|Administrator|1|40"}, Report.Rows("SELECT ContractCustomerCode, ContractCustomerLabel, Voucher, CashierCode, CashierName, NbOperation, Amount FROM TermPayment"))
+        payments.Header(company, "01", Nothing, Nothing, Nothing, Nothing, Report.Crit("HOTEL"), first, last, Nothing)
+        payments.Edit(file, grp, True, True, New GBString(""), Nothing, EGraphicType.EGTNone)
+        text = Report.Printed("ListPaymentTermEuro")
+        Assert.Contains("FGrp='2'", text)
+        Assert.Contains("HOTEL | Hotel Alpina | V100 | 12/20/2024 00:00:00 | ADMIN | 1 | 40", text)
+    End Sub
+
+End Class
