@@ -37,4 +37,23 @@ Public Class TermBooksTest
         Assert.Contains("HOTEL | Hotel Alpina | V100 | 12/20/2024 00:00:00 | ADMIN | 1 | 40", text)
     End Sub
 
+    ''' <summary>With the company's term-book info, a sale splits into the quantity that carries each info and the rest.</summary>
+    <Fact>
+    Public Sub WithATermBookInfoASaleSplitsByItsInfo()
+        Report.Start()
+        Dim company As New GData.GCompany
+        Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
+        company.TermBookInfo_CompanyCode.Value = "01"
+        company.TermBookInfo_Code.Value = "ROOM"
+        Try
+            ' two of the three passes carry room 12
+            Assert.True(New GReport.GReportTermBook().Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                        Nothing, Nothing, Report.Day("2024-12-01"), Report.Day("2024-12-31"), False, Nothing, Report.Bar()), GB.Error.ToString())
+            Assert.Equal({"12|2|40", "|1|20"}, Report.Rows("SELECT Info, Quantity, Amount FROM TermBook WHERE OperationType = 1 ORDER BY Info DESC"))
+        Finally
+            Installation.Rebuild()
+            Assert.True(GAccount.GA.Init(New GBString("01")))
+        End Try
+    End Sub
+
 End Class

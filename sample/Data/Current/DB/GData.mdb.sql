@@ -69,3 +69,6 @@ INSERT INTO Stock VALUES ('01', 'P1', 1000);
 INSERT INTO CashDeskModelPaper VALUES ('01', 'M1', 'P1', 100);
 -- a contract customer (the term books)
 INSERT INTO ContractCustomer (CompanyCode, Code, Name) VALUES ('01', 'HOTEL', 'Hotel Alpina');
+-- the more infos a sale can carry (the term book's room number)
+CREATE TABLE IF NOT EXISTS MoreInfo (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+INSERT INTO MoreInfo (CompanyCode, Code, Label) VALUES ('01', 'ROOM', 'Room');

@@ -118,3 +118,8 @@ INSERT INTO OrderOperation (CompanyCode, CashState_InternalRef, InternalRef, Tra
   TicketUsage, PriceGroupCode, MainCurrencyCode, TicketPrice, Amount, TicketQuantity, CurrencyCode, CurrencyAmount, ContractCustomerCompanyCode, ContractCustomerCode, Voucher,
   StartValidityDate) VALUES
   ('01', '01D120241220080000', 4, 2, 0, '2024-12-20 09:30:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, 20, 1, 'EUR', 20, '01', 'HOTEL', 'V101', '2024-12-27 00:00:00');
+-- the term book's info (the company's term-book more info): two of HOTEL's three day passes carry the room number 12 (ROOM); the sales' quantities
+-- per more info (query QSaleMoreInfo)
+INSERT INTO SaleMoreInfo VALUES ('01', '01D120241220080000', 1, 1, '01', 'ROOM', '12', 2);
+CREATE VIEW QSaleMoreInfo AS SELECT SaleOperation_CompanyCode AS CC, SaleOperation_CashStateRef AS CI, SaleOperation_InternalRef AS I, MoreInfoCompanyCode AS MICC,
+  MoreInfoCode AS MIC, Sum(Quantity) AS Q FROM SaleMoreInfo GROUP BY SaleOperation_CompanyCode, SaleOperation_CashStateRef, SaleOperation_InternalRef, MoreInfoCompanyCode, MoreInfoCode;
