@@ -41,19 +41,43 @@ Public Class TermBooksTest
     <Fact>
     Public Sub WithATermBookInfoASaleSplitsByItsInfo()
         Report.Start()
-        Dim company As New GData.GCompany
-        Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
-        company.TermBookInfo_CompanyCode.Value = "01"
-        company.TermBookInfo_Code.Value = "ROOM"
         Try
-            ' two of the three passes carry room 12
-            Assert.True(New GReport.GReportTermBook().Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
-                        Nothing, Nothing, Report.Day("2024-12-01"), Report.Day("2024-12-31"), False, Nothing, Report.Bar()), GB.Error.ToString())
-            Assert.Equal({"12|2|40", "|1|20"}, Report.Rows("SELECT Info, Quantity, Amount FROM TermBook WHERE OperationType = 1 ORDER BY Info DESC"))
+            SplitByInfo()
         Finally
             Installation.Rebuild()
             Assert.True(GAccount.GA.Init(New GBString("01")))
         End Try
+    End Sub
+
+    ''' <summary>The same on a SQL Server accounting database, where the flagging UPDATE takes its joined table in FROM.</summary>
+    <Fact>
+    Public Sub OnSQLServerTheSaleSplitsToo()
+        Report.Start()
+        Dim name As String = GAccount.GA.SQLServerDBName("01", "S2025")
+        Dim server As String = Installation.Use() & "/G7/SQLServer/(local)"
+        IO.Directory.CreateDirectory(server)
+        IO.File.Copy(SqlStandIn.SqliteDb.NativePath(GAccount.GA.GetDSN("01").AccessDBQ), server & "/" & name & ".mdf", True)
+        Dim source As New GDsn
+        source.InitSQLServer("GAccount01", "(local)", name)
+        Assert.True(source.Save() And GAccount.GA.Init(New GBString("01")))
+        Assert.Equal(GDeclaration.EDBDriverType.ESQLServer, GAccount.GA.BaseType)
+        Try
+            SplitByInfo()
+        Finally
+            Installation.Rebuild()
+            Assert.True(GAccount.GA.Init(New GBString("01")))
+        End Try
+    End Sub
+
+    Private Shared Sub SplitByInfo()
+        Dim company As New GData.GCompany
+        Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
+        company.TermBookInfo_CompanyCode.Value = "01"
+        company.TermBookInfo_Code.Value = "ROOM"
+        ' two of the three passes carry room 12
+        Assert.True(New GReport.GReportTermBook().Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                    Nothing, Nothing, Report.Day("2024-12-01"), Report.Day("2024-12-31"), False, Nothing, Report.Bar()), GB.Error.ToString())
+        Assert.Equal({"12|2|40", "|1|20"}, Report.Rows("SELECT Info, Quantity, Amount FROM TermBook WHERE OperationType = 1 ORDER BY Info DESC"))
     End Sub
 
 End Class
