@@ -195,8 +195,8 @@ Public Class AnalyserTest
         Dim d As New FormDriver
         d.Add("frmAccountAnalyser", Sub(f)
                                         Dim lst As ListBox = FormDriver.Find(Of ListBox)(f, "lstDates")
-                                        Assert.Equal(New Object() {"2025 01 15", "2024 12 20"}, lst.Items.Cast(Of Object)().ToArray())
-                                        lst.SelectedIndex = 0
+                                        Assert.Equal(New Object() {"2025 12 20", "2025 01 15"}, lst.Items.Cast(Of Object)().ToArray())
+                                        lst.SelectedIndex = 1
                                         Dim g As Grid = FormDriver.Find(Of Grid)(f, "TDBGridCS")
                                         ' its shift file is there and it is closed (flag 2 of Status 10)
                                         Assert.Equal({"01-ADMIN-M1-D1-1"}, Column(g, CTITLE))

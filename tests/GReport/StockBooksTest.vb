@@ -11,63 +11,59 @@ Public Class StockBooksTest
         Dim company As New GData.GCompany
         Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
         Dim file As Short = GUI.GReportViewer.DestinationEnum.eFile
-        Dim day As GBDate = Report.Day("2025-01-31")
-        ' the books count from the season's start: the sample's season starts after its shift, so it starts earlier here
-        Dim config = GData.GDGlobal.GD.GDConfig
-        config.StartDate.Value = #1/1/2025#
-        Assert.True(config.Update(True))
-        Try
-            Dim model As New GReport.GReportModelStockStateBook
-            Assert.True(model.Make(New GBString("01"), day, Report.Bar()), GB.Error.ToString())
-            Assert.Equal({"M1|P1|100|2|98|100|49"}, Report.Rows("SELECT Code, PaperCode, QuantityTotal, QuantityUsed, QuantityUnused, QuantitySend, StockValue FROM ModelStockStateBook"))
-            model.Header(company, "01", day)
-            model.Edit(file)
-            Assert.Contains("M1 | P1 | Ticket card | 100 | 2 | 98 | 100 | 49 | EUR", Report.Printed("ModelStockStateBook"))
+        ' the books of the season's paper count from its start (Config): the sample's shift of 20 December 2025
+        Dim day As GBDate = Report.Day("2025-12-31")
+        Dim model As New GReport.GReportModelStockStateBook
+        Assert.True(model.Make(New GBString("01"), day, Report.Bar()), GB.Error.ToString())
+        Assert.Equal({"M1|P1|100|3|97|50|48.5"}, Report.Rows("SELECT Code, PaperCode, QuantityTotal, QuantityUsed, QuantityUnused, QuantitySend, StockValue FROM ModelStockStateBook"))
+        model.Header(company, "01", day)
+        model.Edit(file)
+        Assert.Contains("M1 | P1 | Ticket card | 100 | 3 | 97 | 50 | 48.5 | EUR", Report.Printed("ModelStockStateBook"))
 
-            Dim printed As New GReport.GReportPrintedOnDesk
-            Assert.True(printed.Make(New GBString("01"), day, Report.Bar()), GB.Error.ToString())
-            Assert.Equal({"D1|P1|2|1|101|102|Jammed"}, Report.Rows("SELECT Code, PaperCode, Quantity, QuantityUnprinted, StartNum, EndNum, Remark FROM StockOnDeskBook"))
-            printed.Header(company, "01", day)
-            printed.Edit(file)
-            Assert.Contains("FLibTotal=", Report.Printed("PrintedOnDeskBook"))
+        Dim printed As New GReport.GReportPrintedOnDesk
+        Assert.True(printed.Make(New GBString("01"), day, Report.Bar()), GB.Error.ToString())
+        Assert.Equal({"D1|P1|3|0|201|203"}, Report.Rows("SELECT Code, PaperCode, Quantity, QuantityUnprinted, StartNum, EndNum FROM StockOnDeskBook"))
+        printed.Header(company, "01", day)
+        printed.Edit(file)
+        Assert.Contains("FLibTotal=", Report.Printed("PrintedOnDeskBook"))
 
-            Dim sent As New GReport.GReportSendOnDesk
-            Assert.True(sent.Make(New GBString("01"), day, Report.Bar()), GB.Error.ToString())
-            Assert.Equal({"D1|P1|100|101|200"}, Report.Rows("SELECT Code, PaperCode, Quantity, StartNum, EndNum FROM StockOnDeskBook"))
-            sent.Header(company, "01", day)
-            sent.Edit(file)
-            Assert.Contains("D1 | P1 | Ticket card | 01/15/2025 00:00:00 | 101 | 200 | 100", Report.Printed("StockOnDeskBook"))
+        Dim sent As New GReport.GReportSendOnDesk
+        Assert.True(sent.Make(New GBString("01"), day, Report.Bar()), GB.Error.ToString())
+        Assert.Equal({"D1|P1|50|201|250"}, Report.Rows("SELECT Code, PaperCode, Quantity, StartNum, EndNum FROM StockOnDeskBook"))
+        sent.Header(company, "01", day)
+        sent.Edit(file)
+        Assert.Contains("D1 | P1 | Ticket card | 12/20/2025 00:00:00 | 201 | 250 | 50", Report.Printed("StockOnDeskBook"))
 
-            Dim state As New GReport.GReportStockStateBook
-            Assert.True(state.Make(New GBString("01"), day, Report.Bar()), GB.Error.ToString())
-            Assert.Equal({"P1|1000|2|998|100|499"}, Report.Rows("SELECT PaperCode, QuantityTotal, QuantityUsed, QuantityUnused, QuantitySend, StockValue FROM StockStateBook"))
-            state.Header(company, "01", day)
-            state.Edit(file)
-            Assert.Contains("FRHEditComp='Company 1 (01)'", Report.Printed("StockStateBook"))
-            Dim control As New GReport.GReportStockControlBook
-            Dim g1 = ESaleBookGrpCriteria.ESBGCUser, g2 = ESaleBookGrpCriteria.ESBGCShift
-            Assert.True(control.Make(New GBString("01"), New GBString("01"), Nothing, Nothing, Nothing, Nothing, Nothing, Report.Day("2025-01-01"), day, g1, g2, True, True, Report.Bar()), GB.Error.ToString())
-            ' used 2 cards (one not printed) and printed 1 ticket, per user and shift
-            Assert.Equal({"ADMIN|20250115 ADMIN-M1-D1-1|P1|2|1|1"}, Report.Rows("SELECT Col1, Col3, PaperCode, QuantityUsed, QuantityPrinted, NPrQty FROM StockControlBook"))
-            control.Header(company, "01", Report.Crit("P1"), Nothing, Nothing, Nothing, Nothing, Report.Day("2025-01-01"), day)
-            control.Edit(file, g1, g2, True, True, New GBString(""))
-            Dim text = Report.Printed("StockControlBook")
-            Assert.Contains("FNbGrp='2'", text)
-            Assert.Contains("ADMIN | Administrator  | 20250115 ADMIN-M1-D1-1 | 01/15/2025 ADMIN-M1-D1-1 | P1 | Ticket card | 2 | 1 | 1", text)
+        ' the paper stock (1000) less what the season used
+        Dim state As New GReport.GReportStockStateBook
+        Assert.True(state.Make(New GBString("01"), day, Report.Bar()), GB.Error.ToString())
+        Assert.Equal({"P1|1000|3|997|100|498.5"}, Report.Rows("SELECT PaperCode, QuantityTotal, QuantityUsed, QuantityUnused, QuantitySend, StockValue FROM StockStateBook"))
+        state.Header(company, "01", day)
+        state.Edit(file)
+        Assert.Contains("FRHEditComp='Company 1 (01)'", Report.Printed("StockStateBook"))
 
-            Dim keycards As New GReport.GReportRecycledKeycard
-            Dim k1 = ESaleBookGrpCriteria.ESBGCUser, k2 = ESaleBookGrpCriteria.ESBGCSerialNumber, k3 = ESaleBookGrpCriteria.ESBGCRecycledDate
-            Assert.True(keycards.Make(New GBString("01"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Report.Day("2025-01-01"), day, k1, k2, k3, Report.Bar()), GB.Error.ToString())
-            ' one line a card, by user, serial number and recycling time
-            Assert.Equal({"ADMIN|KC0001|2025-01-15 11:00:00|1", "ADMIN|KC0002|2025-01-15 11:05:00|1"}, Report.Rows("SELECT Col1, Col3, Col5, NbOfTimes FROM RecycledKeycard ORDER BY Col3"))
-            keycards.Header(company, "01", Nothing, Nothing, Nothing, Report.Crit("KC*"), Nothing, Report.Day("2025-01-01"), day, Nothing)
-            keycards.Edit(file, k1, k2, k3, New GBString(""), Nothing)
-            text = Report.Printed("RecycledKeycardAccount")
-            Assert.Contains("FNbGrp='3'", text)
-            Assert.Contains("ADMIN | Administrator  | KC0002 |  | 2025-01-15 11:05:00 | 01/15/2025 11:05:00 | KC0002", text)
-        Finally
-            Installation.Rebuild()
-        End Try
+        ' January's shift: used 2 cards (one not printed) and printed 1 ticket, per user and shift
+        day = Report.Day("2025-01-31")
+        Dim control As New GReport.GReportStockControlBook
+        Dim g1 = ESaleBookGrpCriteria.ESBGCUser, g2 = ESaleBookGrpCriteria.ESBGCShift
+        Assert.True(control.Make(New GBString("01"), New GBString("01"), Nothing, Nothing, Nothing, Nothing, Nothing, Report.Day("2025-01-01"), day, g1, g2, True, True, Report.Bar()), GB.Error.ToString())
+        Assert.Equal({"ADMIN|20250115 ADMIN-M1-D1-1|P1|2|1|1"}, Report.Rows("SELECT Col1, Col3, PaperCode, QuantityUsed, QuantityPrinted, NPrQty FROM StockControlBook"))
+        control.Header(company, "01", Report.Crit("P1"), Nothing, Nothing, Nothing, Nothing, Report.Day("2025-01-01"), day)
+        control.Edit(file, g1, g2, True, True, New GBString(""))
+        Dim text = Report.Printed("StockControlBook")
+        Assert.Contains("FNbGrp='2'", text)
+        Assert.Contains("ADMIN | Administrator  | 20250115 ADMIN-M1-D1-1 | 01/15/2025 ADMIN-M1-D1-1 | P1 | Ticket card | 2 | 1 | 1", text)
+
+        Dim keycards As New GReport.GReportRecycledKeycard
+        Dim k1 = ESaleBookGrpCriteria.ESBGCUser, k2 = ESaleBookGrpCriteria.ESBGCSerialNumber, k3 = ESaleBookGrpCriteria.ESBGCRecycledDate
+        Assert.True(keycards.Make(New GBString("01"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Report.Day("2025-01-01"), day, k1, k2, k3, Report.Bar()), GB.Error.ToString())
+        ' one line a card, by user, serial number and recycling time
+        Assert.Equal({"ADMIN|KC0001|2025-01-15 11:00:00|1", "ADMIN|KC0002|2025-01-15 11:05:00|1"}, Report.Rows("SELECT Col1, Col3, Col5, NbOfTimes FROM RecycledKeycard ORDER BY Col3"))
+        keycards.Header(company, "01", Nothing, Nothing, Nothing, Report.Crit("KC*"), Nothing, Report.Day("2025-01-01"), day, Nothing)
+        keycards.Edit(file, k1, k2, k3, New GBString(""), Nothing)
+        text = Report.Printed("RecycledKeycardAccount")
+        Assert.Contains("FNbGrp='3'", text)
+        Assert.Contains("ADMIN | Administrator  | KC0002 |  | 2025-01-15 11:05:00 | 01/15/2025 11:05:00 | KC0002", text)
     End Sub
 
 End Class

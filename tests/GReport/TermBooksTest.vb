@@ -11,7 +11,7 @@ Public Class TermBooksTest
         Dim company As New GData.GCompany
         Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
         Dim file As Short = GUI.GReportViewer.DestinationEnum.eFile
-        Dim first As GBDate = Report.Day("2024-12-01"), last As GBDate = Report.Day("2024-12-31")
+        Dim first As GBDate = Report.Day("2025-12-01"), last As GBDate = Report.Day("2025-12-31")
 
         ' HOTEL's day: its sale on voucher V100 (1), its payments on term and in cash (2), its order on V101 (3, with the detail)
         Dim book As New GReport.GReportTermBook
@@ -23,7 +23,7 @@ Public Class TermBooksTest
         book.Edit(company, file, True, True, New GBString(""), Nothing, EGraphicType.EGTNone)
         Dim text As String = Report.Printed("TermBookEuro")
         Assert.Contains("FGF3TotalVoucher='Total Voucher'", text)
-        Assert.Contains("HOTEL | Hotel Alpina | V100 | 1 | DAY01 | Day pass | 12/20/2024 00:00:00 | 3 | 20 | 60", text)
+        Assert.Contains("HOTEL | Hotel Alpina | V100 | 1 | DAY01 | Day pass | 12/20/2025 00:00:00 | 3 | 20 | 60", text)
 
         ' the term part of its payments, per day and cashier
         Dim payments As New GReport.GReportTermPayment
@@ -34,7 +34,7 @@ Public Class TermBooksTest
         payments.Edit(file, grp, True, True, New GBString(""), Nothing, EGraphicType.EGTNone)
         text = Report.Printed("ListPaymentTermEuro")
         Assert.Contains("FGrp='2'", text)
-        Assert.Contains("HOTEL | Hotel Alpina | V100 | 12/20/2024 00:00:00 | ADMIN | 1 | 40", text)
+        Assert.Contains("HOTEL | Hotel Alpina | V100 | 12/20/2025 00:00:00 | ADMIN | 1 | 40", text)
     End Sub
 
     ''' <summary>With the company's term-book info, a sale splits into the quantity that carries each info and the rest.</summary>
@@ -76,7 +76,7 @@ Public Class TermBooksTest
         company.TermBookInfo_Code.Value = "ROOM"
         ' two of the three passes carry room 12
         Assert.True(New GReport.GReportTermBook().Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
-                    Nothing, Nothing, Report.Day("2024-12-01"), Report.Day("2024-12-31"), False, Nothing, Report.Bar()), GB.Error.ToString())
+                    Nothing, Nothing, Report.Day("2025-12-01"), Report.Day("2025-12-31"), False, Nothing, Report.Bar()), GB.Error.ToString())
         Assert.Equal({"12|2|40", "|1|20"}, Report.Rows("SELECT Info, Quantity, Amount FROM TermBook WHERE OperationType = 1 ORDER BY Info DESC"))
     End Sub
 

@@ -100,26 +100,29 @@ CREATE TABLE CreditTemposki (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Cas
   PRIMARY KEY (CompanyCode, CashState_InternalRef, InternalRef));
 INSERT INTO CreditTemposki VALUES ('01', '01D120250115080000', 1, '2025-01-15 09:20:00', '1234567', 'BC0001', 20), ('01', '01D120250115080000', 2, '2025-01-15 09:25:00', '1234567', 'BC0001', 20),
   ('01', '01D120250115080000', 3, '2025-01-15 09:40:00', '1234567', 'BC0002', 10);
--- a term customer's day (the term books): shift of 20 December 2024, three day passes sold to the contract customer HOTEL on voucher V100, paid 40 on
+-- a term customer's day in the season (the term books): shift of 20 December 2025, three day passes sold to the contract customer HOTEL on voucher V100, paid 40 on
 -- term (TP) and 20 in cash, and one day pass ordered by HOTEL on voucher V101; a sale's or an order's first day of validity (StartValidityDate)
 ALTER TABLE SaleOperation ADD COLUMN StartValidityDate datetime;
 ALTER TABLE OrderOperation ADD COLUMN StartValidityDate datetime;
 INSERT INTO CashState (CompanyCode, InternalRef, AccountingDate, CashDeskModelCode, CashDeskCode, UserCode, PositionNumber, Status, NumFirstTicket, NumLastTicket, CreationDate)
-  VALUES ('01', '01D120241220080000', '2024-12-20 00:00:00', 'M1', 'D1', 'ADMIN', 1, 10, 201, 203, '2024-12-20 08:00:00');
+  VALUES ('01', '01D120251220080000', '2025-12-20 00:00:00', 'M1', 'D1', 'ADMIN', 1, 10, 201, 203, '2025-12-20 08:00:00');
 INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode, TicketCode, TicketMinUnit,
   TicketUsage, PriceGroupCode, MainCurrencyCode, TicketPrice, Amount, TicketQuantity, CurrencyCode, CurrencyAmount, ContractCustomerCompanyCode, ContractCustomerCode, Voucher,
   NumFirstTicket, StartValidityDate) VALUES
-  ('01', '01D120241220080000', 1, 1, 0, '2024-12-20 09:00:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, 60, 3, 'EUR', 60, '01', 'HOTEL', 'V100', 201, '2024-12-20 00:00:00');
+  ('01', '01D120251220080000', 1, 1, 0, '2025-12-20 09:00:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, 60, 3, 'EUR', 60, '01', 'HOTEL', 'V100', 201, '2025-12-20 00:00:00');
 INSERT INTO PaymentOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, PaymentTypeCode, MainCurrencyCode,
   Amount, CurrencyCode, CurrencyAmount, ContractCustomerCompanyCode, ContractCustomerCode, Voucher) VALUES
-  ('01', '01D120241220080000', 2, 1, 2, '2024-12-20 09:01:00', 'TP', 'EUR', 40, 'EUR', 40, '01', 'HOTEL', 'V100'),
-  ('01', '01D120241220080000', 3, 1, 2, '2024-12-20 09:01:00', 'CASH', 'EUR', 20, 'EUR', 20, '01', 'HOTEL', 'V100');
+  ('01', '01D120251220080000', 2, 1, 2, '2025-12-20 09:01:00', 'TP', 'EUR', 40, 'EUR', 40, '01', 'HOTEL', 'V100'),
+  ('01', '01D120251220080000', 3, 1, 2, '2025-12-20 09:01:00', 'CASH', 'EUR', 20, 'EUR', 20, '01', 'HOTEL', 'V100');
 INSERT INTO OrderOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, TicketCompanyCode, TicketCode, TicketMinUnit,
   TicketUsage, PriceGroupCode, MainCurrencyCode, TicketPrice, Amount, TicketQuantity, CurrencyCode, CurrencyAmount, ContractCustomerCompanyCode, ContractCustomerCode, Voucher,
   StartValidityDate) VALUES
-  ('01', '01D120241220080000', 4, 2, 0, '2024-12-20 09:30:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, 20, 1, 'EUR', 20, '01', 'HOTEL', 'V101', '2024-12-27 00:00:00');
+  ('01', '01D120251220080000', 4, 2, 0, '2025-12-20 09:30:00', '01', 'DAY', 1, 1, 'ADULT', 'EUR', 20, 20, 1, 'EUR', 20, '01', 'HOTEL', 'V101', '2025-12-27 00:00:00');
+-- the paper this shift used (tickets 201 to 203) and was given (201 to 250): the season's stock books
+INSERT INTO Stock (CashState_CompanyCode, CashState_InternalRef, PaperCompanyCode, PaperCode, Quantity, StartNum, EndNum) VALUES ('01', '01D120251220080000', '01', 'P1', 3, 201, 203);
+INSERT INTO PaperManagement (CashState_CompanyCode, CashState_InternalRef, PaperCompanyCode, PaperCode, Quantity, StartNum, EndNum) VALUES ('01', '01D120251220080000', '01', 'P1', 50, 201, 250);
 -- the term book's info (the company's term-book more info): two of HOTEL's three day passes carry the room number 12 (ROOM); the sales' quantities
 -- per more info (query QSaleMoreInfo)
-INSERT INTO SaleMoreInfo VALUES ('01', '01D120241220080000', 1, 1, '01', 'ROOM', '12', 2);
+INSERT INTO SaleMoreInfo VALUES ('01', '01D120251220080000', 1, 1, '01', 'ROOM', '12', 2);
 CREATE VIEW QSaleMoreInfo AS SELECT SaleOperation_CompanyCode AS CC, SaleOperation_CashStateRef AS CI, SaleOperation_InternalRef AS I, MoreInfoCompanyCode AS MICC,
   MoreInfoCode AS MIC, Sum(Quantity) AS Q FROM SaleMoreInfo GROUP BY SaleOperation_CompanyCode, SaleOperation_CashStateRef, SaleOperation_InternalRef, MoreInfoCompanyCode, MoreInfoCode;
