@@ -61,3 +61,59 @@ CREATE TABLE PeriodType (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Calenda
   Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Calendar_Type, Calendar_Code, Code));
 INSERT INTO Period (CompanyCode, Code, Label, StartDate, EndDate, Calendar_Type, Calendar_Code, PeriodType_Code) VALUES ('01', 'JAN25', 'January 2025', '2025-01-01 00:00:00', '2025-01-31 23:59:59', 0, 'C1', 'M01');
 INSERT INTO PeriodType VALUES ('01', 0, 'C1', 'M01', 'January');
+-- the sale books (007): the day pass's unit D (a day) and its validity D/1 (one day), each counting one reference unit (RefUnit 0: a skier-day);
+-- its product and customer types; the VAT (Tax, and its rate over time in TaxPeriod); the administrator's start cash, watched;
+-- the extra informations (MoreInfo) asked at payment (COUNT, from the info list CNT of counters) and at sale (MCOWN, the card's issuer)
+ALTER TABLE Ticket ADD COLUMN Unit_CompanyCode varchar(5) COLLATE NOCASE;
+ALTER TABLE Ticket ADD COLUMN Unit_Code varchar(5) COLLATE NOCASE;
+ALTER TABLE Ticket ADD COLUMN ProductType_CompanyCode varchar(5) COLLATE NOCASE;
+ALTER TABLE Ticket ADD COLUMN ProductType_Code varchar(5) COLLATE NOCASE;
+ALTER TABLE Ticket ADD COLUMN CustomerType_CompanyCode varchar(5) COLLATE NOCASE;
+ALTER TABLE Ticket ADD COLUMN CustomerType_Code varchar(5) COLLATE NOCASE;
+UPDATE Ticket SET Unit_CompanyCode = '01', Unit_Code = 'D', ProductType_CompanyCode = '01', ProductType_Code = 'SKI', CustomerType_CompanyCode = '01', CustomerType_Code = 'ADU'
+  WHERE Code = 'DAY';
+CREATE TABLE Unit (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, RefUnit int NOT NULL DEFAULT 0,
+  NumberOfRefUnit float NOT NULL DEFAULT 1, PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE Validity (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Usage int NOT NULL, Label varchar(50) COLLATE NOCASE,
+  RefUnit int NOT NULL DEFAULT 0, NumberOfRefUnit float NOT NULL DEFAULT 1, PRIMARY KEY (CompanyCode, Code, Usage));
+INSERT INTO Unit VALUES ('01', 'D', 'Day', 0, 1);
+INSERT INTO Validity VALUES ('01', 'D', 1, 'One day', 0, 1);
+CREATE TABLE ProductType (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE CustomerType (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+INSERT INTO ProductType VALUES ('01', 'SKI', 'Ski pass');
+INSERT INTO CustomerType VALUES ('01', 'ADU', 'Adults');
+CREATE TABLE Tax (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE TaxPeriod (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Tax_Code varchar(5) COLLATE NOCASE NOT NULL, StartDate datetime NOT NULL, Rate float NOT NULL DEFAULT 0,
+  PRIMARY KEY (CompanyCode, Tax_Code, StartDate));
+INSERT INTO Tax VALUES ('01', 'VAT', 'Standard rate');
+INSERT INTO TaxPeriod VALUES ('01', 'VAT', '2020-01-01 00:00:00', 25);
+UPDATE Cashier SET StartCash = 100, AmountMonitoring = 1 WHERE Code = 'ADMIN';
+CREATE TABLE MoreInfo (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE,
+  InfoListCode varchar(5) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE InfoListItem (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, InfoList_Code varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL,
+  Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, InfoList_Code, Code));
+INSERT INTO MoreInfo VALUES ('01', 'COUNT', 'Counter', 'CNT'), ('01', 'MCOWN', 'Card issuer', NULL);
+INSERT INTO InfoListItem VALUES ('01', 'CNT', 'A', 'Counter A');
+-- the tariff list (007's ticket detail list): a ticket's unit range (MinUnit..MaxUnit); the day pass's tariff in price group ADULT (PriceGroupTicket),
+-- the extra information asked when it is sold, its printing format and its ticket supports (the default one on the tariff, another one listed)
+ALTER TABLE Ticket ADD COLUMN MaxUnit smallint NOT NULL DEFAULT 1;
+CREATE TABLE PriceGroupTicket (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PriceGroup_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PriceGroup_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Ticket_Code varchar(5) COLLATE NOCASE NOT NULL, Ticket_MinUnit smallint NOT NULL DEFAULT 1, Printable bit NOT NULL DEFAULT 1, Duplicate bit NOT NULL DEFAULT 0, PriceMode int NOT NULL DEFAULT 0,
+  Tax_CompanyCode varchar(5) COLLATE NOCASE, TaxCode varchar(5) COLLATE NOCASE, DefaultPrice bit NOT NULL DEFAULT 0, ProrataPrice bit NOT NULL DEFAULT 0, Discount bit NOT NULL DEFAULT 0,
+  Valid bit NOT NULL DEFAULT 1, Duration float NOT NULL DEFAULT 0, DurationUnit int NOT NULL DEFAULT 0, ValidityDateType int NOT NULL DEFAULT 0, ValidityDate datetime, EndSeason bit NOT NULL DEFAULT 0,
+  Calendar_CompanyCode varchar(5) COLLATE NOCASE, Calendar_Code varchar(5) COLLATE NOCASE, PermissionType int, PermissionNumberOfUnits int, DepositAllowed bit NOT NULL DEFAULT 0,
+  Support_CompanyCode varchar(5) COLLATE NOCASE, Support_Code varchar(5) COLLATE NOCASE, PRIMARY KEY (CompanyCode, PriceGroup_Code, Ticket_Code, Ticket_MinUnit));
+INSERT INTO PriceGroupTicket (CompanyCode, PriceGroup_CompanyCode, PriceGroup_Code, Ticket_Code, Ticket_MinUnit, Tax_CompanyCode, TaxCode, Duration, DurationUnit, Support_CompanyCode, Support_Code)
+  VALUES ('01', '01', 'ADULT', 'DAY', 1, '01', 'VAT', 1, 1, '01', 'CARD');
+CREATE TABLE PriceGroupTicketMoreInfo (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PriceGroup_Code varchar(5) COLLATE NOCASE NOT NULL, Ticket_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Ticket_MinUnit smallint NOT NULL, MoreInfo_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, MoreInfo_Code varchar(5) COLLATE NOCASE NOT NULL);
+CREATE TABLE PriceGroupLinkTicket (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PriceGroup_Code varchar(5) COLLATE NOCASE NOT NULL, MTicket_CompanyCode varchar(5) COLLATE NOCASE NOT NULL,
+  MTicket_Code varchar(5) COLLATE NOCASE NOT NULL, MTicket_MinUnit smallint NOT NULL, LTicket_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, LTicket_Code varchar(5) COLLATE NOCASE NOT NULL,
+  LTicket_MinUnit smallint NOT NULL, Quantity int NOT NULL DEFAULT 1);
+CREATE TABLE PriceGroupTicketPrintFormat (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PriceGroup_Code varchar(5) COLLATE NOCASE NOT NULL, Ticket_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Ticket_MinUnit smallint NOT NULL, PrintingFormat_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PrintingFormat_Code varchar(5) COLLATE NOCASE NOT NULL);
+CREATE TABLE PriceGroupTicketSupport (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PriceGroup_Code varchar(5) COLLATE NOCASE NOT NULL, Ticket_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Ticket_MinUnit smallint NOT NULL, Support_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Support_Code varchar(5) COLLATE NOCASE NOT NULL);
+INSERT INTO PriceGroupTicketMoreInfo VALUES ('01', 'ADULT', 'DAY', 1, '01', 'MCOWN');
+INSERT INTO PriceGroupTicketPrintFormat VALUES ('01', 'ADULT', 'DAY', 1, '01', 'F1');
+INSERT INTO PriceGroupTicketSupport VALUES ('01', 'ADULT', 'DAY', 1, '01', 'CARD'), ('01', 'ADULT', 'DAY', 1, '01', 'PAPER');

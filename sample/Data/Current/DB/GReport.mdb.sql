@@ -29,3 +29,31 @@ CREATE TABLE ListPayment (PaymentTypeCode varchar(5), Label varchar(50), OrderPa
   OperationDate datetime, CurrencyAmount float, CurrencyFormat varchar(50), CurrencyCodeAlpha varchar(5), Col1 varchar(255), Col2 varchar(255), Col3 varchar(255),
   Col4 varchar(255), Col5 varchar(255), Col6 varchar(255), PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
 CREATE TABLE DTAOrder (AccountingDate datetime, ConfirmationNumber varchar(50), DTAAmount decimal(18,2), AccountAmount decimal(18,2), CRMAmount decimal(18,2));
+-- the sale books (SaleBook, VATBook, SaleCancel, MoreInfoBook, RefUnitBook, SkiBook), the payment books (MIPaymentBook, StartBook)
+-- and the reference lists (TicketDetailList, UnitList)
+CREATE TABLE SaleBook (CompanyCode varchar(5), Ticket varchar(20), PriceGroupCode varchar(5), Label varchar(255), Quantity int, Price float, EuroPrice float,
+  Amount float, EuroAmount float, PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50),
+  Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255), Col6 varchar(255));
+CREATE TABLE VATBook (CompanyCode varchar(5), Ticket varchar(20), Label varchar(255), Amount float, TaxAmount float, HTAmount float,
+  PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50),
+  Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255), Col6 varchar(255));
+CREATE TABLE RSaleCancel (CompanyCode varchar(5), SCType int, Ticket varchar(20), Label varchar(255), NumTicket int, OperationDate datetime,
+  CancelCashState varchar(34), CashState varchar(34), ContractCustomerCode varchar(5), PriceGroupCode varchar(5), UnitPrice float,
+  PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
+CREATE TABLE MoreInfoBook (CompanyCode varchar(5), Quantity int, Amount float, EuroAmount float, RefUnitCount float,
+  Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255), Col6 varchar(255), Col7 varchar(255),
+  PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
+CREATE TABLE RefUnitBook (CompanyCode varchar(5), Ticket varchar(20), PriceGroupCode varchar(5), Label varchar(255), Quantity int, Price float, Amount float,
+  EuroAmount float, Col1 varchar(255), Col2 varchar(255), Col3 varchar(255), Col4 varchar(255), Col5 varchar(255), Col6 varchar(255), Count float,
+  PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
+CREATE TABLE SkiBook (Count float, CountSeason float, CountAM float, CountPM float, col1 varchar(255), col1label varchar(255), col2 varchar(255), col2label varchar(255));
+CREATE TABLE MIPaymentBook (CompanyCode varchar(5), Amount float, EuroAmount float, Col1 varchar(255), Col1Bis varchar(255), Col2 varchar(255),
+  Col3 varchar(255), Col4 varchar(255), Col5 varchar(255), PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
+CREATE TABLE StartBook (CompanyCode varchar(5), CompanyName varchar(50), UserCode varchar(5), UserLabel varchar(255), StartCashInitial float,
+  AccountingDate datetime, PositionNumber int, StartCashEuro float, StartCash float, Remark varchar(255));
+CREATE TABLE TicketDetailList (CompanyCode varchar(5), Ticket_CompanyCode varchar(5), Ticket_Code varchar(5), Ticket_MinUnit int, Ticket_MaxUnit int,
+  Ticket_Label varchar(50), PriceGroup_CompanyCode varchar(5), PriceGroup_Code varchar(5), PriceGroup_Label varchar(50), Printable bit, PriceMode int,
+  Tax_CompanyCode varchar(5), TaxCode varchar(5), DefaultPrice bit, ProrataPrice bit, Discount bit, Valid bit, Duration float, DurationUnit int,
+  ValidityDateType int, ValidityDate datetime, EndSeason bit, Calendar_CompanyCode varchar(5), Calendar_Code varchar(5), PSupports varchar(255),
+  PFormats varchar(255), MoreInfos varchar(255), LTickets varchar(255), PermissionType varchar(50), PermissionUnitsNumber int, DepositAllowed bit);
+CREATE TABLE UnitList (CompanyCode varchar(5), Code varchar(5), UnitCode varchar(5), Label varchar(50), RefUnit int, NumberOfRefUnit float, Usage int);

@@ -78,3 +78,25 @@ INSERT INTO SaleOperation (CompanyCode, CashState_InternalRef, InternalRef, MSal
 INSERT INTO PaymentOperation (CompanyCode, CashState_InternalRef, InternalRef, TransactionCode, OperationType, OperationDate, PaymentTypeCode, MainCurrencyCode,
   Amount, CurrencyCode, CurrencyAmount) VALUES ('01', '01D120250115080000', 5, 2, 2, '2025-01-15 09:31:00', 'CASH', 'EUR', -20, 'EUR', -20);
 INSERT INTO SaleMoreInfo VALUES ('01', '01D120250115080000', 6, 1, '01', 'FREE', 'STAFF', 1);
+-- the sale and payment books (007): a sale's VAT (rate 25 %, tax included in the amount), its validity and the desk and user that sold it;
+-- the cancellation of the day pass (SaleCancel: the cancelling sale 4 and the sale 2 it cancels); the shift's start cash;
+-- and a payment's extra information (PaymentMoreInfo: the cash of the sale came in at the desk's counter A)
+ALTER TABLE SaleOperation ADD COLUMN TaxAmount float;
+ALTER TABLE SaleOperation ADD COLUMN RateTax float;
+ALTER TABLE SaleOperation ADD COLUMN StartValidityDate datetime;
+ALTER TABLE SaleOperation ADD COLUMN EndValidityDate datetime;
+ALTER TABLE SaleOperation ADD COLUMN UserCode varchar(5) COLLATE NOCASE;
+ALTER TABLE SaleOperation ADD COLUMN CashDeskCode varchar(5) COLLATE NOCASE;
+ALTER TABLE SaleOperation ADD COLUMN CashDeskModelCode varchar(5) COLLATE NOCASE;
+UPDATE SaleOperation SET RateTax = 25, TaxAmount = Amount / 5, StartValidityDate = '2025-01-15 00:00:00', EndValidityDate = '2025-01-15 23:59:59',
+  UserCode = 'ADMIN', CashDeskCode = 'D1', CashDeskModelCode = 'M1';
+CREATE TABLE SaleCancel (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CCashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL, CancelInternalRef float NOT NULL,
+  SCashState_InternalRef varchar(34) COLLATE NOCASE NOT NULL, SaleInternalRef float NOT NULL, NumTicket int, IsVoucher bit NOT NULL DEFAULT 0, IsNegative bit NOT NULL DEFAULT 0);
+INSERT INTO SaleCancel VALUES ('01', '01D120250115080000', 4, '01D120250115080000', 2, 101, 0, 0);
+ALTER TABLE CashState ADD COLUMN StartCash float NOT NULL DEFAULT 0;
+ALTER TABLE CashState ADD COLUMN StartCashRemark varchar(255) COLLATE NOCASE;
+UPDATE CashState SET StartCash = 100, StartCashRemark = 'Float';
+CREATE TABLE PaymentMoreInfo (PaymentOperation_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PaymentOperation_CashStateRef varchar(34) COLLATE NOCASE NOT NULL,
+  PaymentOperation_InternalRef float NOT NULL, NumOrder int NOT NULL DEFAULT 1, MoreInfoCompanyCode varchar(5) COLLATE NOCASE, MoreInfoCode varchar(5) COLLATE NOCASE NOT NULL,
+  Info varchar(255) COLLATE NOCASE);
+INSERT INTO PaymentMoreInfo VALUES ('01', '01D120250115080000', 3, 1, '01', 'COUNT', 'A');
