@@ -57,6 +57,27 @@ Public Class SaleBooksTest
     End Sub
 
     <Fact>
+    Public Sub SaleBookTestRunsItsGroupingCombinationsIntoItsLog()
+        Report.Start()
+        Dim grps As New GCollectionGMessage
+        For Each g In {ESaleBookGrpCriteria.ESBGCShift, ESaleBookGrpCriteria.ESBGCDate, ESaleBookGrpCriteria.ESBGCStartValidity}
+            grps.Add(New GMessage With {.Code = g}, CStr(CInt(g)))
+        Next
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "salebook-test-" & Guid.NewGuid().ToString("N") & ".log")
+        Dim log As New GLogFile
+        Assert.True(log.Init(path))
+        Try
+            Assert.True(New GReport.GReportSaleBook().Test(New GBString("01"), Report.Day("2025-01-01"), Report.Day("2025-01-31"), grps, log, Report.Bar()), GB.Error.ToString())
+            log.CloseLog()
+            Dim text As String = IO.File.ReadAllText(path)
+            Assert.Contains("ESBGCStartValidity, ESBGCShift, ESBGCDate", text)
+            Assert.Equal(3, text.Split({"Fin de traitement: True"}, StringSplitOptions.None).Length - 1)
+        Finally
+            IO.File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SaleCancelPairsTheSaleWithItsCancellation()
         Report.Start()
         Dim book As New GReport.GReportSaleCancel

@@ -24,6 +24,18 @@ Public Class SkiRefUnitBookTest
         Assert.Contains("20250115 |  | ADULT | Adult | 2 | 0 | 0 | 0", shown)
     End Sub
 
+    ''' <summary>With the AM/PM split, a pass of the morning unit counts in the morning column only; by price group, then day.</summary>
+    <Fact>
+    Public Sub SkiBookSplitsTheMorningPasses()
+        Report.Start()
+        Dim g1 = ESkiBookGrpCriteria.ESkiBGCPriceGroup, g2 = ESkiBookGrpCriteria.ESkiBGCDate
+        Assert.True(New GReport.GReportSkiBook().Make(New GBString("01"), 0, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Report.Day("2025-01-14"),
+                                                     Report.Day("2025-01-16"), g1, g2, True, "D", "PM", "S", Report.Bar()), GB.Error.ToString())
+        ' the price group's three days, once it is seen
+        Assert.Equal({"ADULT|Adult|20250114|0|0|0|0", "ADULT|Adult|20250115|2|2|0|0", "ADULT|Adult|20250116|0|0|0|0"},
+                     Report.Rows("SELECT col1, col1label, col2, Count, CountAM, CountPM, CountSeason FROM SkiBook ORDER BY col2"))
+    End Sub
+
     <Fact>
     Public Sub RefUnitBookCountsTheReferenceUnitsByUserAndTicket()
         Report.Start()
