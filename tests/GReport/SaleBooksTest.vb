@@ -91,6 +91,9 @@ Public Class SaleBooksTest
         Assert.StartsWith("Sales and their cancellations", printed)
         Assert.Contains("FGH1OpeDate=", printed)
         Assert.Contains("101 | 2 | DAY01 | Day pass", printed)
+        ' over calendar C1 (the accounting date read through Access's Format), each row carries its period
+        Assert.False(book.Make(New GBString("01"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Report.Day("2025-01-01"), Report.Day("2025-01-31"), New GBString("C1"), Report.Bar()))
+        Assert.Equal({"1|January", "2|January"}, Report.Rows("SELECT SCType, PeriodLabel FROM RSaleCancel ORDER BY SCType"))
     End Sub
 
     <Fact>
