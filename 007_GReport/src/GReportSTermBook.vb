@@ -180,9 +180,9 @@ Public Class GReportSTermBook
                         ' The shown ticket is the trimmed ticket code followed by the usage.
                         RSTermBook.Ticket.Value = Trim(Rec.Fields("TicketCode").Value) & Trim(Rec.Fields("Usage").Value)
                         ' OpeDate is the day text built in the query, so the time of day is
-                        ' dropped here.
-                        RSTermBook.SaleDate.Value = CDate(Rec.Fields("OpeDate").Value)
-                        RSTermBook.StartValidityDate.SQLToVB(Rec.Fields("StartValidityDate").Value)
+                        ' dropped here. The day texts are dd/mm/yyyy whatever this machine's date format.
+                        RSTermBook.SaleDate.Value = Date.ParseExact(Rec.Fields("OpeDate").Value, "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+                        RSTermBook.StartValidityDate.SQLToVB(If(IsDBNull(Rec.Fields("StartValidityDate").Value), DBNull.Value, Date.ParseExact(Rec.Fields("StartValidityDate").Value, "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)))
                         RSTermBook.Deposit.SQLToVB(Rec.Fields("Deposit").Value)
                         RSTermBook.TicketLabel.Value = ""
                     

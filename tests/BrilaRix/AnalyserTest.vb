@@ -11,7 +11,8 @@ Imports Grid = C1.Win.C1TrueDBGrid.C1TrueDBGrid
 ''' The analysers of shift files and of accounted cash states, opened as the admin host opens them
 ''' (GADM.ShowCSAnalyserList, ShowAccountAnalyser) and driven through their own controls, on the
 ''' sample: the shift of 15 January 2025 (DB\01\20250115\01-ADMIN-M1-D1-1.mdb: a transaction's
-''' opening, two day passes sold, paid in cash; Status 3), its copy in DB\01\20250116 under the
+''' opening, two day passes sold, paid in cash, and three more: a refund, a sale on account, a free
+''' pass; Status 3), its copy in DB\01\20250116 under the
 ''' name of position 2, and that shift accounted in GAccount (CashState Status 10).
 ''' </summary>
 <Collection("Installation")>
@@ -143,15 +144,15 @@ Public Class AnalyserTest
                                    End Sub)
         d.Add("frmCSAnalyserDetail", Sub(f)
                                          Dim g As Grid = Activate(f)
-                                         ' newest first: the payment, the sale, the transaction's opening
-                                         Assert.Equal({"003", "002", "001"}, Column(g, DIREF))
-                                         Assert.Equal({"Cash", "Day pass", "Transaction 1"}, Column(g, DTRANSACTION))
+                                         ' newest first: each transaction's payment, sale and opening (the free sale of the fourth is not paid)
+                                         Assert.Equal({"011", "010", "009", "008", "007", "006", "005", "004", "003", "002", "001"}, Column(g, DIREF))
+                                         Assert.Equal({"Day pass", "Transaction 4", "Term payment", "Day pass", "Transaction 3                      (HOTEL)", "Cash", "Day pass", "Transaction 2", "Cash", "Day pass", "Transaction 1"}, Column(g, DTRANSACTION))
                                          ' balanced; but no transaction is opened after the last one
-                                         Assert.Equal({"Last operation is not a transaction opening", "", ""}, Column(g, DCOMMENT))
+                                         Assert.Equal({"Last operation is not a transaction opening", "", "", "", "", "", "", "", "", "", ""}, Column(g, DCOMMENT))
                                          Assert.Equal("Err Found (1)", FormDriver.Find(Of StatusBar)(f, "StatusBar").Panels(0).Text)
                                          Assert.Equal(Color.Red, CellStyle(g, 0, DCOMMENT).ForeColor)
-                                         Assert.Equal(Color.FromArgb(17, 145, 177), CellStyle(g, 2, DIREF).BackColor)
-                                         g.CurrentCell = g.Rows(2).Cells(DIREF)
+                                         Assert.Equal(Color.FromArgb(17, 145, 177), CellStyle(g, 10, DIREF).BackColor)
+                                         g.CurrentCell = g.Rows(10).Cells(DIREF)
                                          FormDriver.Click(f, "cmdNextErr")
                                          Assert.Equal(0, g.CurrentCell.RowIndex)
                                          f.Close()
@@ -175,10 +176,10 @@ Public Class AnalyserTest
                                    End Sub)
         d.Add("frmCSAnalyserDetail", Sub(f)
                                          Dim g As Grid = Activate(f)
-                                         Assert.Equal({"Ticket not in the inventory", "Transaction not balanced"}, Column(g, DCOMMENT).Skip(1).ToArray())
+                                         Assert.Equal({"Ticket not in the inventory", "Transaction not balanced"}, Column(g, DCOMMENT).Skip(9).ToArray())
                                          FormDriver.Find(Of CheckBox)(f, "chkCheckInventory").Checked = False
                                          FormDriver.Click(f, "cmdRefresh")
-                                         Assert.Equal({"", "Transaction not balanced"}, Column(g, DCOMMENT).Skip(1).ToArray())
+                                         Assert.Equal({"", "Transaction not balanced"}, Column(g, DCOMMENT).Skip(9).ToArray())
                                          f.Close()
                                      End Sub)
         Try

@@ -16,16 +16,16 @@ Public Class CashStateTest
             gr.RSHeader.Make()
             Dim state As New GReport.GReportCashState
             state.Make()
-            ' the shift's cash payment (40), and the term payment type with none
-            Assert.Equal({"CASH|1|40", "TP|0|0"}, Report.Rows("SELECT PaymentTypeCode, NbOperation, Amount FROM RCashState ORDER BY PaymentTypeCode"))
+            ' the shift's cash payment (40) and refund (-20), its term payment (20), and the card payment type with none
+            Assert.Equal({"CARD|0|0", "CASH|2|20", "TP|1|20"}, Report.Rows("SELECT PaymentTypeCode, NbOperation, Amount FROM RCashState ORDER BY PaymentTypeCode"))
             ' the cash desk reads the same rows back
             Dim rows As New List(Of GReport.GRCashState)
             Assert.True(gr.GetReportCashStates(rows), GB.Error.ToString())
-            Assert.Equal({"CASH:40", "TP:0"}, rows.Select(Function(r) r.PaymentTypeCode.Value & ":" & r.Amount.Value).OrderBy(Function(x) x).ToArray())
+            Assert.Equal({"CARD:0", "CASH:20", "TP:20"}, rows.Select(Function(r) r.PaymentTypeCode.Value & ":" & r.Amount.Value).OrderBy(Function(x) x).ToArray())
             state.Edit(GUI.GReportViewer.DestinationEnum.eFile, 0, "Cash state")
             Dim printed = Report.Printed("CashState")
             Assert.Contains("FRHCashDesk=", printed)
-            Assert.Contains("CASH | Cash | 1 | 40 | 0 | EUR", printed)
+            Assert.Contains("CASH | Cash | 2 | 20 | 0 | EUR", printed)
         Finally
             GSale.GSLGlobal.GSL.DisconnectSCashState()
         End Try

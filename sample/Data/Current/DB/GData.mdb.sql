@@ -22,6 +22,12 @@ INSERT INTO Company (Code, Name, WithDongle) VALUES ('01', 'Company 1', 0);
 INSERT INTO Cashier (CompanyCode, Code, Name, Surname, Password, Administrator) VALUES ('01', 'ADMIN', 'Administrator', '', 'admin', 1);
 INSERT INTO CashierRight (CompanyCode, CashierCode, RightCode) VALUES ('01', 'ADMIN', 'SImport'), ('01', 'ADMIN', 'SExport'), ('01', 'ADMIN', 'SEUpdate');
 INSERT INTO CashDesk (CompanyCode, Code, Label, LockKey, TypeCode) VALUES ('01', 'C1', 'Central desk', NULL, 1);
+-- the cash desk models, and the companies whose tickets a model sells (the cash desk's session report headers)
+CREATE TABLE CashDeskModel (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE CashDeskModelCompany (CashDeskModel_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, CashDeskModel_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Company_Code varchar(5) COLLATE NOCASE NOT NULL, PRIMARY KEY (CashDeskModel_CompanyCode, CashDeskModel_Code, Company_Code));
+INSERT INTO CashDeskModel VALUES ('01', 'M1', 'Model 1');
+INSERT INTO CashDeskModelCompany VALUES ('01', 'M1', '01');
 INSERT INTO Config (StartDate, EndDate, TermPayment_Code, MainCurrencyCode, SecondCurrencyCode) VALUES ('2025-10-01 00:00:00', '2026-05-31 23:59:59', 'TP', 'EUR', NULL);
 INSERT INTO Currency (CompanyCode, Code, CodeAlpha, Label) VALUES ('01', 'EUR', 'EUR', 'Euro');
 INSERT INTO Ticket (CompanyCode, Code, Usage, Label) VALUES ('01', 'DAY', 1, 'Day pass');
@@ -37,6 +43,8 @@ ALTER TABLE PaymentType ADD COLUMN Sale bit NOT NULL DEFAULT 1;
 ALTER TABLE PaymentType ADD COLUMN SelectCurrency bit NOT NULL DEFAULT 0;
 UPDATE PaymentType SET DisplayOrder = 1 WHERE Code = 'CASH';
 UPDATE PaymentType SET DisplayOrder = 2 WHERE Code = 'TP';
+-- a payment type the sample's shift does not use (the session reports list it with nothing)
+INSERT INTO PaymentType (CompanyCode, Code, Label, DisplayOrder) VALUES ('01', 'CARD', 'Bank card', 3);
 -- the ticket paper kept in stock at the cash desks
 CREATE TABLE Paper (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, Price float NOT NULL DEFAULT 0,
   CurrencyCode varchar(5) COLLATE NOCASE, CashDeskStock bit NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, Code));
@@ -52,6 +60,8 @@ INSERT INTO GroupTicket VALUES ('01', 'DAY', 1, 'SKI', 'SKI1'), ('01', 'DAY', 1,
 ALTER TABLE ContractCustomer ADD COLUMN CustomerType varchar(5) COLLATE NOCASE;
 ALTER TABLE ContractCustomer ADD COLUMN ContractType int NOT NULL DEFAULT 0;
 ALTER TABLE ContractCustomer ADD COLUMN Contract_Code varchar(5) COLLATE NOCASE;
+-- a contract customer buying on account (the cash desk's session term reports)
+INSERT INTO ContractCustomer (CompanyCode, Code, Name) VALUES ('01', 'HOTEL', 'Hotel Alpina');
 -- the calendars the reports can run over: a period's calendar (Calendar_Type 0: a user calendar) and its period type (PeriodType);
 -- calendar C1 holds January 2025 as period type M01
 ALTER TABLE Period ADD COLUMN Calendar_Type int NOT NULL DEFAULT 0;

@@ -29,3 +29,22 @@ CREATE TABLE ListPayment (PaymentTypeCode varchar(5), Label varchar(50), OrderPa
   OperationDate datetime, CurrencyAmount float, CurrencyFormat varchar(50), CurrencyCodeAlpha varchar(5), Col1 varchar(255), Col2 varchar(255), Col3 varchar(255),
   Col4 varchar(255), Col5 varchar(255), Col6 varchar(255), PeriodStartDate datetime, PeriodEndDate datetime, PeriodLabel varchar(50));
 CREATE TABLE DTAOrder (AccountingDate datetime, ConfirmationNumber varchar(50), DTAAmount decimal(18,2), AccountAmount decimal(18,2), CRMAmount decimal(18,2));
+-- the cash-desk session reports (over the open shift file) and the supervision sheet
+CREATE TABLE RSSaleBook (CompanyCode varchar(5), CompanyName varchar(50), PriceGroupCode varchar(5), PriceGroupLabel varchar(50), Ticket varchar(20), Label varchar(255),
+  Quantity int, UnitPrice float, EuroUnitPrice float, Amount float, EuroAmount float);
+CREATE TABLE RSCancelBook (CompanyCode varchar(5), CompanyName varchar(50), Ticket varchar(20), PriceGroupCode varchar(5), Label varchar(255), Quantity int,
+  UnitPrice float, EuroUnitPrice float, Amount float, EuroAmount float, NumTicket int);
+CREATE TABLE RSFreeBook (CompanyCode varchar(5), CompanyName varchar(50), PriceGroupCode varchar(5), PriceGroupLabel varchar(50), NumTicket int, Ticket varchar(20),
+  Label varchar(255), InfoQte int, Info varchar(255), InfoLabel varchar(255), Info1Label varchar(255), Info1Value varchar(255), Info2Label varchar(255), Info2Value varchar(255));
+CREATE TABLE RSListPayment (PaymentTypeCode varchar(5), Label varchar(50), OrderPaymentType int, NbOperation int, Amount float, Difference float, EuroAmount float,
+  CurrencyAmount varchar(50), OperationDate datetime);
+CREATE TABLE RSListTerm (CompanyCode varchar(5), CompanyName varchar(50), ContractCustomerCode varchar(5), ContractCustomerName varchar(50), Voucher varchar(20),
+  Amount float, EuroAmount float, NbOperation int, OperationDate datetime);
+CREATE TABLE RSTermBook (CompanyCode varchar(5), CompanyName varchar(50), ContractCustomerCode varchar(5), ContractCustomerName varchar(50), Voucher varchar(20),
+  OperationType int, Ticket varchar(20), TicketLabel varchar(50), PriceGroupCode varchar(5), PriceGroupLabel varchar(50), SaleDate datetime, StartValidityDate datetime,
+  UnitPrice float, EuroUnitPrice float, Quantity int, OrderQuantity int, TermAmount float, EuroTermAmount float, CashAmount float, EuroCashAmount float, Amount float,
+  EuroAmount float, OrderAmount float, EuroOrderAmount float, Deposit bit);
+CREATE TABLE SRecycledKeycard (CompanyCode varchar(5), SCashState_InternalRef varchar(34), InternalRef varchar(34), SerialNumber varchar(50), RecycledDate datetime);
+CREATE TABLE SupervCashDesks (CashDeskCode varchar(5), CashDeskLabel varchar(50), TreeLevel float, HasFiles bit);
+CREATE TABLE SupervFiles (CashDeskCode varchar(5), FileName varchar(255), FCashDeskModel varchar(5), FCashDesk varchar(5), FUser varchar(5), FPositionNb smallint,
+  FCreationDate datetime, FAccountingDate datetime, FStatus varchar(50), FTurnover float);
