@@ -155,7 +155,7 @@ Public Class GGReport
 	End Function
 	
 	Private Sub Class_Initialize_Renamed()
-		Config = New GConfig
+		Config = New GBasic.GConfig
 		
 		MMessage = New GMMessage
 		MDB = New GMDBDAO

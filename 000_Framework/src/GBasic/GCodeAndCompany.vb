@@ -6,6 +6,14 @@ Namespace GBasic
         Public Code As String = ""
         Public CompanyCode As String = ""
 
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal code As String, ByVal companyCode As String)
+            Me.Code = code
+            Me.CompanyCode = companyCode
+        End Sub
+
     End Class
 
 End Namespace

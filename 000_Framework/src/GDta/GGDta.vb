@@ -14,7 +14,7 @@ Namespace GDta
 
         ''' <summary>
         ''' The orders of the company integrated into the accounts with an accounting date from
-        ''' dateDeb to dateEnd (table IntegrationOrder); none when the database cannot be read.
+        ''' dateDeb to dateEnd (IntegrationOrder: the orders of table [Order] with an accounting date); none when the database cannot be read.
         ''' </summary>
         Public Shared Function GetIntegratedOrder(ByVal company As GBString, ByVal dateDeb As GBDate, ByVal dateEnd As GBDate) As List(Of IntegrationOrder)
             Dim list As New List(Of IntegrationOrder)
@@ -28,6 +28,47 @@ Namespace GDta
                 list.Add(o)
             Next
             Return list
+        End Function
+
+        ''' <summary>The driver of the online-order database.</summary>
+        Public Shared ReadOnly Property BaseType() As GBasic.GDeclaration.EDBDriverType
+            Get
+                Return mDatabase.BaseType
+            End Get
+        End Property
+
+        ''' <summary>Runs a query (the code's own SQL) on the online-order database.</summary>
+        Public Shared Function ExecuteQueryWithResultNoNbr(ByVal sql As String, ByRef result As GMDBResultSet) As Boolean
+            Return mDatabase.ExecuteQueryWithResultNoNbr(sql, result)
+        End Function
+
+        ''' <summary>Reads the online-sale settings of the company (table Config) into config; False when it has none.</summary>
+        Public Shared Function GetConfig(ByVal companyCode As GBString, ByRef config As GConfig) As Boolean
+            If config Is Nothing Then config = New GConfig(companyCode.Value)
+            Return config.Read(companyCode.Value)
+        End Function
+
+        ''' <summary>A query of GDta's own, its values as parameters @p0, @p1 ...; Nothing when it fails.</summary>
+        Friend Shared Function Query(ByVal sql As String, ByVal ParamArray values As Object()) As DataTable
+            Return mDatabase.Query(sql, values)
+        End Function
+
+        ''' <summary>The first row of a query of GDta's own; Nothing when there is none.</summary>
+        Friend Shared Function Row(ByVal sql As String, ByVal ParamArray values As Object()) As DataRow
+            Dim rows As DataTable = mDatabase.Query(sql, values)
+            If rows Is Nothing OrElse rows.Rows.Count = 0 Then Return Nothing
+            Return rows.Rows(0)
+        End Function
+
+        ''' <summary>A statement of GDta's own, its values as parameters @p0, @p1 ...</summary>
+        Friend Shared Function Execute(ByVal sql As String, ByVal ParamArray values As Object()) As Boolean
+            Return mDatabase.Execute(sql, values)
+        End Function
+
+        ''' <summary>A date as the database keeps it: a null for the null date.</summary>
+        Friend Shared Function DateParam(ByVal d As GBDate) As Object
+            If d.DateTimeIsNull() Then Return DBNull.Value
+            Return d.Value.ToString("yyyy-MM-dd HH:mm:ss")
         End Function
 
         ''' <summary>The online-order database as the database dialog configures it.</summary>

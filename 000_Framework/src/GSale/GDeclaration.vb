@@ -30,6 +30,22 @@ Namespace GSale
             EReceipt = 4
             EReturn = 7
             EDepositSale = 10
+            ' The online-order integration's names (001): a ticket sold, a linked ticket (given with
+            ' a main sale: ExemptedSale), a sale taken back (CancelSale) and the linked ticket taken
+            ' back with it, a take-back turned down, the payment lines (Deposit: money in,
+            ' Withdraw: money out) and the row that opens a transaction (a shift's first row too).
+            TicketSale = 0
+            CuponSale = 13
+            TicketCancel = 1
+            MAmount = 1
+            CuponCancel = 14
+            MCupon = 14
+            TicketReject = 16
+            CuponReject = 17
+            RatioP = 2
+            RatioM = 3
+            SClose = 8
+            eSponsoring = 8
         End Enum
 
         ''' <summary>Flag of a cash state's Status (shift files, and CashState in accounting) set once the shift is closed.</summary>

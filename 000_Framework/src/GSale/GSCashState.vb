@@ -20,6 +20,13 @@ Namespace GSale
         Public Status As Short
         Public NumFirstTicket As Integer
         Public NumLastTicket As Integer
+        ''' <summary>The shift file the cash state was read from.</summary>
+        Friend FilePath As String = ""
+
+        ''' <summary>The shift file's name without its folder.</summary>
+        Public Function GetFileNameWithOutPath() As String
+            Return IO.Path.GetFileName(GGBasic.NativePath(FilePath))
+        End Function
 
     End Class
 

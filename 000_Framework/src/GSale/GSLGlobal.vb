@@ -132,6 +132,8 @@ Namespace GSale
 
         ''' <summary>Closes the open shift file.</summary>
         Public Sub DisconnectSCashState()
+            If mShiftWriter IsNot Nothing Then mShiftWriter.Close()
+            mShiftWriter = Nothing
             If mShift IsNot Nothing Then mShift.Dispose()
             mShift = Nothing
         End Sub
@@ -198,6 +200,168 @@ Namespace GSale
             Return True
         End Function
 
+        ' ---- the open shift of a cash desk (the online-order integration) --------------------
+
+        ''' <summary>The open shift file's own connection: what the sales write, in the shift's transaction.</summary>
+        Private mShiftWriter As SqlStandIn.SqliteDb
+
+        ''' <summary>The file of the open shift of a cash desk: GPath\DB\&lt;company&gt;\&lt;Company&gt;-&lt;User&gt;-&lt;Model&gt;-&lt;Desk&gt;.mdb.</summary>
+        Private Shared Function CurrentShiftPath(ByVal companyCode As GBString, ByVal userCode As GBString, ByVal cashDeskModelCode As GBString, ByVal cashDeskCode As GBString) As String
+            Return CompanyFolder(companyCode) & "\" & String.Join("-", Trim(companyCode.Value), Trim(userCode.Value), Trim(cashDeskModelCode.Value), Trim(cashDeskCode.Value)) & ".mdb"
+        End Function
+
+        ''' <summary>Opens the open shift of the cash desk; False when the cash desk has none.</summary>
+        Public Function GetCurrentSCashState(ByVal companyCode As GBString, ByVal userCode As GBString, ByVal cashDeskModelCode As GBString, ByVal cashDeskCode As GBString) As Boolean
+            Dim path As String = CurrentShiftPath(companyCode, userCode, cashDeskModelCode, cashDeskCode)
+            If Not GBGlobal.GB.FileIsAccessible(path) Then
+                DisconnectSCashState()
+                [Error].InitWithString("The cash desk has no open shift.", GBasic.GDeclaration.EErrorLevel.EError, "GSLGlobal", "GetCurrentSCashState", path)
+                Return False
+            End If
+            Return GetSCashStateFromFile(path)
+        End Function
+
+        ''' <summary>
+        ''' Opens a new shift for the cash desk: a copy of G7Path\ModelDB\SCashState.mdb holding its cash
+        ''' state (locked, reference company + desk + creation time), then opens it.
+        ''' </summary>
+        Public Function CreateCurrentSCashState(ByVal companyCode As GBString, ByVal userCode As GBString, ByVal cashDeskModelCode As GBString, ByVal cashDeskCode As GBString) As Boolean
+            DisconnectSCashState()
+            Dim GB As GBGlobal = GBGlobal.GB
+            Dim path As String = CurrentShiftPath(companyCode, userCode, cashDeskModelCode, cashDeskCode)
+            If Not GB.MakeDirectory(CompanyFolder(companyCode)) OrElse Not GB.CopyFile(GB.G7Path & "\ModelDB\SCashState.mdb", path, True) Then Return False
+            Dim created As Date = Now
+            Try
+                Using file As SqlStandIn.SqliteDb = SqlStandIn.SqliteDb.Open(GGBasic.NativePath(path), SqlStandIn.Dialect.Jet)
+                    file.Execute("INSERT INTO SCashState (CompanyCode, InternalRef, UserCode, CashDeskCode, CashDeskModelCode, PositionNumber, CreationDate, Status) VALUES (@p0, @p1, @p2, @p3, @p4, 0, @p5, @p6)",
+                        Trim(companyCode.Value), Trim(companyCode.Value) & Trim(cashDeskCode.Value) & created.ToString("yyyyMMddHHmmss"), userCode.Value, cashDeskCode.Value, cashDeskModelCode.Value, created.ToString("yyyy-MM-dd HH:mm:ss"), StatusLocked)
+                End Using
+            Catch ex As Exception
+                GMDB.ReportError(ex)
+                Return False
+            End Try
+            Return GetSCashStateFromFile(path)
+        End Function
+
+        ''' <summary>
+        ''' Stops the open shift: its accounting date, its first and last ticket numbers, stopped and
+        ''' no longer locked; the file goes to the day's folder GPath\DB\&lt;company&gt;\&lt;yyyymmdd&gt;
+        ''' under the next free position (&lt;name&gt;-&lt;Pos&gt;.mdb).
+        ''' </summary>
+        Public Function StopCashDesk(ByVal accountingDate As GBDate) As Boolean
+            If Not ShiftIsOpen("StopCashDesk") Then Return False
+            Dim state As GSCashState = mSCashState
+            Dim folder As String = CompanyFolder(state.CompanyCode) & "\" & accountingDate.Value.ToString("yyyyMMdd")
+            Dim name As String = IO.Path.GetFileNameWithoutExtension(GGBasic.NativePath(state.FilePath))
+            Dim position As Short = 1
+            Do While GBGlobal.GB.FileIsAccessible(folder & "\" & name & "-" & position & ".mdb")
+                position += 1S
+            Loop
+            Dim status As Short = (state.Status Or ECashStateStatus.ECSSClosed) And Not StatusLocked
+            If Not ShiftExecute("StopCashDesk", "UPDATE SCashState SET AccountingDate=@p0, PositionNumber=@p1, Status=@p2, NumFirstTicket=(SELECT IFNULL(MIN(NumFirstTicket), 0) FROM SOperation WHERE NumFirstTicket>0), NumLastTicket=(SELECT IFNULL(MAX(NumFirstTicket), 0) FROM SOperation) WHERE CompanyCode=@p3 AND InternalRef=@p4",
+                    accountingDate.Value.Date.ToString("yyyy-MM-dd HH:mm:ss"), position, status, state.CompanyCode.Value, state.InternalRef.Value) Then Return False
+            DisconnectSCashState()
+            If Not GBGlobal.GB.MakeDirectory(folder) Then Return False
+            Try
+                IO.File.Move(GGBasic.NativePath(state.FilePath), GGBasic.NativePath(folder & "\" & name & "-" & position & ".mdb"))
+            Catch ex As Exception
+                GMDB.ReportError(ex)
+                Return False
+            End Try
+            mSCashState = Nothing
+            Return True
+        End Function
+
+        ''' <summary>Runs a statement of GSale's own on the open shift file (GB.Error filled when it fails).</summary>
+        Friend Function ShiftExecute(ByVal method As String, ByVal sql As String, ByVal ParamArray values As Object()) As Boolean
+            If Not ShiftIsOpen(method) Then Return False
+            Try
+                ShiftWriter.Execute(sql, values)
+                Return True
+            Catch ex As Exception
+                GMDB.ReportError(ex, method)
+                Return False
+            End Try
+        End Function
+
+        Private ReadOnly Property ShiftWriter() As SqlStandIn.SqliteDb
+            Get
+                If mShiftWriter Is Nothing Then mShiftWriter = SqlStandIn.SqliteDb.Open(GGBasic.NativePath(mSCashState.FilePath), SqlStandIn.Dialect.Jet)
+                Return mShiftWriter
+            End Get
+        End Property
+
+        ''' <summary>Writes the operation as its row of the open shift file (a row of that InternalRef is replaced).</summary>
+        Friend Function SaveSOperation(ByVal operation As GSOperation) As Boolean
+            If Not ShiftIsOpen("SaveSOperation") Then Return False
+            If operation.CompanyCode.Value = "" Then operation.CompanyCode.Value = mSCashState.CompanyCode.Value
+            If operation.SCashState_InternalRef.Value = "" Then operation.SCashState_InternalRef.Value = mSCashState.InternalRef.Value
+            Dim marks As New List(Of String)
+            Dim values() As Object = operation.Values(mSCashState)
+            For i As Integer = 0 To values.Length - 1
+                marks.Add("@p" & i)
+            Next
+            Return ShiftExecute("SaveSOperation", "INSERT OR REPLACE INTO SOperation (" & GSOperation.Columns & ") VALUES (" & String.Join(", ", marks) & ")", values)
+        End Function
+
+        ''' <summary>Adds (or writes over) an operation of the open shift, dated now.</summary>
+        Public Function AddNewUpdateSOperation(ByVal operation As GSOperation, ByVal numberOfOperations As Integer, ByVal GCommit As Boolean) As Boolean
+            operation.OperationDate.Value = Now
+            Return SaveSOperation(operation)
+        End Function
+
+        ''' <summary>The operation of the open shift with the highest InternalRef; False when the shift has none.</summary>
+        Public Function FindLastOperation(ByRef operation As GSOperation) As Boolean
+            Return ReadSOperation("FindLastOperation", "SELECT * FROM SOperation WHERE SCashState_InternalRef=@p0 ORDER BY InternalRef DESC", operation, mSCashState?.InternalRef.Value)
+        End Function
+
+        ''' <summary>The operation of the open shift with that InternalRef; False when there is none.</summary>
+        Public Function FindSOperation(ByVal internalRef As Double, ByRef operation As GSOperation) As Boolean
+            Return ReadSOperation("FindSOperation", "SELECT * FROM SOperation WHERE SCashState_InternalRef=@p0 AND InternalRef=@p1", operation, mSCashState?.InternalRef.Value, internalRef)
+        End Function
+
+        Private Function ReadSOperation(ByVal method As String, ByVal sql As String, ByRef operation As GSOperation, ByVal ParamArray values As Object()) As Boolean
+            If Not ShiftIsOpen(method) Then Return False
+            Dim rows As DataTable
+            Try
+                rows = ShiftWriter.Query(sql, values)
+            Catch ex As Exception
+                GMDB.ReportError(ex, method)
+                Return False
+            End Try
+            If rows.Rows.Count = 0 Then
+                [Error].InitWithString("Operation not found.", GBasic.GDeclaration.EErrorLevel.EError, "GSLGlobal", method)
+                Return False
+            End If
+            If operation Is Nothing Then operation = New GSOperation
+            operation.Read(rows.Rows(0))
+            Return True
+        End Function
+
+        ''' <summary>Starts a transaction on the open shift file: what the sales write until EndTransaction.</summary>
+        Public Function BeginTransaction() As Boolean
+            If Not ShiftIsOpen("BeginTransaction") Then Return False
+            Try
+                ShiftWriter.BeginTransaction()
+                Return True
+            Catch ex As Exception
+                GMDB.ReportError(ex)
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>Commits the open shift's transaction when commit is True, rolls it back otherwise.</summary>
+        Public Function EndTransaction(ByVal commit As Boolean) As Boolean
+            If Not ShiftIsOpen("EndTransaction") Then Return False
+            Try
+                If commit Then ShiftWriter.Commit() Else ShiftWriter.Rollback()
+                Return True
+            Catch ex As Exception
+                GMDB.ReportError(ex)
+                Return False
+            End Try
+        End Function
+
         ' ---- kinds of operations ----------------------------------------------------------------
 
         Public Function IsPaymentOperation(ByVal type As GDeclaration.EOperation) As Boolean
@@ -210,7 +374,17 @@ Namespace GSale
 
         ''' <summary>The sales (the cancellations included): rows with a ticket and a price group.</summary>
         Public Function IsSaleOperation(ByVal type As GDeclaration.EOperation) As Boolean
-            Return IsTurnOverOperation(type) OrElse type = GDeclaration.EOperation.EType_CancelSale OrElse type = GDeclaration.EOperation.EType_CancelOrderSale
+            Return IsTurnOverOperation(type) OrElse type = GDeclaration.EOperation.EType_CancelSale OrElse type = GDeclaration.EOperation.EType_CancelOrderSale OrElse
+                type = GDeclaration.EOperation.CuponCancel OrElse type = GDeclaration.EOperation.TicketReject OrElse type = GDeclaration.EOperation.CuponReject
+        End Function
+
+        ''' <summary>The sales taken back (their amounts count against the turnover).</summary>
+        Public Function IsCancelOperation(ByVal type As GDeclaration.EOperation) As Boolean
+            Select Case type
+                Case GDeclaration.EOperation.EType_CancelSale, GDeclaration.EOperation.EType_CancelOrderSale, GDeclaration.EOperation.CuponCancel, GDeclaration.EOperation.EType_VoucherSaleCancel, GDeclaration.EOperation.EType_CreditVoucherSaleCancel
+                    Return True
+            End Select
+            Return False
         End Function
 
         ''' <summary>A ticket given with a main sale: it names the main sale (MainInternalRef).</summary>
@@ -268,6 +442,7 @@ Namespace GSale
             state.Status = CShort(Number(rs.Fields("Status").Value))
             state.NumFirstTicket = CInt(Number(rs.Fields("NumFirstTicket").Value))
             state.NumLastTicket = CInt(Number(rs.Fields("NumLastTicket").Value))
+            state.FilePath = path
             Return shiftDB
         End Function
 

@@ -1,5 +1,81 @@
--- Online-order database GDta.mdb (data source GDta): the orders integrated into the accounts, as the
--- DTA order check reads them. DTA1 (60) is accounted for 40 only; DTA2 (40) is in the clients' orders.
-CREATE TABLE IntegrationOrder (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, ConfirmationNumber varchar(20) COLLATE NOCASE NOT NULL, AccountingDate datetime,
-  TotalAmount decimal(18,2) NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, ConfirmationNumber));
-INSERT INTO IntegrationOrder VALUES ('01', 'DTA1', '2025-01-15 00:00:00', 60), ('01', 'DTA2', '2025-01-15 00:00:00', 40);
+-- Online-order database GDta.mdb (data source GDta): what the online sale channel (DTA) hands over and
+-- what the integration (001) writes back. An order is pending while its AccountingDate is null; the
+-- integration sets it. IntegrationOrder (the DTA order check, 007) is the integrated orders.
+-- Codes (GDta.GDeclaration): OrderItem.OperationType 0 sale, 1 cancellation; IntegrationStatus 0 not
+-- integrated, 1 integrated; OrderItemType 0 ticket item, 1 group item; Config.ACType 0 none, 1 370,
+-- 2 HS2; attribute Type 0 text, 1 picture; Contact.ContactType B2C, B2B or other; Gender 0 male,
+-- 1 female; TicketItem.IdentificationType 0 serial number, 1 coupled by number, 2 none (no data carrier).
+CREATE TABLE Config (CompanyCode varchar(5) COLLATE NOCASE NOT NULL PRIMARY KEY, SaleTimeLimit datetime, B2CPaymentTypeCompanyCode varchar(5) COLLATE NOCASE,
+  B2CPaymentTypeCode varchar(5) COLLATE NOCASE, B2CPaymentMoreInfoCode varchar(5) COLLATE NOCASE, ACType smallint NOT NULL DEFAULT 0,
+  OrderPaymentTypeCompanyCode varchar(5) COLLATE NOCASE, OrderPaymentTypeCode varchar(5) COLLATE NOCASE);
+CREATE TABLE Partner (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(10) COLLATE NOCASE NOT NULL, CashDeskCode varchar(5) COLLATE NOCASE,
+  UserCode varchar(5) COLLATE NOCASE, Anonymous_CompanyCode varchar(5) COLLATE NOCASE, Anonymous_ContactID varchar(20) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE Contract (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(10) COLLATE NOCASE NOT NULL, CashDeskModelCode varchar(5) COLLATE NOCASE,
+  PRIMARY KEY (CompanyCode, Code));
+CREATE TABLE PartnerContract (Partner_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Partner_Code varchar(10) COLLATE NOCASE NOT NULL,
+  Contract_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Contract_Code varchar(10) COLLATE NOCASE NOT NULL,
+  PRIMARY KEY (Partner_CompanyCode, Partner_Code, Contract_CompanyCode, Contract_Code));
+CREATE TABLE PartnerB2B (Partner_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Partner_Code varchar(10) COLLATE NOCASE NOT NULL, B2BCode varchar(20) COLLATE NOCASE NOT NULL,
+  ContractCustomer_CompanyCode varchar(5) COLLATE NOCASE, ContractCustomer_Code varchar(5) COLLATE NOCASE, PayOnCredit bit NOT NULL DEFAULT 0,
+  PRIMARY KEY (Partner_CompanyCode, Partner_Code, B2BCode));
+CREATE TABLE PublishedTicket (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, InternalRef int NOT NULL, Contract_CompanyCode varchar(5) COLLATE NOCASE NOT NULL,
+  Contract_Code varchar(10) COLLATE NOCASE NOT NULL, ProductID varchar(20) COLLATE NOCASE NOT NULL, ConsumerCategoryID varchar(20) COLLATE NOCASE NOT NULL,
+  PriceCategoryID varchar(20) COLLATE NOCASE NOT NULL, PriceGroupCompanyCode varchar(5) COLLATE NOCASE, PriceGroupCode varchar(5) COLLATE NOCASE,
+  TicketCompanyCode varchar(5) COLLATE NOCASE, TicketCode varchar(5) COLLATE NOCASE, TicketMinUnit smallint NOT NULL DEFAULT 1, TicketUsage smallint NOT NULL DEFAULT 1,
+  IsControlled bit NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, InternalRef));
+CREATE TABLE PublishedProperty (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PublishedTicket_InternalRef int NOT NULL, PKey varchar(20) COLLATE NOCASE NOT NULL,
+  PValue varchar(50), PRIMARY KEY (CompanyCode, PublishedTicket_InternalRef, PKey));
+CREATE TABLE [370WebCashDesk] (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, ID int NOT NULL, ClientID varchar(20), PRIMARY KEY (CompanyCode, ID));
+CREATE TABLE Contact (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, ContactID varchar(20) COLLATE NOCASE NOT NULL, ContactType varchar(5) COLLATE NOCASE,
+  UpdateNeeded bit NOT NULL DEFAULT 0, ClientCode varchar(10) COLLATE NOCASE, DTAContactID varchar(20), FirstName varchar(50), LastName varchar(50),
+  Gender smallint NOT NULL DEFAULT 0, BirthDate datetime, MobilePhone varchar(30), Phone varchar(30), EMail varchar(80), AcceptsMailing bit NOT NULL DEFAULT 0,
+  Photo blob, ContractCustomer_CompanyCode varchar(5) COLLATE NOCASE, ContractCustomer_Code varchar(5) COLLATE NOCASE, PayOnCredit bit NOT NULL DEFAULT 0,
+  PRIMARY KEY (CompanyCode, ContactID));
+CREATE TABLE ContactAttribute (Contact_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Contact_ContactID varchar(20) COLLATE NOCASE NOT NULL,
+  AKey varchar(30) COLLATE NOCASE NOT NULL, StringValue varchar(255), PRIMARY KEY (Contact_CompanyCode, Contact_ContactID, AKey));
+CREATE TABLE Address (Contact_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Contact_ContactID varchar(20) COLLATE NOCASE NOT NULL, AddressID int NOT NULL,
+  FirstAddress varchar(50), SecondAddress varchar(50), ThirdAddress varchar(50), FourthAddress varchar(50), Region varchar(50), PostalCode varchar(10),
+  City varchar(50), Country varchar(5), PRIMARY KEY (Contact_CompanyCode, Contact_ContactID, AddressID));
+CREATE TABLE [Order] (InternalRef varchar(36) COLLATE NOCASE NOT NULL PRIMARY KEY, OrderID varchar(20), ConfirmationNumber varchar(20) COLLATE NOCASE,
+  VoucherNumber varchar(20), Contract_CompanyCode varchar(5) COLLATE NOCASE, Contract_Code varchar(10) COLLATE NOCASE, Partner_CompanyCode varchar(5) COLLATE NOCASE,
+  Partner_Code varchar(10) COLLATE NOCASE, TicketSellerID varchar(20) COLLATE NOCASE, Contact_CompanyCode varchar(5) COLLATE NOCASE,
+  Contact_ContactID varchar(20) COLLATE NOCASE, PaymentTransactionCode varchar(30), OrderDate datetime, InsertDate datetime, AccountingDate datetime,
+  TotalAmount decimal(18,2) NOT NULL DEFAULT 0);
+CREATE TABLE OrderAttribute (Order_InternalRef varchar(36) COLLATE NOCASE NOT NULL, AKey varchar(30) COLLATE NOCASE NOT NULL, Type smallint NOT NULL DEFAULT 0,
+  StringValue varchar(255), ImageValue blob, PRIMARY KEY (Order_InternalRef, AKey));
+CREATE TABLE OrderItem (Order_InternalRef varchar(36) COLLATE NOCASE NOT NULL, OrderItemID varchar(20) COLLATE NOCASE NOT NULL, MainOrderItemID varchar(20) NOT NULL DEFAULT '0',
+  Contact_CompanyCode varchar(5) COLLATE NOCASE, Contact_ContactID varchar(20) COLLATE NOCASE, ProductID varchar(20) COLLATE NOCASE, ConsumerCategoryID varchar(20) COLLATE NOCASE,
+  PriceCategoryID varchar(20) COLLATE NOCASE, ValidityStartDate datetime, TicketPrice float NOT NULL DEFAULT 0, Quantity int NOT NULL DEFAULT 1,
+  CanceledQuantity int NOT NULL DEFAULT 0, CurrencyCode varchar(5) COLLATE NOCASE, IsDepotTicket bit NOT NULL DEFAULT 0, OperationType smallint NOT NULL DEFAULT 0,
+  OrderType smallint NOT NULL DEFAULT 0, OrderItemType smallint NOT NULL DEFAULT 0, IntegrationStatus smallint NOT NULL DEFAULT 0, ReservationNumber varchar(30),
+  SuccessfulFlag bit NOT NULL DEFAULT 1, ErrorCode int NOT NULL DEFAULT 0, ErrorMessage varchar(255), PRIMARY KEY (Order_InternalRef, OrderItemID));
+CREATE TABLE OrderItemAttribute (Order_InternalRef varchar(36) COLLATE NOCASE NOT NULL, OrderItemID varchar(20) COLLATE NOCASE NOT NULL, AKey varchar(30) COLLATE NOCASE NOT NULL,
+  Type smallint NOT NULL DEFAULT 0, StringValue varchar(255), ImageValue blob, PRIMARY KEY (Order_InternalRef, OrderItemID, AKey));
+CREATE TABLE TicketItem (Order_InternalRef varchar(36) COLLATE NOCASE NOT NULL, OrderItemID varchar(20) COLLATE NOCASE NOT NULL, TicketItemID varchar(20) COLLATE NOCASE NOT NULL,
+  Contact_CompanyCode varchar(5) COLLATE NOCASE, Contact_ContactID varchar(20) COLLATE NOCASE, IntegrationStatus smallint NOT NULL DEFAULT 0, IsCanceled bit NOT NULL DEFAULT 0,
+  TicketNumber int NOT NULL DEFAULT 0, Identification varchar(30), IdentificationType smallint NOT NULL DEFAULT 0, ReservationNumber varchar(30),
+  ACReservationNumber varchar(30), PermissionSerialNumber varchar(30), ACPermissionSerialNumber varchar(30), ErrorCode int NOT NULL DEFAULT 0, ErrorMessage varchar(255),
+  PRIMARY KEY (Order_InternalRef, TicketItemID));
+CREATE TABLE TicketItemAttribute (Order_InternalRef varchar(36) COLLATE NOCASE NOT NULL, TicketItemID varchar(20) COLLATE NOCASE NOT NULL, AKey varchar(30) COLLATE NOCASE NOT NULL,
+  Type smallint NOT NULL DEFAULT 0, StringValue varchar(255), ImageValue blob, PRIMARY KEY (Order_InternalRef, TicketItemID, AKey));
+CREATE VIEW IntegrationOrder AS SELECT Contract_CompanyCode AS CompanyCode, ConfirmationNumber, AccountingDate, TotalAmount FROM [Order] WHERE AccountingDate IS NOT NULL;
+-- Company 01 sells online through partner WEB (cash desk C1, user ADMIN) its contract SKI (cash desk model M1): a day pass,
+-- adult, paid by card (CASH); orders are integrated up to the day before at 18:00.
+INSERT INTO Config VALUES ('01', '1899-12-30 18:00:00', '01', 'CASH', NULL, 0, '01', 'CASH');
+INSERT INTO Partner VALUES ('01', 'WEB', 'C1', 'ADMIN', '01', 'ANON');
+INSERT INTO Contract VALUES ('01', 'SKI', 'M1');
+INSERT INTO PartnerContract VALUES ('01', 'WEB', '01', 'SKI');
+INSERT INTO PublishedTicket VALUES ('01', 1, '01', 'SKI', 'DAYPASS', 'ADULT', 'STD', '01', 'ADULT', '01', 'DAY', 1, 1, 0);
+INSERT INTO Contact (CompanyCode, ContactID, ContactType, UpdateNeeded, DTAContactID, FirstName, LastName, Gender, BirthDate, EMail, AcceptsMailing) VALUES
+  ('01', 'ANON', 'ANON', 0, NULL, NULL, 'Anonymous', 0, NULL, NULL, 0),
+  ('01', 'WB000001', 'B2C', 1, 'D-1', 'Anna', 'Berg', 1, '1990-04-02 00:00:00', 'anna.berg@example.org', 1);
+INSERT INTO Address VALUES ('01', 'WB000001', 1, 'Hauptstrasse 1', NULL, NULL, NULL, NULL, '6020', 'Innsbruck', 'AT');
+-- DTA1 (60) and DTA2 (40) were integrated on 15 January 2025 (the DTA order check: DTA1 is accounted for 40 only, DTA2 is in
+-- the clients' orders); DTA3 (two day passes for Anna Berg, 2 x 35) is pending.
+INSERT INTO [Order] VALUES ('O-DTA1', '1', 'DTA1', NULL, '01', 'SKI', '01', 'WEB', NULL, '01', 'ANON', NULL, '2025-01-14 10:00:00', '2025-01-14 10:00:00', '2025-01-15 00:00:00', 60),
+  ('O-DTA2', '2', 'DTA2', NULL, '01', 'SKI', '01', 'WEB', NULL, '01', 'ANON', NULL, '2025-01-14 11:00:00', '2025-01-14 11:00:00', '2025-01-15 00:00:00', 40),
+  ('O-DTA3', '3', 'DTA3', NULL, '01', 'SKI', '01', 'WEB', NULL, '01', 'WB000001', 'PAY-3', '2025-01-16 09:00:00', '2025-01-16 09:00:00', NULL, 70);
+INSERT INTO OrderItem (Order_InternalRef, OrderItemID, MainOrderItemID, Contact_CompanyCode, Contact_ContactID, ProductID, ConsumerCategoryID, PriceCategoryID,
+  ValidityStartDate, TicketPrice, Quantity, CurrencyCode) VALUES ('O-DTA3', '31', '0', '01', 'WB000001', 'DAYPASS', 'ADULT', 'STD', '2025-01-20 00:00:00', 35, 2, 'EUR');
+INSERT INTO TicketItem (Order_InternalRef, OrderItemID, TicketItemID, Contact_CompanyCode, Contact_ContactID, Identification) VALUES
+  ('O-DTA3', '31', '311', '01', 'WB000001', '01-1234-5678'), ('O-DTA3', '31', '312', '01', 'WB000001', '01-1234-5679');
