@@ -5,6 +5,7 @@ Namespace GData
     ''' <summary>A currency of GData (table Currency): its code, its alphabetic code and label.</summary>
     Public Class GCurrency
 
+        Public CompanyCode As New GBString
         Public Code As New GBString
         Public CodeAlpha As New GBString
         Public Label As New GBString

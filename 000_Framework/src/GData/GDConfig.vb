@@ -8,6 +8,7 @@ Namespace GData
         Public StartDate As New GBDate
         Public EndDate As New GBDate
         Public TermPayment_Code As New GBString
+        Public TermPayment_CompanyCode As New GBString
         Public UseControlTicketNumber As New GBBoolean
 
         ''' <summary>Writes the period back to Config; in one transaction when GCommit is set.</summary>

@@ -183,6 +183,7 @@ Namespace GData
                     config.StartDate.SQLToVB(rows.Rows(0)("StartDate"))
                     config.EndDate.SQLToVB(rows.Rows(0)("EndDate"))
                     config.TermPayment_Code.SQLToVB(rows.Rows(0)("TermPayment_Code"))
+                    If rows.Columns.Contains("TermPayment_CompanyCode") Then config.TermPayment_CompanyCode.SQLToVB(rows.Rows(0)("TermPayment_CompanyCode"))
                     If rows.Columns.Contains("UseControlTicketNumber") Then config.UseControlTicketNumber.SQLToVB(rows.Rows(0)("UseControlTicketNumber"))
                 End If
                 Return config
@@ -290,6 +291,8 @@ Namespace GData
                 Dim v As Object = f.GetValue(item)
                 If v IsNot Nothing AndAlso v.GetType().GetMethod("SQLToVB") IsNot Nothing Then
                     CallByName(v, "SQLToVB", CallType.Method, row(c))
+                ElseIf f.FieldType.IsEnum AndAlso Not IsDBNull(row(c)) Then
+                    f.SetValue(item, [Enum].ToObject(f.FieldType, System.Convert.ToInt32(row(c))))
                 ElseIf Not IsDBNull(row(c)) Then
                     f.SetValue(item, System.Convert.ChangeType(row(c), f.FieldType))
                 End If
@@ -346,6 +349,42 @@ Namespace GData
                 Return currency
             End Get
         End Property
+
+        ' ---- what the online sales (001) read ---------------------------------------------
+
+        Public Function FindUnit(ByVal companyCode As GBString, ByVal code As GBString, ByRef unit As GUnit) As Boolean
+            unit = New GUnit
+            Return Fill(GDataProxy.Find("Unit", "CompanyCode", companyCode, "Code", code), unit)
+        End Function
+
+        Public Function FindCashDeskModel(ByVal companyCode As GBString, ByVal code As GBString, ByRef model As GCashDeskModel) As Boolean
+            model = New GCashDeskModel
+            Return Fill(GDataProxy.Find("CashDeskModel", "CompanyCode", companyCode, "Code", code), model)
+        End Function
+
+        ''' <summary>The currency whose ISO code (Currency.CodeAlpha) is iso; False when there is none.</summary>
+        Public Function FindCurrencyByCodeIso(ByVal iso As GBString, ByRef currency As GCurrency) As Boolean
+            currency = New GCurrency
+            Return Fill(GDataProxy.Find("Currency", "CodeAlpha", iso), currency)
+        End Function
+
+        ''' <summary>The ticket of that code and unit as the price group sells it (table PGTicket); False when the group does not sell it.</summary>
+        Public Function FindTicketInPG(ByVal pgCompanyCode As GBString, ByVal pgCode As GBString, ByVal companyCode As GBString, ByVal code As GBString, ByVal minUnit As Short, ByRef ticket As GTicket) As Boolean
+            Dim rows As DataTable = Query("SELECT t.* FROM Ticket t INNER JOIN PGTicket p ON p.Ticket_CompanyCode = t.CompanyCode AND p.Ticket_Code = t.Code AND p.Ticket_MinUnit = t.MinUnit " &
+                "WHERE p.PriceGroup_CompanyCode=@p0 AND p.PriceGroup_Code=@p1 AND t.CompanyCode=@p2 AND t.Code=@p3 AND t.MinUnit=@p4 ORDER BY t.Usage", pgCompanyCode.Value, pgCode.Value, companyCode.Value, code.Value, minUnit)
+            If rows Is Nothing OrElse rows.Rows.Count = 0 Then Return False
+            ticket = New GTicket
+            Return Fill(rows.Rows(0), ticket)
+        End Function
+
+        ''' <summary>The rate of the tax on that day: the rate of its latest start date not after the day (table Tax); False when none.</summary>
+        Public Function FindTaxRate(ByVal companyCode As GBString, ByVal code As GBString, ByVal day As GBDate, ByRef rate As GBDouble) As Boolean
+            Dim rows As DataTable = Query("SELECT Rate FROM Tax WHERE CompanyCode=@p0 AND Code=@p1 AND StartDate<=@p2 ORDER BY StartDate DESC", companyCode.Value, code.Value, day.Value.ToString("yyyy-MM-dd HH:mm:ss"))
+            If rows Is Nothing OrElse rows.Rows.Count = 0 Then Return False
+            If rate Is Nothing Then rate = New GBDouble
+            rate.SQLToVB(rows.Rows(0)("Rate"))
+            Return True
+        End Function
 
     End Class
 

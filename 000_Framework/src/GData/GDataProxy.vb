@@ -31,6 +31,13 @@ Namespace GData
             Return Find("PaymentType", "CompanyCode", companyCode, "Code", code)
         End Function
 
+        ''' <summary>The payment type of that code and company; Nothing when there is none.</summary>
+        Public Shared Function GetPaymentType(ByVal key As GCodeAndCompany) As GPaymentType
+            Dim type As New GPaymentType
+            If Not GDGlobal.Fill(Find("PaymentType", "CompanyCode", key.CompanyCode, "Code", key.Code), type) Then Return Nothing
+            Return type
+        End Function
+
         Public Shared Function GetTicket(ByVal companyCode As GBString, ByVal code As GBString, ByVal usage As Integer) As GTicket
             Dim ticket As New GTicket
             If Not GDGlobal.Fill(Find("Ticket", "CompanyCode", companyCode, "Code", code, "Usage", usage), ticket) Then Return Nothing

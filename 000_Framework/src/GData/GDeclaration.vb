@@ -53,6 +53,32 @@ Namespace GData
         ''' <summary>The reference units a unit counts in (Unit.RefUnit).</summary>
         Public Enum ERefUnit
             USIdentic = 0
+            Undefined = 0
+            eDay = 1
+            eHalfDay = 2
+            eHour = 3
+            eMinute = 4
+            eParcours = 5
+            eMonth = 6
+            eWeek = 7
+            eYear = 8
+        End Enum
+
+        ''' <summary>How a ticket's end of validity is found (Ticket.ValidityDateType): from its unit, from its duration, or the season's end (or a fixed date).</summary>
+        Public Enum EValidityDateMode
+            RefUnit = 0
+            Duration = 1
+            Season = 2
+        End Enum
+
+        ''' <summary>The kind of a client's card (BadgeHisto.CardType): MilesNCash collects miles.</summary>
+        Public Enum ECardType
+            MilesNCash = 1
+        End Enum
+
+        ''' <summary>How a ticket is linked to another in a price group (PGLinkTicket.LinkType).</summary>
+        Public Enum ELinkTicketType
+            ELT_Transportation = 0
         End Enum
 
         ''' <summary>The kind of a currency.</summary>
@@ -75,6 +101,7 @@ Namespace GData
         ''' <summary>The kind of an extra information (MoreInfo.MIType).</summary>
         Public Enum EMoreInfoType
             EMITFree = 0
+            EMIT_PictureMoreInfo = 1
         End Enum
 
     End Module

@@ -61,3 +61,55 @@ CREATE TABLE PeriodType (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Calenda
   Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Calendar_Type, Calendar_Code, Code));
 INSERT INTO Period (CompanyCode, Code, Label, StartDate, EndDate, Calendar_Type, Calendar_Code, PeriodType_Code) VALUES ('01', 'JAN25', 'January 2025', '2025-01-01 00:00:00', '2025-01-31 23:59:59', 0, 'C1', 'M01');
 INSERT INTO PeriodType VALUES ('01', 0, 'C1', 'M01', 'January');
+-- what the online sales (001) read: a ticket's tax, unit, validity and printing; the units; the taxes' rates by date;
+-- the tickets a price group sells, the more infos and tickets linked to them there; the more infos; the cash desk models
+-- (pick-up points); the info lists' items (CTYPE: the client types); the term payment's company; a contract customer's order entry;
+-- the miles a loyalty card's management model gives per ticket
+ALTER TABLE Ticket ADD COLUMN Tax_CompanyCode varchar(5) COLLATE NOCASE;
+ALTER TABLE Ticket ADD COLUMN TaxCode varchar(5) COLLATE NOCASE;
+ALTER TABLE Ticket ADD COLUMN Unit_CompanyCode varchar(5) COLLATE NOCASE;
+ALTER TABLE Ticket ADD COLUMN Unit_Code varchar(5) COLLATE NOCASE;
+ALTER TABLE Ticket ADD COLUMN ValidityDateType int NOT NULL DEFAULT 0;
+ALTER TABLE Ticket ADD COLUMN Duration float NOT NULL DEFAULT 0;
+ALTER TABLE Ticket ADD COLUMN DurationUnit int NOT NULL DEFAULT 0;
+ALTER TABLE Ticket ADD COLUMN EndSeason bit NOT NULL DEFAULT 0;
+ALTER TABLE Ticket ADD COLUMN ValidityDate datetime;
+ALTER TABLE Ticket ADD COLUMN Printable bit NOT NULL DEFAULT 1;
+UPDATE Ticket SET Tax_CompanyCode = '01', TaxCode = 'VAT', Unit_CompanyCode = '01', Unit_Code = 'D' WHERE Code = 'DAY';
+CREATE TABLE Unit (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE,
+  NumberOfRefUnit float NOT NULL DEFAULT 1, RefUnit int NOT NULL DEFAULT 1, PRIMARY KEY (CompanyCode, Code));
+INSERT INTO Unit VALUES ('01', 'D', 'Day', 1, 1);
+CREATE TABLE Tax (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, StartDate datetime NOT NULL, Rate float NOT NULL DEFAULT 0,
+  PRIMARY KEY (CompanyCode, Code, StartDate));
+INSERT INTO Tax VALUES ('01', 'VAT', '2024-01-01 00:00:00', 7.7), ('01', 'VAT', '2025-01-01 00:00:00', 8.1);
+CREATE TABLE PGTicket (PriceGroup_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PriceGroup_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Ticket_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Ticket_Code varchar(5) COLLATE NOCASE NOT NULL, Ticket_MinUnit smallint NOT NULL DEFAULT 1,
+  PRIMARY KEY (PriceGroup_CompanyCode, PriceGroup_Code, Ticket_CompanyCode, Ticket_Code, Ticket_MinUnit));
+INSERT INTO PGTicket VALUES ('01', 'ADULT', '01', 'DAY', 1);
+CREATE TABLE MoreInfo (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE,
+  MIType int NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, Code));
+INSERT INTO MoreInfo VALUES ('01', 'NAME', 'Name', 0), ('01', 'PHOTO', 'Photo', 1);
+CREATE TABLE PGTicketMoreInfo (PriceGroup_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PriceGroup_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Ticket_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Ticket_Code varchar(5) COLLATE NOCASE NOT NULL, Ticket_MinUnit smallint NOT NULL DEFAULT 1,
+  MoreInfo_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, MoreInfo_Code varchar(5) COLLATE NOCASE NOT NULL, SortOrder int NOT NULL DEFAULT 0,
+  Mandatory bit NOT NULL DEFAULT 0, FromClient bit NOT NULL DEFAULT 0, ValidFrom datetime, ValidTo datetime,
+  PRIMARY KEY (PriceGroup_CompanyCode, PriceGroup_Code, Ticket_CompanyCode, Ticket_Code, Ticket_MinUnit, MoreInfo_CompanyCode, MoreInfo_Code));
+INSERT INTO PGTicketMoreInfo VALUES ('01', 'ADULT', '01', 'DAY', 1, '01', 'NAME', 1, 0, 1, NULL, NULL);
+CREATE TABLE PGLinkTicket (PriceGroup_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, PriceGroup_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Ticket_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Ticket_Code varchar(5) COLLATE NOCASE NOT NULL, Ticket_MinUnit smallint NOT NULL DEFAULT 1,
+  Linked_CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Linked_Code varchar(5) COLLATE NOCASE NOT NULL, Linked_MinUnit smallint NOT NULL DEFAULT 1,
+  LinkType int NOT NULL DEFAULT 0, SeparateSale bit NOT NULL DEFAULT 0, IsInList bit NOT NULL DEFAULT 0, LinkInCascade bit NOT NULL DEFAULT 0,
+  DurationType smallint NOT NULL DEFAULT 0, IsActuallySeparate bit NOT NULL DEFAULT 0, PriceIsForDepositPart bit NOT NULL DEFAULT 0,
+  PRIMARY KEY (PriceGroup_CompanyCode, PriceGroup_Code, Ticket_CompanyCode, Ticket_Code, Ticket_MinUnit, Linked_CompanyCode, Linked_Code, Linked_MinUnit));
+CREATE TABLE CashDeskModel (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE,
+  PRIMARY KEY (CompanyCode, Code));
+INSERT INTO CashDeskModel VALUES ('01', 'M1', 'Ticket office');
+CREATE TABLE InfoListItem (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, InfoList_Code varchar(10) COLLATE NOCASE NOT NULL, Code varchar(10) COLLATE NOCASE NOT NULL,
+  Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, InfoList_Code, Code));
+INSERT INTO InfoListItem VALUES ('01', 'CTYPE', 'PRIV', 'Private'), ('01', 'CTYPE', 'PRO', 'Professional');
+ALTER TABLE Config ADD COLUMN TermPayment_CompanyCode varchar(5) COLLATE NOCASE;
+UPDATE Config SET TermPayment_CompanyCode = '01';
+ALTER TABLE ContractCustomer ADD COLUMN OrderEntry bit NOT NULL DEFAULT 0;
+CREATE TABLE LoyaltyRule (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, ManagementModel varchar(10) COLLATE NOCASE NOT NULL, Ticket_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Ticket_MinUnit smallint NOT NULL DEFAULT 1, Miles int NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, ManagementModel, Ticket_Code, Ticket_MinUnit));
+INSERT INTO LoyaltyRule VALUES ('01', 'MILES', 'DAY', 1, 10);
