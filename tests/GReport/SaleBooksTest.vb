@@ -102,7 +102,7 @@ Public Class SaleBooksTest
         Assert.True(GReport.GReportTicketDetailList.Make(Company(), "SELECT T.CompanyCode, T.Code, T.MinUnit, T.MaxUnit, T.Label, G.Label AS PriceGroupLabel, P.* FROM Ticket T, PriceGroupTicket P, PriceGroup G" &
             " WHERE P.CompanyCode = T.CompanyCode AND P.Ticket_Code = T.Code AND P.Ticket_MinUnit = T.MinUnit AND G.CompanyCode = P.PriceGroup_CompanyCode AND G.Code = P.PriceGroup_Code"), GB.Error.ToString())
         ' the tariff's default support first (starred), then its other supports, its printing formats and extra informations
-        Assert.Equal({"DAY|ADULT|Adult|VAT|CARD *" & vbCrLf & "PAPER" & vbCrLf & "|F1" & vbCrLf & "|MCOWN" & vbCrLf},
+        Assert.Equal({"DAY|ADULT|Adult|VAT|CARD *" & vbCrLf & "PAPER" & vbCrLf & "|F1" & vbCrLf & "|MCOWN" & vbCrLf & "NAME" & vbCrLf},
                      Report.Rows("SELECT Ticket_Code, PriceGroup_Code, PriceGroup_Label, TaxCode, PSupports, PFormats, MoreInfos FROM TicketDetailList"))
         GReport.GReportTicketDetailList.Edit(Company(), GUI.GReportViewer.DestinationEnum.eFile, "Tariffs", GB.G7Path & "\DesignReport\TicketDetailList.rpt", New List(Of String) From {"FTitle='Tariffs'"})
         Dim printed = Report.Printed("TicketDetailList")

@@ -137,3 +137,28 @@ INSERT INTO CashDeskModelPaper VALUES ('01', 'M1', 'P1', 100);
 -- the more infos a sale can carry (the term book's room number)
 CREATE TABLE IF NOT EXISTS MoreInfo (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
 INSERT INTO MoreInfo (CompanyCode, Code, Label) VALUES ('01', 'ROOM', 'Room');
+-- what the online sales (001) read: the more infos linked to a ticket in a price group, in order, mandatory or filled from the client, and
+-- their days (the client's name); how tickets are linked there; the more infos' kinds (MIType: a photo is 1); the info lists' items (CTYPE: the
+-- client types); the term payment's company; a contract customer's order entry; the miles a loyalty card's management model gives per ticket
+ALTER TABLE PriceGroupTicketMoreInfo ADD COLUMN SortOrder int NOT NULL DEFAULT 0;
+ALTER TABLE PriceGroupTicketMoreInfo ADD COLUMN Mandatory bit NOT NULL DEFAULT 0;
+ALTER TABLE PriceGroupTicketMoreInfo ADD COLUMN FromClient bit NOT NULL DEFAULT 0;
+ALTER TABLE PriceGroupTicketMoreInfo ADD COLUMN ValidFrom datetime;
+ALTER TABLE PriceGroupTicketMoreInfo ADD COLUMN ValidTo datetime;
+INSERT INTO PriceGroupTicketMoreInfo VALUES ('01', 'ADULT', 'DAY', 1, '01', 'NAME', 1, 0, 1, NULL, NULL);
+ALTER TABLE PriceGroupLinkTicket ADD COLUMN LinkType int NOT NULL DEFAULT 0;
+ALTER TABLE PriceGroupLinkTicket ADD COLUMN SeparateSale bit NOT NULL DEFAULT 0;
+ALTER TABLE PriceGroupLinkTicket ADD COLUMN IsInList bit NOT NULL DEFAULT 0;
+ALTER TABLE PriceGroupLinkTicket ADD COLUMN LinkInCascade bit NOT NULL DEFAULT 0;
+ALTER TABLE PriceGroupLinkTicket ADD COLUMN DurationType smallint NOT NULL DEFAULT 0;
+ALTER TABLE PriceGroupLinkTicket ADD COLUMN IsActuallySeparate bit NOT NULL DEFAULT 0;
+ALTER TABLE PriceGroupLinkTicket ADD COLUMN PriceIsForDepositPart bit NOT NULL DEFAULT 0;
+ALTER TABLE MoreInfo ADD COLUMN MIType int NOT NULL DEFAULT 0;
+INSERT INTO MoreInfo (CompanyCode, Code, Label, MIType) VALUES ('01', 'NAME', 'Name', 0), ('01', 'PHOTO', 'Photo', 1);
+INSERT INTO InfoListItem VALUES ('01', 'CTYPE', 'PRIV', 'Private'), ('01', 'CTYPE', 'PRO', 'Professional');
+ALTER TABLE Config ADD COLUMN TermPayment_CompanyCode varchar(5) COLLATE NOCASE;
+UPDATE Config SET TermPayment_CompanyCode = '01';
+ALTER TABLE ContractCustomer ADD COLUMN OrderEntry bit NOT NULL DEFAULT 0;
+CREATE TABLE LoyaltyRule (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, ManagementModel varchar(10) COLLATE NOCASE NOT NULL, Ticket_Code varchar(5) COLLATE NOCASE NOT NULL,
+  Ticket_MinUnit smallint NOT NULL DEFAULT 1, Miles int NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, ManagementModel, Ticket_Code, Ticket_MinUnit));
+INSERT INTO LoyaltyRule VALUES ('01', 'MILES', 'DAY', 1, 10);
