@@ -40,7 +40,7 @@ Public Class FreeBookTest
             Dim g = ESaleBookGrpCriteria.ESBGCUser
             Assert.True(book.Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
                                   Report.Day("2025-01-01"), Report.Day("2025-01-31"), Nothing, g, g, g, True, True, Report.Bar()), GB.Error.ToString())
-            Assert.Equal({"ADMIN|DAY01|103|1|STAFF"}, Report.Rows("SELECT Col1, Ticket, NumTicket, InfoQte, Info FROM FreeBook"))
+            Assert.Equal({"ADMIN|DAY01|103|1|STAFF|Staff"}, Report.Rows("SELECT Col1, Ticket, NumTicket, InfoQte, Info, InfoLabel FROM FreeBook"))
             book.Header(company, "01", Nothing, Nothing, Report.Crit("ADMIN"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
                         Report.Day("2025-01-01"), Report.Day("2025-01-31"), Nothing)
             book.Edit(company, GUI.GReportViewer.DestinationEnum.eFile, g, g, g, New GBString("01"), True, True, New GBString(""), Nothing, EGraphicType.EGTNone)

@@ -59,7 +59,7 @@ Public Class SessionReportsTest
 
             Dim free As New GReport.GReportSFreeBook
             Assert.False(free.Make(company, True))
-            Assert.Equal({"DAY1|4|1|STAFF"}, Report.Rows("SELECT Ticket, NumTicket, InfoQte, Info FROM RSFreeBook"))
+            Assert.Equal({"DAY1|4|1|STAFF|Staff"}, Report.Rows("SELECT Ticket, NumTicket, InfoQte, Info, InfoLabel FROM RSFreeBook"))
             free.Edit(company, E, New GBString("01"), "Free", True)
             Assert.Contains("ADULT | DAY1 | Day pass | 4 | 1 | STAFF", Report.Printed("SFreeBookDetailedNoInfo"))
             Dim frees As New List(Of GReport.GRSFreeBook)

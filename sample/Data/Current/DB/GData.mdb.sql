@@ -73,7 +73,7 @@ INSERT INTO Period (CompanyCode, Code, Label, StartDate, EndDate, Calendar_Type,
 INSERT INTO PeriodType VALUES ('01', 0, 'C1', 'M01', 'January');
 -- the sale books (007): the day pass's unit D (a day) and its validity D/1 (one day), each counting one reference unit (RefUnit 0: a skier-day);
 -- its product and customer types; the VAT (Tax, and its rate over time in TaxPeriod); the administrator's start cash, watched;
--- the extra informations (MoreInfo) asked at payment (COUNT, from the info list CNT of counters) and at sale (MCOWN, the card's issuer)
+-- the extra informations (MoreInfo) asked at payment (COUNT, from the info list CNT of counters) and at sale (MCOWN, the card's issuer); the free reasons' list (FREE)
 ALTER TABLE Ticket ADD COLUMN Unit_CompanyCode varchar(5) COLLATE NOCASE;
 ALTER TABLE Ticket ADD COLUMN Unit_Code varchar(5) COLLATE NOCASE;
 ALTER TABLE Ticket ADD COLUMN ProductType_CompanyCode varchar(5) COLLATE NOCASE;
@@ -103,7 +103,7 @@ CREATE TABLE MoreInfo (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varc
 CREATE TABLE InfoListItem (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, InfoList_Code varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL,
   Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, InfoList_Code, Code));
 INSERT INTO MoreInfo VALUES ('01', 'COUNT', 'Counter', 'CNT'), ('01', 'MCOWN', 'Card issuer', NULL);
-INSERT INTO InfoListItem VALUES ('01', 'CNT', 'A', 'Counter A');
+INSERT INTO InfoListItem VALUES ('01', 'CNT', 'A', 'Counter A'), ('01', 'FREE', 'STAFF', 'Staff');
 -- the tariff list (007's ticket detail list): a ticket's unit range (MinUnit..MaxUnit); the day pass's tariff in price group ADULT (PriceGroupTicket),
 -- the extra information asked when it is sold, its printing format and its ticket supports (the default one on the tariff, another one listed)
 ALTER TABLE Ticket ADD COLUMN MaxUnit smallint NOT NULL DEFAULT 1;
