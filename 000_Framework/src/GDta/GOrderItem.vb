@@ -33,7 +33,8 @@ Namespace GDta
         Public OrderItemType As OrderItemTypeEnum
         Public IntegrationStatus As GDeclaration.EIntegrationStatus
         Public ReservationNumber As New GBString
-        Public SuccessfulFlag As Boolean
+        ''' <summary>The channel delivered the item (column SuccessfulFlag); an item made in memory is, until told otherwise.</summary>
+        Public SuccessfulFlag As Boolean = True
         Public ErrorCode As Integer
         Public ErrorMessage As New GBString
 

@@ -60,22 +60,34 @@ CREATE TABLE TicketItemAttribute (Order_InternalRef varchar(36) COLLATE NOCASE N
   Type smallint NOT NULL DEFAULT 0, StringValue varchar(255), ImageValue blob, PRIMARY KEY (Order_InternalRef, TicketItemID, AKey));
 CREATE VIEW IntegrationOrder AS SELECT Contract_CompanyCode AS CompanyCode, ConfirmationNumber, AccountingDate, TotalAmount FROM [Order] WHERE AccountingDate IS NOT NULL;
 -- Company 01 sells online through partner WEB (cash desk C1, user ADMIN) its contract SKI (cash desk model M1): a day pass,
--- adult, paid by card (CASH); orders are integrated up to the day before at 18:00.
-INSERT INTO Config VALUES ('01', '1899-12-30 18:00:00', '01', 'CASH', NULL, 0, '01', 'CASH');
+-- adult, paid by card (CASH), controlled at the gates (370); orders are integrated up to the day before at 18:00.
+INSERT INTO Config VALUES ('01', '1899-12-30 18:00:00', '01', 'CASH', NULL, 1, '01', 'CASH');
 INSERT INTO Partner VALUES ('01', 'WEB', 'C1', 'ADMIN', '01', 'ANON');
 INSERT INTO Contract VALUES ('01', 'SKI', 'M1');
 INSERT INTO PartnerContract VALUES ('01', 'WEB', '01', 'SKI');
-INSERT INTO PublishedTicket VALUES ('01', 1, '01', 'SKI', 'DAYPASS', 'ADULT', 'STD', '01', 'ADULT', '01', 'DAY', 1, 1, 0);
+INSERT INTO PublishedTicket VALUES ('01', 1, '01', 'SKI', 'DAYPASS', 'ADULT', 'STD', '01', 'ADULT', '01', 'DAY', 1, 1,1);
 INSERT INTO Contact (CompanyCode, ContactID, ContactType, UpdateNeeded, DTAContactID, FirstName, LastName, Gender, BirthDate, EMail, AcceptsMailing) VALUES
   ('01', 'ANON', 'ANON', 0, NULL, NULL, 'Anonymous', 0, NULL, NULL, 0),
-  ('01', 'WB000001', 'B2C', 1, 'D-1', 'Anna', 'Berg', 1, '1990-04-02 00:00:00', 'anna.berg@example.org', 1);
+  ('01', 'WB000001', 'B2C', 0, 'D-1', 'Anna', 'Berg', 1, '1990-04-02 00:00:00', 'anna.berg@example.org', 1);
+-- Anne Martin, already the client C0000001
+INSERT INTO Contact (CompanyCode, ContactID, ContactType, UpdateNeeded, ClientCode, DTAContactID, FirstName, LastName, Gender) VALUES
+  ('01', 'WM000001', 'B2C', 0, 'C0000001', 'D-2', 'Anne', 'Martin', 1);
 INSERT INTO Address VALUES ('01', 'WB000001', 1, 'Hauptstrasse 1', NULL, NULL, NULL, NULL, '6020', 'Innsbruck', 'AT');
 -- DTA1 (60) and DTA2 (40) were integrated on 15 January 2025 (the DTA order check: DTA1 is accounted for 40 only, DTA2 is in
--- the clients' orders); DTA3 (two day passes for Anna Berg, 2 x 35) is pending.
+-- the clients' orders). Pending: DTA3, two day passes for Anna Berg, a new contact (2 x 35), loaded onto her key cards (their
+-- gate permissions given: domain 15, gate desk 203, control numbers 4581 and 4582): a sale; DTA4, a day pass for Anne Martin
+-- booked without a data carrier, to pick up at a desk of model M1 (DELIVERYPOINT): a customer order; DTA5, a product the
+-- contract does not publish (NOPASS): it fails and is rolled back.
 INSERT INTO [Order] VALUES ('O-DTA1', '1', 'DTA1', NULL, '01', 'SKI', '01', 'WEB', NULL, '01', 'ANON', NULL, '2025-01-14 10:00:00', '2025-01-14 10:00:00', '2025-01-15 00:00:00', 60),
   ('O-DTA2', '2', 'DTA2', NULL, '01', 'SKI', '01', 'WEB', NULL, '01', 'ANON', NULL, '2025-01-14 11:00:00', '2025-01-14 11:00:00', '2025-01-15 00:00:00', 40),
-  ('O-DTA3', '3', 'DTA3', NULL, '01', 'SKI', '01', 'WEB', NULL, '01', 'WB000001', 'PAY-3', '2025-01-16 09:00:00', '2025-01-16 09:00:00', NULL, 70);
+  ('O-DTA3', '3', 'DTA3', NULL, '01', 'SKI', '01', 'WEB', NULL, '01', 'WB000001', 'PAY-3', '2025-01-16 09:00:00', '2025-01-16 09:00:00', NULL, 70),
+  ('O-DTA4', '4', 'DTA4', NULL, '01', 'SKI', '01', 'WEB', NULL, '01', 'WM000001', 'PAY-4', '2025-01-16 10:00:00', '2025-01-16 10:00:00', NULL, 35),
+  ('O-DTA5', '5', 'DTA5', NULL, '01', 'SKI', '01', 'WEB', NULL, '01', 'ANON', 'PAY-5', '2025-01-16 11:00:00', '2025-01-16 11:00:00', NULL, 20);
+INSERT INTO OrderAttribute (Order_InternalRef, AKey, StringValue) VALUES ('O-DTA4', 'DELIVERYPOINT', 'M1');
 INSERT INTO OrderItem (Order_InternalRef, OrderItemID, MainOrderItemID, Contact_CompanyCode, Contact_ContactID, ProductID, ConsumerCategoryID, PriceCategoryID,
-  ValidityStartDate, TicketPrice, Quantity, CurrencyCode) VALUES ('O-DTA3', '31', '0', '01', 'WB000001', 'DAYPASS', 'ADULT', 'STD', '2025-01-20 00:00:00', 35, 2, 'EUR');
-INSERT INTO TicketItem (Order_InternalRef, OrderItemID, TicketItemID, Contact_CompanyCode, Contact_ContactID, Identification) VALUES
-  ('O-DTA3', '31', '311', '01', 'WB000001', '01-1234-5678'), ('O-DTA3', '31', '312', '01', 'WB000001', '01-1234-5679');
+  ValidityStartDate, TicketPrice, Quantity, CurrencyCode) VALUES ('O-DTA3', '31', '0', '01', 'WB000001', 'DAYPASS', 'ADULT', 'STD', '2025-01-20 00:00:00', 35, 2, 'EUR'),
+  ('O-DTA4', '41', '0', '01', 'WM000001', 'DAYPASS', 'ADULT', 'STD', '2025-01-21 00:00:00', 35, 1, 'EUR'),
+  ('O-DTA5', '51', '0', '01', 'ANON', 'NOPASS', 'ADULT', 'STD', '2025-01-21 00:00:00', 20, 1, 'EUR');
+INSERT INTO TicketItem (Order_InternalRef, OrderItemID, TicketItemID, Contact_CompanyCode, Contact_ContactID, Identification, IdentificationType, PermissionSerialNumber) VALUES
+  ('O-DTA3', '31', '311', '01', 'WB000001', '01-12345678', 0, '15-203-4581'), ('O-DTA3', '31', '312', '01', 'WB000001', '01-12345679', 0, '15-203-4582'),
+  ('O-DTA4', '41', '411', '01', 'WM000001', NULL, 2, NULL), ('O-DTA5', '51', '511', '01', 'ANON', NULL, 2, NULL);
