@@ -58,6 +58,7 @@ Public Class IntegrationOrderItem
         Me.ReservationNumber.Value = go.ReservationNumber.Value
         Me.ErrorCode = go.ErrorCode
         Me.ErrorMessage.Value = go.ErrorMessage.Value
+        Me.SuccessfulFlag = go.SuccessfulFlag
 
     End Sub
     ''' <summary>

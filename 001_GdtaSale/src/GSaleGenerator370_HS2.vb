@@ -465,6 +465,7 @@ Public Class IntegrationTicketOrder
         Me.ReservationNumber.Value = OrderItem.ReservationNumber.Value
         Me.TicketPrice.Value = OrderItem.TicketPrice.Value
         Me.ValidityStartDate.Value = OrderItem.ValidityStartDate.Value
+        Me.SuccessfulFlag = OrderItem.SuccessfulFlag
 
         ' Ticket fields are copied only for non-group items that have a ticket item, and each such
         ' instance then stands for one ticket, hence Quantity 1. Otherwise the ticket fields keep

@@ -33,8 +33,7 @@ Namespace GDta
         Public OrderItemType As OrderItemTypeEnum
         Public IntegrationStatus As GDeclaration.EIntegrationStatus
         Public ReservationNumber As New GBString
-        ''' <summary>The channel delivered the item (column SuccessfulFlag); an item made in memory is, until told otherwise.</summary>
-        Public SuccessfulFlag As Boolean = True
+        Public SuccessfulFlag As Boolean
         Public ErrorCode As Integer
         Public ErrorMessage As New GBString
 
@@ -58,7 +57,7 @@ Namespace GDta
             OrderItemType = CType(Val(r("OrderItemType") & ""), OrderItemTypeEnum)
             IntegrationStatus = CType(Val(r("IntegrationStatus") & ""), GDeclaration.EIntegrationStatus)
             ReservationNumber.SQLToVB(r("ReservationNumber"))
-            SuccessfulFlag = Val(r("SuccessfulFlag") & "") <> 0
+            SuccessfulFlag = Not IsDBNull(r("SuccessfulFlag")) AndAlso CBool(r("SuccessfulFlag"))
             ErrorCode = CInt(Val(r("ErrorCode") & ""))
             ErrorMessage.SQLToVB(r("ErrorMessage"))
         End Sub

@@ -1,0 +1,52 @@
+Imports GBasic
+Imports GdtaSale
+
+''' <summary>
+''' The rules 001's generation rests on: which orders are due (the sale-time limit), an item for several persons split into
+''' one sale a person, and which tickets are sold at once and which wait in a customer order.
+''' </summary>
+<Collection("Installation")>
+Public Class RulesTest
+
+    <Fact>
+    Public Sub OrdersAreDueUpToTheLastPastSaleTimeLimit()
+        Dim limit As New GBDate(Date.Now.AddHours(1))
+        Dim due As Date = GSaleGenerator.GetSaleTimeLimit(limit).Value
+        Assert.Equal(limit.Value.TimeOfDay.Hours * 60 + limit.Value.TimeOfDay.Minutes, due.TimeOfDay.Hours * 60 + due.TimeOfDay.Minutes)
+        Assert.InRange(due, Date.Now.AddDays(-1), Date.Now)
+        ' without a limit, every order inserted until now is due
+        Dim none As New GBDate
+        none.SetDateNull()
+        Assert.InRange(GSaleGenerator.GetSaleTimeLimit(none).Value, Date.Now.AddSeconds(-5), Date.Now)
+    End Sub
+
+    <Fact>
+    Public Sub AnItemForSeveralPersonsIsSoldToEachOfThem()
+        Try
+            DtaSale.Start()
+            ' Anna Berg's second day pass is for Carl Weber, a new contact too
+            Sales.Rows("GDta.mdb", "INSERT INTO Contact (CompanyCode, ContactID, ContactType, FirstName, LastName) VALUES ('01', 'WC000001', 'B2C', 'Carl', 'Weber');" &
+                       "UPDATE TicketItem SET Contact_ContactID = 'WC000001' WHERE TicketItemID = '312'")
+            Sales.Run()
+            Assert.Equal({"WB0000001|35|4581", "WC0000001|35|4582"}, Sales.Rows(Sales.Shift, "SELECT ClientCode, Amount, NumControlTicket FROM SOperation WHERE ExternalRef = 'DTA3' AND OperationType = 0 ORDER BY InternalRef"))
+            Assert.Equal({"311|WB000001|4581|1", "312|WC000001|4582|1"}, Sales.Rows("GDta.mdb", "SELECT TicketItemID, Contact_ContactID, TicketNumber, IntegrationStatus FROM TicketItem WHERE Order_InternalRef = 'O-DTA3'"))
+        Finally
+            Sales.Reinstall()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnItemTheChannelFailedIsSoldUnprintedNotOrdered()
+        Try
+            DtaSale.Start()
+            ' Anne Martin's day pass, booked without a data carrier, failed on the channel
+            Sales.Rows("GDta.mdb", "UPDATE OrderItem SET SuccessfulFlag = 0 WHERE OrderItemID = '41'")
+            Sales.Run()
+            Assert.Empty(Sales.Rows("GGCLient.mdb", "SELECT * FROM CurrentOrder WHERE ExternalRef = 'DTA4'"))
+            Assert.Equal({"DTA3|1", "DTA3|1", "DTA4|0"}, Sales.Rows(Sales.Shift, "SELECT ExternalRef, RealNumberOfPrinted FROM SOperation WHERE OperationType = 0 ORDER BY InternalRef"))
+        Finally
+            Sales.Reinstall()
+        End Try
+    End Sub
+
+End Class
