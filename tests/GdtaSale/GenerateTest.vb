@@ -26,10 +26,9 @@ Public Class GenerateTest
                           "Proc Trans 2", "Proc Sales 2", "Proc CRM Sales 1", "False"}, Sales.Run())
             Assert.Equal({"O-DTA3|2025-01-15 00:00:00", "O-DTA4|2025-01-15 00:00:00", "O-DTA5|"},
                          Sales.Rows("GDta.mdb", "SELECT InternalRef, AccountingDate FROM [Order] WHERE OrderID > '2' ORDER BY 1"))
-            ' a second run finds only the failed order, and sells nothing more
-            Dim lines As Integer = Sales.Rows(Sales.Shift, "SELECT * FROM SOperation").Count
-            Assert.Equal("Trans Count 1", Sales.Run()(0))
-            Assert.Equal(lines, Sales.Rows(Sales.Shift, "SELECT * FROM SOperation").Count)
+            ' a second run finds only the failed order, and generates nothing
+            Dim again As List(Of String) = Sales.Run()
+            Assert.Equal({"Trans Count 1", "Proc Trans 0", "Proc Sales 0"}, again.Where(Function(e) e.StartsWith("Trans") Or e.StartsWith("Proc T") Or e.StartsWith("Proc S")))
         Finally
             Sales.Reinstall()
         End Try

@@ -49,9 +49,11 @@ Friend Module Sales
         Return list
     End Function
 
-    ''' <summary>The installation as the setup makes it, without the shift a run opened.</summary>
+    ''' <summary>The installation as the setup makes it, without the shifts the runs opened.</summary>
     Public Sub Reinstall()
-        File.Delete(Path.Combine(Installation.Use(), "Data", "Current", "DB", Shift))
+        For Each f As String In Directory.GetFiles(Path.Combine(Installation.Use(), "Data", "Current", "DB", "01", "20250115"), "01-ADMIN-M1-C1-*.mdb")
+            File.Delete(f)
+        Next
         Installation.Rebuild()
     End Sub
 
