@@ -12,12 +12,20 @@ Public Class RulesTest
     Public Sub OrdersAreDueUpToTheLastPastSaleTimeLimit()
         Dim limit As New GBDate(Date.Now.AddHours(1))
         Dim due As Date = GSaleGenerator.GetSaleTimeLimit(limit).Value
-        Assert.Equal(limit.Value.TimeOfDay.Hours * 60 + limit.Value.TimeOfDay.Minutes, due.TimeOfDay.Hours * 60 + due.TimeOfDay.Minutes)
+        Assert.Equal(limit.Value.ToString("HH:mm"), due.ToString("HH:mm"))
         Assert.InRange(due, Date.Now.AddDays(-1), Date.Now)
         ' without a limit, every order inserted until now is due
         Dim none As New GBDate
         none.SetDateNull()
         Assert.InRange(GSaleGenerator.GetSaleTimeLimit(none).Value, Date.Now.AddSeconds(-5), Date.Now)
+        Try
+            DtaSale.Start()
+            ' the sample's limit is 18:00: DTA5, inserted now, waits for the next run
+            Sales.Rows("GDta.mdb", "UPDATE [Order] SET InsertDate = '" & Date.Now.ToString("yyyy-MM-dd HH:mm:ss") & "' WHERE OrderID = '5'")
+            Assert.Equal("Trans Count 2", Sales.Run()(0))
+        Finally
+            Sales.Reinstall()
+        End Try
     End Sub
 
     <Fact>
