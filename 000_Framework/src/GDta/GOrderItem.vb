@@ -57,7 +57,7 @@ Namespace GDta
             OrderItemType = CType(Val(r("OrderItemType") & ""), OrderItemTypeEnum)
             IntegrationStatus = CType(Val(r("IntegrationStatus") & ""), GDeclaration.EIntegrationStatus)
             ReservationNumber.SQLToVB(r("ReservationNumber"))
-            SuccessfulFlag = Val(r("SuccessfulFlag") & "") <> 0
+            SuccessfulFlag = Not IsDBNull(r("SuccessfulFlag")) AndAlso CBool(r("SuccessfulFlag"))
             ErrorCode = CInt(Val(r("ErrorCode") & ""))
             ErrorMessage.SQLToVB(r("ErrorMessage"))
         End Sub
