@@ -219,7 +219,7 @@ Public Class GPersonToClient
                     'Save thumbnail photo in Client folder
                     PhotoFileName = GGClientGGCGlobal_definst.GGC.PathPhoto & "\" & Cli.Code.Value & ".jpg"
                     bmpPhoto = GBasicCS.Tool.BitmapFromByteArray(Contact.Photo)
-                    bmpPhoto.Save(PhotoFileName, Imaging.ImageFormat.Jpeg)
+                    bmpPhoto.Save(PhotoFileName.Replace("\"c, IO.Path.DirectorySeparatorChar), Imaging.ImageFormat.Jpeg)
                 Catch expPhoto
                     trace.Print(GBasicCS.TraceLevel.Error, expPhoto.ToString)
                 End Try

@@ -22,9 +22,9 @@ Public Class GenerateTest
     <Fact>
     Public Sub GenerateTurnsThePendingOrdersIntoSalesAndAccountsThem()
         Try
-            Assert.Equal({"Trans Count 3", "0/3", "shift 01-ADMIN-M1-C1", "1/3", "2/3", "error No published ticket for the product. SKI|NOPASS|ADULT|STD",
-                          "Proc Trans 2", "Proc Sales 2", "Proc CRM Sales 1", "False"}, Sales.Run())
-            Assert.Equal({"O-DTA3|2025-01-15 00:00:00", "O-DTA4|2025-01-15 00:00:00", "O-DTA5|"},
+            Assert.Equal({"Trans Count 4", "0/4", "shift 01-ADMIN-M1-C1", "1/4", "2/4", "error No published ticket for the product. SKI|NOPASS|ADULT|STD", "3/4",
+                          "Proc Trans 3", "Proc Sales 4", "Proc CRM Sales 1", "True"}, Sales.Run())
+            Assert.Equal({"O-DTA3|2025-01-15 00:00:00", "O-DTA4|2025-01-15 00:00:00", "O-DTA5|", "O-DTA6|2025-01-15 00:00:00"},
                          Sales.Rows("GDta.mdb", "SELECT InternalRef, AccountingDate FROM [Order] WHERE OrderID > '2' ORDER BY 1"))
             ' a second run finds only the failed order, and generates nothing
             Dim again As List(Of String) = Sales.Run()
@@ -42,7 +42,7 @@ Public Class GenerateTest
             Assert.Equal({"1|8|70|WB0000001|0|PAY-3 - WB0000001 - Berg - 01-12345679", "2|0|35|WB0000001|4581|Day pass - Adult - 01/20/2025",
                           "3|0|35|WB0000001|4582|Day pass - Adult - 01/20/2025", "4|2|70|WB0000001|0|Cash"},
                          Sales.Rows(Sales.Shift, "SELECT InternalRef, OperationType, Amount, ClientCode, NumControlTicket, Label FROM SOperation WHERE ExternalRef = 'DTA3' ORDER BY TransactionCode, InternalRef > 1, InternalRef"))
-            Assert.Equal({"2|CTNUM|01-12345678", "2|UPID|15_203_4581", "2|NAME|Berg", "3|CTNUM|01-12345679", "3|UPID|15_203_4582", "3|NAME|Berg"},
+            Assert.Equal({"2|CTNUM|01-12345678", "2|UPID|15_203_4581", "2|NAME|Berg", "3|CTNUM|01-12345679", "3|UPID|15_203_4582", "3|NAME|Berg", "9|UPID|01_204_1", "10|UPID|01_204_2"},
                          Sales.Rows(Sales.Shift, "SELECT SOperation_InternalRef, Code, Info FROM SSaleMoreInfo ORDER BY SOperation_InternalRef, rowid"))
             Assert.Equal({"WB0000001|Berg|Anna|Innsbruck|A"}, Sales.Rows("GGCLient.mdb", "SELECT Code, Name, SurName, Town, Country_ListCode FROM Client WHERE Code <> 'C0000001'"))
             Assert.Equal({"WB0000001|4581|1", "WB0000001|4582|1"},

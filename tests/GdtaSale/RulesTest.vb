@@ -22,7 +22,7 @@ Public Class RulesTest
             DtaSale.Start()
             ' the sample's limit is 18:00: DTA5, inserted now, waits for the next run
             Sales.Rows("GDta.mdb", "UPDATE [Order] SET InsertDate = '" & Date.Now.ToString("yyyy-MM-dd HH:mm:ss") & "' WHERE OrderID = '5'")
-            Assert.Equal("Trans Count 2", Sales.Run()(0))
+            Assert.Equal("Trans Count 3", Sales.Run()(0))
         Finally
             Sales.Reinstall()
         End Try
@@ -51,7 +51,7 @@ Public Class RulesTest
             Sales.Rows("GDta.mdb", "UPDATE OrderItem SET SuccessfulFlag = 0 WHERE OrderItemID = '41'")
             Sales.Run()
             Assert.Empty(Sales.Rows("GGCLient.mdb", "SELECT * FROM CurrentOrder WHERE ExternalRef = 'DTA4'"))
-            Assert.Equal({"DTA3|1", "DTA3|1", "DTA4|0"}, Sales.Rows(Sales.Shift, "SELECT ExternalRef, RealNumberOfPrinted FROM SOperation WHERE OperationType = 0 ORDER BY InternalRef"))
+            Assert.Equal({"DTA3|1", "DTA3|1", "DTA4|0", "DTA6|1", "DTA6|1"}, Sales.Rows(Sales.Shift, "SELECT ExternalRef, RealNumberOfPrinted FROM SOperation WHERE OperationType = 0 ORDER BY InternalRef"))
         Finally
             Sales.Reinstall()
         End Try

@@ -91,3 +91,23 @@ INSERT INTO OrderItem (Order_InternalRef, OrderItemID, MainOrderItemID, Contact_
 INSERT INTO TicketItem (Order_InternalRef, OrderItemID, TicketItemID, Contact_CompanyCode, Contact_ContactID, Identification, IdentificationType, PermissionSerialNumber) VALUES
   ('O-DTA3', '31', '311', '01', 'WB000001', '01-12345678', 0, '15-203-4581'), ('O-DTA3', '31', '312', '01', 'WB000001', '01-12345679', 0, '15-203-4582'),
   ('O-DTA4', '41', '411', '01', 'WM000001', NULL, 2, NULL), ('O-DTA5', '51', '511', '01', 'ANON', NULL, 2, NULL);
+-- Partner WORLDTOUR, a travel agency, sells the contract SKI to businesses (same web desk C1, user ADMIN); its business client
+-- ALPINA is the contract customer HOTEL (Hotel Alpina), who pays on term. The day pass is numbered at the gates of domain 15
+-- through the web cash desk the access control knows as client 204. Pending: DTA6, two day passes Hotel Alpina (contact
+-- TA000001, B2B code ALPINA) booked on the key cards of its guests (HS2 barcodes), reserved at the gates as R-611 and R-612.
+INSERT INTO Partner VALUES ('01', 'WORLDTOUR', 'C1', 'ADMIN', '01', 'ANON');
+INSERT INTO PartnerContract VALUES ('01', 'WORLDTOUR', '01', 'SKI');
+INSERT INTO PartnerB2B VALUES ('01', 'WORLDTOUR', 'ALPINA', '01', 'HOTEL', 1);
+INSERT INTO PublishedProperty VALUES ('01', 1, '370-Domain', '15');
+INSERT INTO [370WebCashDesk] VALUES ('01', 15, '204');
+INSERT INTO Contact (CompanyCode, ContactID, ContactType, UpdateNeeded, DTAContactID, LastName) VALUES ('01', 'TA000001', 'B2B', 1, 'D-3', 'Hotel Alpina');
+INSERT INTO ContactAttribute VALUES ('01', 'TA000001', 'G7B2BCODE', 'ALPINA');
+INSERT INTO [Order] VALUES ('O-DTA6', '6', 'DTA6', 'V-6', '01', 'SKI', '01', 'WORLDTOUR', NULL, '01', 'TA000001', NULL, '2025-01-16 12:00:00', '2025-01-16 12:00:00', NULL, 70);
+INSERT INTO OrderItem (Order_InternalRef, OrderItemID, MainOrderItemID, Contact_CompanyCode, Contact_ContactID, ProductID, ConsumerCategoryID, PriceCategoryID,
+  ValidityStartDate, TicketPrice, Quantity, CurrencyCode) VALUES ('O-DTA6', '61', '0', '01', 'TA000001', 'DAYPASS', 'ADULT', 'STD', '2025-01-22 00:00:00', 35, 2, 'EUR');
+INSERT INTO TicketItem (Order_InternalRef, OrderItemID, TicketItemID, Contact_CompanyCode, Contact_ContactID, Identification, IdentificationType, ACReservationNumber) VALUES
+  ('O-DTA6', '61', '611', '01', 'TA000001', '0050001234', 1, 'R-611'), ('O-DTA6', '61', '612', '01', 'TA000001', '0050001235', 1, 'R-612');
+-- Karl Keller, a new contact with his photo, who has not ordered yet
+INSERT INTO Contact (CompanyCode, ContactID, ContactType, UpdateNeeded, DTAContactID, FirstName, LastName, Gender, Photo) VALUES
+  ('01', 'WK000001', 'B2C', 0, 'D-4', 'Karl', 'Keller', 0, X'89504E470D0A1A0A0000000D4948445200000002000000020802000000FDD49A730000001049444154789C6338E0E000440C100A00250E0501AEA4BAE20000000049454E44AE426082');
+INSERT INTO Address VALUES ('01', 'WK000001', 1, 'Dorfplatz 2', NULL, NULL, NULL, 'Tirol', '6100', 'Seefeld', 'AT');

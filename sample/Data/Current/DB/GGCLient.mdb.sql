@@ -112,3 +112,7 @@ INSERT INTO CRMMapping VALUES ('01', 'NAME', 1);
 CREATE TABLE CConfig (CardQuantity int NOT NULL DEFAULT 0);
 INSERT INTO CConfig VALUES (1);
 CREATE TABLE LoyaltyCard (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, NumBadge varchar(34) COLLATE NOCASE NOT NULL, ManagementModel varchar(10) COLLATE NOCASE, PRIMARY KEY (CompanyCode, NumBadge));
+-- Anna Berg's first key card (01-12345678) is the loyalty card L0000001 of her client (WB0000001, made at her first order): it
+-- collects miles under the model MILES (GData's LoyaltyRule), where the company's licence (SEPLoyaltyMilesCard) allows it
+INSERT INTO BadgeHisto (CompanyCode, NumBadge, Client_Code, SerialNumber, CardType, InsertDate) VALUES ('01', 'L0000001', 'WB0000001', '01-12345678', 1, '2025-01-01 00:00:00');
+INSERT INTO LoyaltyCard VALUES ('01', 'L0000001', 'MILES');
