@@ -229,8 +229,8 @@ Public Class GPersonToClient
 
         ' The client code is stored on the contact, so the next call takes the linked branch
         ' at the top. The contact is saved only when the client save succeeded.
+        Contact.ClientCode.Value = Cli.Code.Value
         If Not Contact.UpdateNeeded.Value Then
-            Contact.ClientCode.Value = Cli.Code.Value
             If CliFind Then
                 'Update the contact id in the group to set the matching between group and flexible
                 CliFind = Contact.Update(True)

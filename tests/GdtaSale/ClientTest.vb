@@ -23,8 +23,8 @@ Public Class ClientTest
             Assert.Equal({"WK0000001|Keller|Karl|M|Dorfplatz 2|Tirol|Seefeld|6100|A|D-4"},
                          Sales.Rows("GGCLient.mdb", "SELECT Code, Name, SurName, Sex, Address1, Address3, Town, PostCode, Country_ListCode, CExternalRef FROM Client WHERE Code LIKE 'WK%'"))
             Assert.True(File.Exists(Path.Combine(Installation.Use(), "Shared", "Photo", "Client", "WK0000001.jpg")))
-            ' the contact now names its client: the next order finds it
-            Assert.Equal({"WK0000001"}, Sales.Rows("GDta.mdb", "SELECT ClientCode FROM Contact WHERE ContactID = 'WK000001'"))
+            ' the contact (handed over as changed) now names its client, its change done: the next order finds it
+            Assert.Equal({"WK0000001|0"}, Sales.Rows("GDta.mdb", "SELECT ClientCode, UpdateNeeded FROM Contact WHERE ContactID = 'WK000001'"))
             Assert.Equal("WK0000001", ClientOf("WK000001").Code.Value)
             Assert.Single(Sales.Rows("GGCLient.mdb", "SELECT Code FROM Client WHERE Code LIKE 'WK%'"))
         Finally

@@ -107,7 +107,7 @@ INSERT INTO OrderItem (Order_InternalRef, OrderItemID, MainOrderItemID, Contact_
   ValidityStartDate, TicketPrice, Quantity, CurrencyCode) VALUES ('O-DTA6', '61', '0', '01', 'TA000001', 'DAYPASS', 'ADULT', 'STD', '2025-01-22 00:00:00', 35, 2, 'EUR');
 INSERT INTO TicketItem (Order_InternalRef, OrderItemID, TicketItemID, Contact_CompanyCode, Contact_ContactID, Identification, IdentificationType, ACReservationNumber) VALUES
   ('O-DTA6', '61', '611', '01', 'TA000001', '0050001234', 1, 'R-611'), ('O-DTA6', '61', '612', '01', 'TA000001', '0050001235', 1, 'R-612');
--- Karl Keller, a new contact with his photo, who has not ordered yet
+-- Karl Keller, a new contact with his photo (handed over as changed), who has not ordered yet
 INSERT INTO Contact (CompanyCode, ContactID, ContactType, UpdateNeeded, DTAContactID, FirstName, LastName, Gender, Photo) VALUES
-  ('01', 'WK000001', 'B2C', 0, 'D-4', 'Karl', 'Keller', 0, X'89504E470D0A1A0A0000000D4948445200000002000000020802000000FDD49A730000001049444154789C6338E0E000440C100A00250E0501AEA4BAE20000000049454E44AE426082');
+  ('01', 'WK000001', 'B2C', 1, 'D-4', 'Karl', 'Keller', 0, X'89504E470D0A1A0A0000000D4948445200000002000000020802000000FDD49A730000001049444154789C6338E0E000440C100A00250E0501AEA4BAE20000000049454E44AE426082');
 INSERT INTO Address VALUES ('01', 'WK000001', 1, 'Dorfplatz 2', NULL, NULL, NULL, 'Tirol', '6100', 'Seefeld', 'AT');
