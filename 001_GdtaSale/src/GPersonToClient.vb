@@ -219,7 +219,7 @@ Public Class GPersonToClient
                     'Save thumbnail photo in Client folder
                     PhotoFileName = GGClientGGCGlobal_definst.GGC.PathPhoto & "\" & Cli.Code.Value & ".jpg"
                     bmpPhoto = GBasicCS.Tool.BitmapFromByteArray(Contact.Photo)
-                    bmpPhoto.Save(PhotoFileName, Imaging.ImageFormat.Jpeg)
+                    bmpPhoto.Save(PhotoFileName.Replace("\"c, IO.Path.DirectorySeparatorChar), Imaging.ImageFormat.Jpeg)
                 Catch expPhoto
                     trace.Print(GBasicCS.TraceLevel.Error, expPhoto.ToString)
                 End Try
@@ -229,8 +229,8 @@ Public Class GPersonToClient
 
         ' The client code is stored on the contact, so the next call takes the linked branch
         ' at the top. The contact is saved only when the client save succeeded.
+        Contact.ClientCode.Value = Cli.Code.Value
         If Not Contact.UpdateNeeded.Value Then
-            Contact.ClientCode.Value = Cli.Code.Value
             If CliFind Then
                 'Update the contact id in the group to set the matching between group and flexible
                 CliFind = Contact.Update(True)
