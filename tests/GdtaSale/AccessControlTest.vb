@@ -1,6 +1,8 @@
+Imports System.IO
+
 ''' <summary>
-''' J4: the gates' numbering of controlled tickets (company 01's access control is a 370; the sample's DTA6, Hotel Alpina's
-''' day passes on HS2 key cards, reserved at the gates as R-611 and R-612).
+''' J4: the gates' numbering of controlled tickets and the photos sent to them (company 01's access control is a 370; the
+''' sample's DTA6, Hotel Alpina's day passes on HS2 key cards, reserved at the gates as R-611 and R-612).
 ''' </summary>
 <Collection("Installation")>
 Public Class AccessControlTest
@@ -34,6 +36,31 @@ Public Class AccessControlTest
             ' the gates number at the web desk C1; the barcode 0050001234 is desk 5's ticket 1234, the key card 12-0050001234
             Assert.Equal({"1|CTNUM|12-0050001234", "1|UPID|", "2|CTNUM|12-0050001235", "2|UPID|", "C1||R-611|1", "C1||R-612|2", "611|1", "612|2"}, Numbering())
         Finally
+            Sales.Reinstall()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub The370GetsTheClientsPhotoWhereTheTicketAsksForIt()
+        Dim control As String = Path.Combine(Installation.Use(), "Shared", "Photo", "control")
+        Try
+            DtaSale.Start()
+            ' the day pass asks for a photo (PHOTO, a picture); Anna Berg hands hers over, her second key card
+            ' another one (it replaces hers)
+            Sales.Rows("GData.mdb", "INSERT INTO PriceGroupTicketMoreInfo VALUES ('01', 'ADULT', 'DAY', 1, '01', 'PHOTO', 2, 1, 0, NULL, NULL)")
+            Sales.Rows("GDta.mdb", "UPDATE Contact SET Photo = (SELECT Photo FROM Contact WHERE ContactID = 'WK000001') WHERE ContactID = 'WB000001';" &
+                       "INSERT INTO TicketItemAttribute VALUES ('O-DTA3', '312', '01-PHOTO', 1, NULL, X'FFD8FFD9')")
+            Sales.Run()
+            ' named after the ticket's unit and usage, the gates' domain and desk, the key card, the control number and the last valid
+            ' day (no domain first: the serial numbers name it)
+            Dim files As String() = Directory.GetFiles(control).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray()
+            Assert.Equal({"_D01_15_203_01-12345678_4581_20250120.jpg", "_D01_15_203_01-12345679_4582_20250120.jpg"}, files)
+            Assert.Equal(File.ReadAllBytes(Path.Combine(Installation.Use(), "Shared", "Photo", "Client", "WB0000001.jpg")), File.ReadAllBytes(Path.Combine(control, files(0))))
+            Assert.Equal({&HFF, &HD8, &HFF, &HD9}, File.ReadAllBytes(Path.Combine(control, files(1))))
+        Finally
+            For Each f As String In Directory.GetFiles(control)
+                File.Delete(f)
+            Next
             Sales.Reinstall()
         End Try
     End Sub
