@@ -68,6 +68,23 @@ Public Class GenerateTest
     End Sub
 
     <Fact>
+    Public Sub AKeyCardOrderedWithATicketComesFirstInTheCustomerOrder()
+        Try
+            DtaSale.Start()
+            ' Anne Martin's day pass comes with a key card (a product ending with the key code KEYCARD), linked to it
+            Sales.Rows("GDta.mdb", "INSERT INTO PublishedTicket VALUES ('01', 2, '01', 'SKI', 'DAY-KEYCARD', 'ADULT', 'STD', '01', 'ADULT', '01', 'DAY', 1, 1, 1);" &
+                       "INSERT INTO OrderItem (Order_InternalRef, OrderItemID, MainOrderItemID, Contact_CompanyCode, Contact_ContactID, ProductID, ConsumerCategoryID, PriceCategoryID, ValidityStartDate, TicketPrice) " &
+                       "VALUES ('O-DTA4', '42', '41', '01', 'WM000001', 'DAY-KEYCARD', 'ADULT', 'STD', '2025-01-21 00:00:00', 40);" &
+                       "INSERT INTO TicketItem (Order_InternalRef, OrderItemID, TicketItemID, Contact_CompanyCode, Contact_ContactID, IdentificationType) VALUES ('O-DTA4', '42', '421', '01', 'WM000001', 2)")
+            Sales.Run()
+            ' the key card's line is a main line of its own, before the contact's day pass
+            Assert.Equal({"1|40|0|0", "2|35|0|0"}, Sales.Rows("GGCLient.mdb", "SELECT InsertNum, Amount, MainInternalRef, LinkQuantity FROM SOOrder WHERE Order_Code = 'C1000000000001' ORDER BY InsertNum"))
+        Finally
+            Sales.Reinstall()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AFailedOrderIsRolledBack()
         Try
             Sales.Run()
