@@ -74,12 +74,12 @@ Namespace GBasic
             Return Value.ToString(CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern & " " & CultureInfo.CurrentCulture.DateTimeFormat.LongTimePattern)
         End Function
 
-        ''' <summary>The date as sortable text yyyy-mm-dd.</summary>
         ''' <summary>Date and time as the databases sort them: yyyy-MM-dd HH:mm:ss.</summary>
         Public Function DateTimeFormatStringDB() As String
             Return Value.ToString("yyyy-MM-dd HH:mm:ss")
         End Function
 
+        ''' <summary>The date as sortable text yyyy-mm-dd.</summary>
         Public Function DateFormatStringDB() As String
             Return Value.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
         End Function

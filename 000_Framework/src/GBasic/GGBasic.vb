@@ -99,6 +99,12 @@ Namespace GBasic
             Return v.Value
         End Function
 
+        ''' <summary>A date as a parameter of the framework's own SQL: as the database keeps it, a null for the null date.</summary>
+        Friend Function DateParam(ByVal d As GBDate) As Object
+            If d.DateTimeIsNull() Then Return DBNull.Value
+            Return d.DateTimeFormatStringDB()
+        End Function
+
         Public Function VBtoSQL(ByVal v As GBString) As String
             Return v.VBtoSQL()
         End Function

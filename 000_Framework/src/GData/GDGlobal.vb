@@ -380,7 +380,7 @@ Namespace GData
 
         ''' <summary>The rate of the tax on that day: the rate of its latest start date not after the day (table TaxPeriod); False when none.</summary>
         Public Function FindTaxRate(ByVal companyCode As GBString, ByVal code As GBString, ByVal day As GBDate, ByRef rate As GBDouble) As Boolean
-            Dim rows As DataTable = Query("SELECT Rate FROM TaxPeriod WHERE CompanyCode=@p0 AND Tax_Code=@p1 AND StartDate<=@p2 ORDER BY StartDate DESC", companyCode.Value, code.Value, day.Value.ToString("yyyy-MM-dd HH:mm:ss"))
+            Dim rows As DataTable = Query("SELECT Rate FROM TaxPeriod WHERE CompanyCode=@p0 AND Tax_Code=@p1 AND StartDate<=@p2 ORDER BY StartDate DESC", companyCode.Value, code.Value, day.DateTimeFormatStringDB())
             If rows Is Nothing OrElse rows.Rows.Count = 0 Then Return False
             If rate Is Nothing Then rate = New GBDouble
             rate.SQLToVB(rows.Rows(0)("Rate"))

@@ -65,12 +65,6 @@ Namespace GDta
             Return mDatabase.Execute(sql, values)
         End Function
 
-        ''' <summary>A date as the database keeps it: a null for the null date.</summary>
-        Friend Shared Function DateParam(ByVal d As GBDate) As Object
-            If d.DateTimeIsNull() Then Return DBNull.Value
-            Return d.Value.ToString("yyyy-MM-dd HH:mm:ss")
-        End Function
-
         ''' <summary>The online-order database as the database dialog configures it.</summary>
         Public Shared Function GetDatabaseConfigurator() As IDatabaseConfigurator
             Return mDatabase

@@ -48,7 +48,7 @@ Namespace GDta
 
         ''' <summary>Writes the order's accounting date back (the rest of the order is the sale channel's).</summary>
         Public Function Update(ByVal GCommit As Boolean) As Boolean
-            Return GGDta.Execute("UPDATE [Order] SET AccountingDate=@p0 WHERE InternalRef=@p1", GGDta.DateParam(AccountingDate), InternalRef.Value)
+            Return GGDta.Execute("UPDATE [Order] SET AccountingDate=@p0 WHERE InternalRef=@p1", GGBasic.DateParam(AccountingDate), InternalRef.Value)
         End Function
 
         ''' <summary>The order's items (table OrderItem), in their order; replaces what items held.</summary>

@@ -202,7 +202,7 @@ Namespace GGCLient
 
         ''' <summary>A field's value as a column takes it: the null date as a null, a flag as 1 or 0, an enum as its number.</summary>
         Private Shared Function ColumnValue(ByVal v As Object) As Object
-            If TypeOf v Is GBDate Then Return If(CType(v, GBDate).DateTimeIsNull(), DBNull.Value, CObj(CType(v, GBDate).Value.ToString("yyyy-MM-dd HH:mm:ss")))
+            If TypeOf v Is GBDate Then Return GGBasic.DateParam(v)
             If TypeOf v Is GBBoolean Then Return If(CType(v, GBBoolean).Value, 1, 0)
             If TypeOf v Is [Enum] Then Return CInt(v)
             If v IsNot Nothing AndAlso v.GetType().GetField("Value") IsNot Nothing Then Return v.GetType().GetField("Value").GetValue(v)

@@ -100,11 +100,6 @@ Namespace GSale
             ExternalRef.SQLToVB(r("ExternalRef"))
         End Sub
 
-        Friend Shared Function DateParam(ByVal d As GBDate) As Object
-            If d.DateTimeIsNull() Then Return DBNull.Value
-            Return d.Value.ToString("yyyy-MM-dd HH:mm:ss")
-        End Function
-
         ''' <summary>
         ''' The label of a transaction's opening row: the contract customer (its code), the payment or
         ''' voucher reference, the client's code and name and the first identification, those given,

@@ -60,7 +60,7 @@ INSERT INTO GroupTicket VALUES ('01', 'DAY', 1, 'SKI', 'SKI1'), ('01', 'DAY', 1,
 ALTER TABLE ContractCustomer ADD COLUMN CustomerType varchar(5) COLLATE NOCASE;
 ALTER TABLE ContractCustomer ADD COLUMN ContractType int NOT NULL DEFAULT 0;
 ALTER TABLE ContractCustomer ADD COLUMN Contract_Code varchar(5) COLLATE NOCASE;
--- a contract customer buying on account (the cash desk's session term reports)
+-- a contract customer buying on account (the term books and the cash desk's session term reports)
 INSERT INTO ContractCustomer (CompanyCode, Code, Name) VALUES ('01', 'HOTEL', 'Hotel Alpina');
 -- the calendars the reports can run over: a period's calendar (Calendar_Type 0: a user calendar) and its period type (PeriodType);
 -- calendar C1 holds January 2025 as period type M01
@@ -133,7 +133,6 @@ CREATE TABLE CashDeskModelPaper (CompanyCode varchar(5) COLLATE NOCASE NOT NULL,
   Paper_Code varchar(5) COLLATE NOCASE NOT NULL, Quantity int NOT NULL DEFAULT 0, PRIMARY KEY (CompanyCode, CashDeskModel_Code, Paper_Code));
 INSERT INTO Stock VALUES ('01', 'P1', 1000);
 INSERT INTO CashDeskModelPaper VALUES ('01', 'M1', 'P1', 100);
--- the contract customer HOTEL (above) buys on term (the term books)
 -- the more infos a sale can carry (the term book's room number)
 CREATE TABLE IF NOT EXISTS MoreInfo (CompanyCode varchar(5) COLLATE NOCASE NOT NULL, Code varchar(5) COLLATE NOCASE NOT NULL, Label varchar(50) COLLATE NOCASE, PRIMARY KEY (CompanyCode, Code));
 INSERT INTO MoreInfo (CompanyCode, Code, Label) VALUES ('01', 'ROOM', 'Room');
