@@ -563,12 +563,13 @@ Partial Public Class GSaleGenerator
                         For Each tick As GDta.GTicketItem In OrderItem.TicketItems
                             InternalNum += 1
                             ' InternalNum starts at 1 and is incremented before the test, so the
-                            ' first ticket of OrderItem is skipped and stays with it. Every later
-                            ' ticket gets the new OrderItemID and moves to OrderItem2.
+                            ' first ticket of OrderItem is skipped and stays with it. The next
+                            ' ticket gets the new OrderItemID and moves to OrderItem2, one a copy.
                             If InternalNum > 2 Then 'the first is separated from the rest '2 because i begin at 2
                                 tick.OrderItemID.Value = OrderItem2.OrderItemID.Value
                                 OrderItem2.TicketItems.Add(tick)
                                 OrderItem.TicketItems.Remove(OrderItem.TicketItems.IndexOf(tick))
+                                Exit For
                             End If
                         Next
 

@@ -32,12 +32,17 @@ Public Class RulesTest
     Public Sub AnItemForSeveralPersonsIsSoldToEachOfThem()
         Try
             DtaSale.Start()
-            ' Anna Berg's second day pass is for Carl Weber, a new contact too
+            ' Anna Berg orders a third day pass (3 x 35), for Carl Weber, a new contact too
             Sales.Rows("GDta.mdb", "INSERT INTO Contact (CompanyCode, ContactID, ContactType, FirstName, LastName) VALUES ('01', 'WC000001', 'B2C', 'Carl', 'Weber');" &
-                       "UPDATE TicketItem SET Contact_ContactID = 'WC000001' WHERE TicketItemID = '312'")
+                       "UPDATE OrderItem SET Quantity = 3 WHERE OrderItemID = '31'; UPDATE [Order] SET TotalAmount = 105 WHERE OrderID = '3';" &
+                       "INSERT INTO TicketItem (Order_InternalRef, OrderItemID, TicketItemID, Contact_CompanyCode, Contact_ContactID, Identification, IdentificationType, PermissionSerialNumber) " &
+                       "VALUES ('O-DTA3', '31', '313', '01', 'WC000001', '01-12345680', 0, '15-203-4583')")
             Sales.Run()
-            Assert.Equal({"WB0000001|35|4581", "WC0000001|35|4582"}, Sales.Rows(Sales.Shift, "SELECT ClientCode, Amount, NumControlTicket FROM SOperation WHERE ExternalRef = 'DTA3' AND OperationType = 0 ORDER BY InternalRef"))
-            Assert.Equal({"311|WB000001|4581|1", "312|WC000001|4582|1"}, Sales.Rows("GDta.mdb", "SELECT TicketItemID, Contact_ContactID, TicketNumber, IntegrationStatus FROM TicketItem WHERE Order_InternalRef = 'O-DTA3'"))
+            ' one sale a ticket, with its own gate number, together the payment
+            Assert.Equal({"WB0000001|35|4581", "WB0000001|35|4582", "WC0000001|35|4583"}, Sales.Rows(Sales.Shift, "SELECT ClientCode, Amount, NumControlTicket FROM SOperation WHERE ExternalRef = 'DTA3' AND OperationType = 0 ORDER BY InternalRef"))
+            Assert.Equal({"105|105"}, Sales.Rows(Sales.Shift, "SELECT SUM(CASE OperationType WHEN 0 THEN Amount END), SUM(CASE OperationType WHEN 2 THEN Amount END) FROM SOperation WHERE ExternalRef = 'DTA3'"))
+            Assert.Empty(Sales.Rows("GSDControl.mdb", "SELECT * FROM Permission WHERE TicketItemId = ''"))
+            Assert.Equal({"311|WB000001|4581|1", "312|WB000001|4582|1", "313|WC000001|4583|1"}, Sales.Rows("GDta.mdb", "SELECT TicketItemID, Contact_ContactID, TicketNumber, IntegrationStatus FROM TicketItem WHERE Order_InternalRef = 'O-DTA3'"))
         Finally
             Sales.Reinstall()
         End Try
