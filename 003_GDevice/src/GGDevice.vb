@@ -738,6 +738,7 @@ L0:
         Dim q As String
 
         Dim Ldate As New GBasic.GBDate
+        Ldate.Value = Now
 
         Dim AllTickets As New GLastTicketNumber
 

@@ -197,8 +197,9 @@ Friend Class frmDBConfig
 
         Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
 
-        ' Access_Db_File keeps the path loaded while the DSN was Access; LoadData does not clear
-        ' it for SQL Server, and that path is the transfer source.
+        ' Access_Db_File keeps the path loaded while the DSN was Access (or the file's new path
+        ' after a move); LoadData does not clear it for SQL Server, and that path is the transfer
+        ' source.
         frm.ShowMe(False, Component.DataTransfertScriptName, DSN.SQLServer, _
                 Component.SQLServerDBName(CompanyCode.Value, GBasicGBGlobal_definst.GB.ActiveSeasonCode), _
                 Access_Db_File.Path)
@@ -541,6 +542,7 @@ Friend Class frmDBConfig
                 ' Setting this text fires txtDBLocation_TextChanged, which derives the new photo
                 ' path from this folder.
                 txtDBLocation.Text = newAccess.Path
+                Access_Db_File.Path = newAccess.Path
             End If
             ChangeAccessLocation = ret
         End If

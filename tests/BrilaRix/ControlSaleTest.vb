@@ -74,6 +74,7 @@ Public Class ControlSaleTest
             Assert.True(GB.ZIPFiles("CONTROL_SALE", files, zip, False, False, True, "", "", GBasic.GDeclaration.EZipFactor.EZFNormal, False))
             Assert.True(host.ControlSale.ResetControlSale(Company, New GBString("XX")))
             Assert.False(host.ControlSale.ReceiveControlSale(Company))
+            Assert.Equal("The control sale is of another season than the active one", GB.Error.message.Message)
             Assert.Null(Row(host))
         Finally
             Finish(host)

@@ -211,9 +211,14 @@ Public Class DBDialogTest
     <Fact>
     Public Sub DBConfigConvertsTheDatabaseToSQLServerAndCopiesItsData()
         Dim host As GGAdmin = Admin.Start()
+        Dim folder As String = Temp("moved")
         Dim database As String = Nothing, script As String = Nothing, done As String = Nothing, location As String = Nothing, copied As String = Nothing
         Dim user As New User(Sub(u)
                                  Dim f As Form = u.WaitFor("frmDBConfig")
+                                 ' moved first: its data is copied from where it now is
+                                 u.Click(f, "cmdDBLocation")
+                                 u.Pick(folder)
+                                 u.Answer("Yes")
                                  u.Post(f, Sub() u.Find(Of ComboBox)(f, "cmbDBType").SelectedIndex = 1)
                                  Dim create As Form = u.WaitFor("frmDBCreate")
                                  database = u.GetText(create, "txtDatabaseName")
@@ -251,6 +256,7 @@ Public Class DBDialogTest
         Finally
             Admin.Reinstall(host)
             DeleteDatabase("GInvoicing_01_S2025")
+            If Directory.Exists(folder) Then Directory.Delete(folder, True)
         End Try
     End Sub
 

@@ -84,6 +84,7 @@ Public Class GGDeviceTest
         Assert.Equal(120, last.TicketNumber.Value)
         Try
             last = Nothing
+            Dim saved As Date = Now.AddSeconds(-1)
             Assert.False(dev.FindLastTicketNumber(New GBString("01"), New GBString("C2"), last))
             Assert.True(dev.SaveLastTicketNumber(New GBString("01"), New GBString("C2"), 5))
             Assert.True(dev.FindLastTicketNumber(New GBString("01"), New GBString("C2"), last))
@@ -91,9 +92,12 @@ Public Class GGDeviceTest
             Assert.True(dev.SaveLastTicketNumber(New GBString("01"), New GBString("C2"), 6))
             Dim rs As GMDBResultSet = Nothing
             Dim count As Integer
-            Assert.True(dev.ExecuteQueryWithResult("SELECT TicketNumber FROM LastTicketNumber WHERE CashDeskCode='C2'", rs, count))
+            Assert.True(dev.ExecuteQueryWithResult("SELECT TicketNumber, FirstDate, LastDate FROM LastTicketNumber WHERE CashDeskCode='C2'", rs, count))
             Assert.Equal(1, count)
             Assert.Equal(6L, CLng(rs.rdoColumns("TicketNumber").Value))
+            ' dated by the saves: the first by the insert, the last by the update
+            Assert.InRange(CDate(rs.rdoColumns("FirstDate").Value), saved, Now)
+            Assert.InRange(CDate(rs.rdoColumns("LastDate").Value), saved, Now)
             rs.Close()
         Finally
             Device.Reinstall(dev)

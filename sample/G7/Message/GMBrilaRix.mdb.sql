@@ -3,6 +3,10 @@ CREATE TABLE Message (Domain INTEGER NOT NULL, Code INTEGER NOT NULL, Message TE
 INSERT INTO Message (Domain, Code, Message) VALUES
 (1, 2, 'Season Not Delete'),
 (1, 3, 'Season Not Delete Title'),
+(2, 0, 'Not a control sale archive, or no database in it'),
+(2, 1, 'No control sale archive of the company on the exchange disk'),
+(2, 2, 'The temporary folder cannot be created'),
+(2, 3, 'The control sale is of another season than the active one'),
 (3, 0, 'Title'),
 (3, 1, 'Zip As'),
 (3, 2, 'Save As'),
