@@ -17,13 +17,19 @@ Public Class ExportTest
             Dim mnuLimit As MenuItem = CType(Item(main, "mnuLimit"), MenuItem)
             mnuLimit.PerformClick()
             Dim list As GUI.frmDefinitionList = main.MdiChildren.OfType(Of GUI.frmDefinitionList)().Single()
-            list.Rows.Rows.Add("DAY", "Day passes", "TicketCode", "DAY")
+            TypeNewRow(list, "DAY", "Day passes", "TicketCode", "DAY")
+            Assert.True(list.Save(), GB.Error.ToString())
+            ' a change saved without leaving its row
+            Dim grid As DataGridView = list.Controls.OfType(Of DataGridView)().Single()
+            grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "DAY").Cells(1)
+            grid.CurrentCell.Value = "Day passes only"
             Assert.True(list.Save(), GB.Error.ToString())
             list.Close()
             mnuLimit.PerformClick()
             list = main.MdiChildren.OfType(Of GUI.frmDefinitionList)().Single()
             Dim row As DataRow = list.Rows.Select("Code='DAY'").Single()
             Assert.Equal("TicketCode", row("ColumnName"))
+            Assert.Equal("Day passes only", row("Label"))
             row.Delete()
             Assert.True(list.Save())
         Finally
@@ -55,7 +61,7 @@ Public Class ExportTest
     End Sub
 
     ''' <summary>
-    ''' The sample batch from the day after its last run to yesterday: the cash sales of those days,
+    ''' The sample batch from the day after its last run to yesterday: the accounting's sales of those days,
     ''' formatted and translated, in the file its counter numbers; the counter and last run advance.
     ''' </summary>
     <Fact>
@@ -69,7 +75,7 @@ Public Class ExportTest
         Assert.True(batch.AllowAutomatic.Value And batch.NeedDates)
         GGEXP.SetDefaultRunningDates(batch)
         Assert.True(batch.Run(), GB.Error.ToString())
-        Assert.Equal(New String() {"20250116;W01;150.00", "20250117;D01;30.00"}, File.ReadAllLines(GB.GPath & "/Export/Sales1.txt"))
+        Assert.Equal(New String() {"20250115;D01;40.00", "20250115;D01;0.00", "20251220;D01;60.00"}, File.ReadAllLines(GB.GPath & "/Export/Sales1.txt"))
         Dim db As String = GB.GPath & "/DB/01/GGExport.mdb"
         Assert.Equal(1L, CLng(Sql(db, "SELECT Value FROM NumCounter WHERE Code='N1'")))
         Assert.Equal(Today.AddDays(-1), CDate(Sql(db, "SELECT LastRun FROM ExportBatch WHERE Code='EXP1'")))
@@ -91,9 +97,9 @@ Public Class ExportTest
             Dim grid As DataGridView = list.Controls.OfType(Of DataGridView)().Single()
             grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "EXP1").Cells(0)
             Dim cmdRun As Button = list.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().Single(Function(b) b.Text = "Run")
-            AnswerInputBoxes(New Date(2025, 1, 17).ToShortDateString(), New Date(2025, 1, 17).ToShortDateString())
-            Assert.Equal("Batch EXP1 run: 1 rows written.", CloseNextBox(AddressOf cmdRun.PerformClick))
-            Assert.Equal(New Date(2025, 1, 17), CDate(Sql(db, "SELECT LastRun FROM ExportBatch WHERE Code='EXP1'")))
+            AnswerInputBoxes(New Date(2025, 1, 15).ToShortDateString(), New Date(2025, 1, 15).ToShortDateString())
+            Assert.Equal("Batch EXP1 run: 2 rows written.", CloseNextBox(AddressOf cmdRun.PerformClick))
+            Assert.Equal(New Date(2025, 1, 15), CDate(Sql(db, "SELECT LastRun FROM ExportBatch WHERE Code='EXP1'")))
         Finally
             list.Close()
             ' the batch as it was, for the other runs of this installation
@@ -111,13 +117,13 @@ Public Class ExportTest
         Assert.True(GGEXP.ConnectDBUnderCompany())
         Dim db As String = GB.GPath & "/DB/01/GGExport.mdb"
         Sql(db, "INSERT INTO ExportDef VALUES ('FIX', 'Fixed', 'Export\Fixed.txt', 'SALE', NULL, NULL, NULL)")
-        Sql(db, "INSERT INTO ExportLine VALUES ('FIX', 1, 'TicketCode', 4, NULL, 'TCK'), ('FIX', 2, 'PaymentCode', 1, NULL, NULL), ('FIX', 3, 'Amount', 7, '0.00', NULL)")
+        Sql(db, "INSERT INTO ExportLine VALUES ('FIX', 1, 'TicketCode', 4, NULL, 'TCK'), ('FIX', 2, 'OperationType', 1, NULL, NULL), ('FIX', 3, 'Amount', 7, '0.00', NULL)")
         Sql(db, "INSERT INTO ExportBatch VALUES ('FIXB', 'Fixed', 0, 0, NULL, 'FIX')")
         Try
             Dim batch As New GBatch
             Assert.True(batch.Find(New GBString("01"), New GBString("FIXB")))
             Assert.True(batch.Run(), GB.Error.ToString())
-            Assert.Equal(New String() {"D01 C45.50  ", "D01 T45.50  ", "W01 C150.00 ", "D01 C30.00  "}, File.ReadAllLines(GB.GPath & "/Export/Fixed.txt"))
+            Assert.Equal(New String() {"D01 040.00  ", "D01 4-20.00 ", "D01 00.00   ", "D01 060.00  "}, File.ReadAllLines(GB.GPath & "/Export/Fixed.txt"))
         Finally
             Sql(db, "DELETE FROM ExportBatch WHERE Code='FIXB'")
             Sql(db, "DELETE FROM ExportLine WHERE ExportCode='FIX'")
@@ -130,7 +136,7 @@ Public Class ExportTest
         Dim folder As String = NewInstallation()
         Try
             RunProgram("GUIGExport.exe", "01,EXP1", folder)
-            Assert.Equal(2, File.ReadAllLines(folder & "/Data/Current/Export/Sales1.txt").Length)
+            Assert.Equal(3, File.ReadAllLines(folder & "/Data/Current/Export/Sales1.txt").Length)
         Finally
             Directory.Delete(folder, True)
         End Try

@@ -9,7 +9,7 @@ Public Class ImportTest
 
     Private ReadOnly GGIMP As GGImportEngine = New GGImportGlobal().GGIMP
 
-    ''' <summary>The engine started as the unattended run starts it, for the sample company's ADMIN.</summary>
+    ''' <summary>The engine started as the unattended run starts it, for the sample company's ADMIN; gives GData's database, where the sample imports.</summary>
     Private Function Connect() As String
         Installation.Use()
         Assert.True(GGIMP.Init(True))
@@ -18,8 +18,20 @@ Public Class ImportTest
         cashier.Code.Value = "ADMIN"
         Assert.True(GData.GD.FindCompany(New GBString("01"), company))
         GGIMP.InitAfterConnect(cashier, New GData.GCashDesk, company)
-        Return GB.GPath & "/DB/01/GGImport.mdb"
+        Return GB.GPath & "/DB/GData.mdb"
     End Function
+
+    ''' <summary>The ticket of company 01 of that code, as GData's own reader finds it (Nothing when it does not).</summary>
+    Private Shared Function Ticket(ByVal code As String) As GData.GTicket
+        Dim found As GData.GTicket = Nothing
+        GData.GD.FindTicketWithoutKey(New GBString("01"), New GBString(code), 1, found)
+        Return found
+    End Function
+
+    ''' <summary>Removes the tickets of the sample's Ticket.csv from GData.</summary>
+    Private Shared Sub DeleteSampleTickets(ByVal db As String)
+        Sql(db, "DELETE FROM Ticket WHERE Code IN ('HALF', 'WEEK', 'YEAR')")
+    End Sub
 
     <Fact>
     Public Sub LoginOpensTheImportDatabaseAndTheMainWindowItsListsWhereADefinitionIsAddedAndFoundAgain()
@@ -32,16 +44,17 @@ Public Class ImportTest
             Assert.Equal("Batches", mnuBatch.Text)
             mnuBatch.PerformClick()
             Dim list As GUI.frmDefinitionList = main.MdiChildren.OfType(Of GUI.frmDefinitionList)().Single()
-            list.Rows.Rows.Add("B2", "Tariffs again", "TARIFF")
+            TypeNewRow(list, "B2", "Tickets again", "TICKET")
             Assert.True(list.Save(), GB.Error.ToString())
             list.Close()
             mnuBatch.PerformClick()
             list = main.MdiChildren.OfType(Of GUI.frmDefinitionList)().Single()
             Dim row As DataRow = list.Rows.Select("Code='B2'").Single()
-            Assert.Equal("TARIFF", row("Imports"))
+            Assert.Equal("TICKET", row("Imports"))
             row.Delete()
             Assert.True(list.Save())
             Assert.Empty(list.Rows.Select("Code='B2'"))
+            Assert.Equal(1L, CLng(Sql(GB.GPath & "/DB/01/GGImport.mdb", "SELECT COUNT(*) FROM ImportBatch")))
         Finally
             CloseMainWindow(main)
         End Try
@@ -75,20 +88,26 @@ Public Class ImportTest
         End Try
     End Sub
 
-    ''' <summary>A fixed-width import cuts each field at its start and length.</summary>
+    ''' <summary>A fixed-width import cuts each field at its start and length, and translates a field.</summary>
     <Fact>
     Public Sub AFixedWidthImportCutsEachFieldAtItsPlace()
         Dim db As String = Connect()
+        Dim definitions As String = GB.GPath & "/DB/01/GGImport.mdb"
         Dim source As String = GB.GPath & "/Import/Fixed.txt"
-        File.WriteAllText(source, "SEASONCHILD 0120.5C" & vbLf)
-        Sql(db, "INSERT INTO ImportDef VALUES ('FIX', 'Fixed', 'Import\Fixed.txt', 'FIXED', NULL, 'Tariff')")
-        Sql(db, "INSERT INTO ImportLine VALUES ('FIX', 1, 'TicketCode', 1, 6, 'TEXT', NULL), ('FIX', 2, 'PriceGroupCode', 7, 6, 'TEXT', NULL), ('FIX', 3, 'Price', 13, 6, 'NUMBER', NULL), ('FIX', 4, 'Category', 19, 1, 'TEXT', 'CAT')")
+        File.WriteAllText(source, "MONTH1M" & vbLf)
+        Sql(definitions, "INSERT INTO ImportDef VALUES ('FIX', 'Fixed', 'Import\Fixed.txt', 'FIXED', NULL, 'Ticket', 'GData')")
+        Sql(definitions, "INSERT INTO ImportLine VALUES ('FIX', 1, 'Code', 1, 5, 'TEXT', NULL), ('FIX', 2, 'Usage', 6, 1, 'INTEGER', NULL), ('FIX', 3, 'Label', 7, 1, 'TEXT', 'LBL')")
+        Sql(definitions, "INSERT INTO Builder VALUES ('FIX', 'CompanyCode', '01')")
+        Sql(definitions, "INSERT INTO Translation VALUES ('LBL', 'M', 'Month pass')")
         Try
             Assert.True(GGIMP.RunAutomatic("FIX"), GB.Error.ToString())
-            Assert.Equal(120.5, CDbl(Sql(db, "SELECT Price FROM Tariff WHERE TicketCode='SEASON' AND PriceGroupCode='CHILD' AND Category='Child'")))
+            Assert.Equal("Month pass", Ticket("MONTH").Label.Value)
         Finally
-            Sql(db, "DELETE FROM ImportLine WHERE ImportCode='FIX'")
-            Sql(db, "DELETE FROM ImportDef WHERE Code='FIX'")
+            Sql(db, "DELETE FROM Ticket WHERE Code='MONTH'")
+            Sql(definitions, "DELETE FROM Translation WHERE Code='LBL'")
+            Sql(definitions, "DELETE FROM Builder WHERE ImportCode='FIX'")
+            Sql(definitions, "DELETE FROM ImportLine WHERE ImportCode='FIX'")
+            Sql(definitions, "DELETE FROM ImportDef WHERE Code='FIX'")
             File.Delete(source)
         End Try
     End Sub
@@ -137,21 +156,29 @@ Public Class ImportTest
         frm.Close()
     End Sub
 
+    ''' <summary>The sample batch adds the tickets of its file to GData, the company code built; importing them again fails on the table's key and rolls back.</summary>
     <Fact>
-    Public Sub TheSampleBatchWritesItsRowsTranslatedAndBuiltAndLogsIt()
+    Public Sub TheSampleBatchAddsItsTicketsToGDataAndAnImportAgainIsRolledBack()
         Dim db As String = Connect()
-        Dim before As Long = CLng(Sql(db, "SELECT COUNT(*) FROM Tariff"))
-        Assert.True(GGIMP.RunAutomatic("B1"), GB.Error.ToString())
-        Assert.Equal(before + 3, CLng(Sql(db, "SELECT COUNT(*) FROM Tariff")))
-        Assert.Equal("Adult", Sql(db, "SELECT Category FROM Tariff WHERE Label='WEEK ADULT'"))
-        Assert.Equal(30.0, CDbl(Sql(db, "SELECT Price FROM Tariff WHERE Label='DAY CHILD' AND Category='Child'")))
-        Assert.Contains("Import B1: 3 rows written.", File.ReadAllText(GB.G7Path & "/log/GUIGGImport.log"))
+        Dim before As Long = CLng(Sql(db, "SELECT COUNT(*) FROM Ticket"))
+        Try
+            Assert.True(GGIMP.RunAutomatic("B1"), GB.Error.ToString())
+            Assert.Equal(before + 3, CLng(Sql(db, "SELECT COUNT(*) FROM Ticket")))
+            Assert.Equal("Week pass", Ticket("WEEK").Label.Value)
+            Assert.Contains("Import B1: 3 rows written.", File.ReadAllText(GB.G7Path & "/log/GUIGGImport.log"))
+            Sql(db, "DELETE FROM Ticket WHERE Code='HALF'")
+            Assert.False(GGIMP.RunAutomatic("B1"))
+            Assert.Contains("UNIQUE constraint failed", GB.Error.ToString())
+            Assert.Null(Ticket("HALF"))
+        Finally
+            DeleteSampleTickets(db)
+        End Try
     End Sub
 
     <Fact>
     Public Sub TheBatchListRunsTheSelectedBatchAndShowsTheOutcome()
         Dim db As String = Connect()
-        Dim before As Long = CLng(Sql(db, "SELECT COUNT(*) FROM Tariff"))
+        Dim before As Long = CLng(Sql(db, "SELECT COUNT(*) FROM Ticket"))
         GGIMP.ShowBatchList()
         Dim list As GUI.frmDefinitionList = Application.OpenForms.OfType(Of GUI.frmDefinitionList)().Single()
         Try
@@ -159,23 +186,24 @@ Public Class ImportTest
             grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "B1").Cells(0)
             Dim cmdRun As Button = list.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().Single(Function(b) b.Text = "Run")
             Assert.Equal("Import B1: 3 rows written.", CloseNextBox(AddressOf cmdRun.PerformClick))
-            Assert.Equal(before + 3, CLng(Sql(db, "SELECT COUNT(*) FROM Tariff")))
+            Assert.Equal(before + 3, CLng(Sql(db, "SELECT COUNT(*) FROM Ticket")))
         Finally
             list.Close()
+            DeleteSampleTickets(db)
         End Try
     End Sub
 
     <Fact>
     Public Sub ARecordThatDoesNotConvertRollsTheImportBackAndIsReported()
         Dim db As String = Connect()
-        Dim source As String = GB.GPath & "/Import/Tariff.csv"
+        Dim source As String = GB.GPath & "/Import/Ticket.csv"
         Dim sample As String = File.ReadAllText(source)
-        Dim before As Long = CLng(Sql(db, "SELECT COUNT(*) FROM Tariff"))
-        File.WriteAllText(source, "DAY;ADULT;45.50;A" & vbLf & "DAY;CHILD;thirty;C" & vbLf)
+        Dim before As Long = CLng(Sql(db, "SELECT COUNT(*) FROM Ticket"))
+        File.WriteAllText(source, "HALF;1;Half-day pass" & vbLf & "WEEK;one;Week pass" & vbLf)
         Try
             Assert.False(GGIMP.RunAutomatic("B1"))
-            Assert.Contains("Line 2, field 3: 'thirty' is not a number.", GB.Error.ToString())
-            Assert.Equal(before, CLng(Sql(db, "SELECT COUNT(*) FROM Tariff")))
+            Assert.Contains("Line 2, field 2: 'one' is not a integer.", GB.Error.ToString())
+            Assert.Equal(before, CLng(Sql(db, "SELECT COUNT(*) FROM Ticket")))
         Finally
             File.WriteAllText(source, sample)
         End Try
@@ -194,7 +222,7 @@ Public Class ImportTest
         Dim folder As String = NewInstallation()
         Try
             RunProgram("GUIGImport.exe", "01,B1", folder)
-            Assert.Equal(0L, CLng(Sql(folder & "/Data/Current/DB/01/GGImport.mdb", "SELECT COUNT(*) FROM Tariff")))
+            Assert.Equal(0L, CLng(Sql(folder & "/Data/Current/DB/GData.mdb", "SELECT COUNT(*) FROM Ticket WHERE Code='WEEK'")))
             Assert.False(File.Exists(folder & "/G7/log/GUIGGImport.log"))
         Finally
             Directory.Delete(folder, True)

@@ -101,6 +101,18 @@ Friend Module Programs
         answerer.Start()
     End Sub
 
+    ''' <summary>A row typed into the grid of a definition list as a user does: its new row entered, its cells set, the row left.</summary>
+    Public Sub TypeNewRow(ByVal list As GUI.frmDefinitionList, ByVal ParamArray values As Object())
+        Dim grid As DataGridView = list.Controls.OfType(Of DataGridView)().Single()
+        grid.CurrentCell = grid.Rows(grid.NewRowIndex).Cells(0)
+        Dim row As DataGridViewRow = grid.CurrentRow
+        For i As Integer = 0 To values.Length - 1
+            grid.CurrentCell = row.Cells(i)
+            row.Cells(i).Value = values(i)
+        Next
+        grid.CurrentCell = grid.Rows(0).Cells(0)
+    End Sub
+
     ''' <summary>A fresh installation in a folder of its own.</summary>
     Public Function NewInstallation() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "gbie-" & Guid.NewGuid().ToString("N"))

@@ -54,7 +54,7 @@ Namespace GGExport
 
         ''' <summary>Writes the file of one export: the rows of its table export (in the dates, within its limit), formatted by its lines.</summary>
         Private Function RunExport(ByVal code As String) As Boolean
-            Dim def As DataTable = GGEXP.Query("SELECT e.FileName, e.Separator, e.LimitCode, e.CounterCode, t.SourceTable, t.DateColumn FROM ExportDef e INNER JOIN TableExp t ON t.Code=e.TableExpCode WHERE e.Code=@p0", code)
+            Dim def As DataTable = GGEXP.Query("SELECT e.FileName, e.Separator, e.LimitCode, e.CounterCode, t.SourceTable, t.DateColumn, t.DataSource FROM ExportDef e INNER JOIN TableExp t ON t.Code=e.TableExpCode WHERE e.Code=@p0", code)
             If def Is Nothing Then Return False
             If def.Rows.Count = 0 Then Return Fail("Unknown export " & code & " or its table export.")
             Dim d As DataRow = def.Rows(0)
@@ -76,7 +76,16 @@ Namespace GGExport
                 where.Add("[" & Text(limit.Rows(0)("ColumnName")) & "]=@p" & values.Count)
                 values.Add(Text(limit.Rows(0)("Value")))
             End If
-            Dim source As DataTable = GGEXP.Query("SELECT * FROM [" & Text(d("SourceTable")) & "]" & If(where.Count > 0, " WHERE " & String.Join(" AND ", where), ""), values.ToArray())
+            Dim sql As String = "SELECT * FROM [" & Text(d("SourceTable")) & "]" & If(where.Count > 0, " WHERE " & String.Join(" AND ", where), "")
+            Dim source As DataTable
+            If Text(d("DataSource")) = "" Then
+                source = GGEXP.Query(sql, values.ToArray())
+            Else
+                Using db As New GMDB
+                    If Not db.Init(Text(d("DataSource"))) Then Return Fail("The data source " & Text(d("DataSource")) & " cannot be opened.")
+                    source = db.Query(sql, values.ToArray())
+                End Using
+            End If
             If source Is Nothing Then Return False
 
             Dim number As String = ""

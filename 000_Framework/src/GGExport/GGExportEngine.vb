@@ -6,7 +6,8 @@ Namespace GGExport
     ''' <summary>
     ''' The export engine. Its definitions are kept in the company's export database (the data
     ''' source GPath\INI\GGExport.ini [Database] GGExport names, followed by the company code):
-    ''' TableExp (a table of the company's data and its date column), ExportLine (the output fields
+    ''' TableExp (a table of the company's data, its date column and its data source, as G7Path\odbc.ini
+    ''' names it; none: this database), ExportLine (the output fields
     ''' of an export: source column, width, format, translation), ExportDef (an export: its file name
     ''' under GPath, with {counter} and {date}; its table export, separator (none: fixed width),
     ''' limit and counter), Translation (value to value), ExportLimit (rows whose column holds a

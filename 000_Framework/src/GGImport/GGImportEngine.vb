@@ -8,11 +8,12 @@ Namespace GGImport
     ''' <summary>
     ''' The import engine. Its definitions are kept in the company's import database (the data
     ''' source GPath\INI\GGImport.ini [Database] GGImport names, followed by the company code):
-    ''' ImportDef (an import: its source file under GPath, CSV or FIXED, separator, target table),
+    ''' ImportDef (an import: its source file under GPath, CSV or FIXED, separator, target table, and
+    ''' the data source of that table, as G7Path\odbc.ini names it; none: this database),
     ''' ImportLine (a source field: its number or start and length, the target column, its type
     ''' TEXT, INTEGER, NUMBER or DATE, its translation), Translation (a source value to a target value),
     ''' Builder (a target column composed of source fields: "{1} {2}"), ImportBatch (imports run in
-    ''' the order listed). An import writes its target rows, in the same database, in one transaction.
+    ''' the order listed). An import writes its target rows in one transaction.
     ''' Failures fill GB.Error.
     ''' </summary>
     Public Class GGImportEngine
@@ -104,7 +105,7 @@ Namespace GGImport
 
         ''' <summary>Reads the source file of the import, maps, translates, builds and writes its rows in one transaction.</summary>
         Private Function RunImport(ByVal code As String, ByRef count As Integer) As Boolean
-            Dim def As DataTable = Query("SELECT SourceFile, Format, Separator, TargetTable FROM ImportDef WHERE Code=@p0", code)
+            Dim def As DataTable = Query("SELECT SourceFile, Format, Separator, TargetTable, DataSource FROM ImportDef WHERE Code=@p0", code)
             If def Is Nothing Then Return False
             If def.Rows.Count = 0 Then Return Fail("Unknown import " & code & ".", code)
             Dim lines As DataTable = Query("SELECT Field, TargetColumn, Start, Length, Type, TranslationCode FROM ImportLine WHERE ImportCode=@p0 ORDER BY Field", code)
@@ -133,7 +134,13 @@ Namespace GGImport
             Dim sql As String = "INSERT INTO [" & CStr(d("TargetTable")) & "] (" & String.Join(",", columns) & ") VALUES (" & String.Join(",", names) & ")"
 
             Dim records As String() = File.ReadAllLines(source, Text.Encoding.Default)
-            Dim ok As Boolean = DB IsNot Nothing AndAlso DB.BeginTransaction()
+            Dim target As GMDB = DB
+            Dim dataSource As String = If(IsDBNull(d("DataSource")), "", CStr(d("DataSource")))
+            If dataSource <> "" Then
+                target = New GMDB
+                If Not target.Init(dataSource) Then Return Fail("The data source " & dataSource & " cannot be opened.", code)
+            End If
+            Dim ok As Boolean = target IsNot Nothing AndAlso target.BeginTransaction()
             If Not ok Then Return False
             count = 0
             For n As Integer = 0 To records.Length - 1
@@ -171,11 +178,12 @@ Namespace GGImport
                     Next
                     values.Add(built)
                 Next
-                ok = Execute(sql, values.ToArray())
+                ok = target.Execute(sql, values.ToArray())
                 If Not ok Then Exit For
                 count += 1
             Next
-            DB.EndTransaction(ok)
+            target.EndTransaction(ok)
+            If dataSource <> "" Then target.Dispose()
             Return ok
         End Function
 

@@ -17,7 +17,8 @@ Namespace GUI
         Private ReadOnly mTable As String
         Private ReadOnly mKeys As Integer
         Private ReadOnly mRun As Func(Of String, String)
-        Private ReadOnly grdList As New DataGridView With {.Dock = DockStyle.Fill}
+        Private ReadOnly mAllowUpdate As Boolean
+        Private grdList As DataGridView
         Private mRows As DataTable
 
         ''' <summary>The list of table (its first keys columns identify a row); run gives the outcome of a run of a code, Nothing for no run.</summary>
@@ -26,6 +27,7 @@ Namespace GUI
             mTable = table
             mKeys = keys
             mRun = run
+            mAllowUpdate = allowUpdate
             Text = title
             ClientSize = New Size(640, 360)
             Dim bar As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 34, .FlowDirection = FlowDirection.RightToLeft}
@@ -36,10 +38,6 @@ Namespace GUI
             AddHandler cmdSave.Click, Sub() If Not Save() Then GErrorMessage.Display(GBGlobal.GB.Error, False, "")
             AddHandler cmdRun.Click, Sub() RunSelected()
             bar.Controls.AddRange(New Control() {cmdClose, cmdSave, cmdRun})
-            grdList.ReadOnly = Not allowUpdate
-            grdList.AllowUserToAddRows = allowUpdate
-            grdList.AllowUserToDeleteRows = allowUpdate
-            Controls.Add(grdList)
             Controls.Add(bar)
             Reload()
         End Sub
@@ -60,13 +58,21 @@ Namespace GUI
                 order.Add(mRows.Columns(i).ColumnName)
             Next
             mRows.DefaultView.Sort = String.Join(",", order)
+            mRows = mRows.DefaultView.ToTable()
             mRows.AcceptChanges()
+            ' a new grid for the rows read: under Mono a grid keeps the state of a row being added across a new data source
+            If grdList IsNot Nothing Then grdList.Dispose()
+            grdList = New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = Not mAllowUpdate, .AllowUserToAddRows = mAllowUpdate, .AllowUserToDeleteRows = mAllowUpdate}
+            Controls.Add(grdList)
+            grdList.BringToFront()
+            grdList.Focus()
             grdList.DataSource = mRows
         End Sub
 
         ''' <summary>Writes the rows added, changed and deleted; False (GB.Error filled) when one fails.</summary>
         Public Function Save() As Boolean
             grdList.EndEdit()
+            grdList.BindingContext(mRows).EndCurrentEdit()
             Dim changes As DataTable = mRows.GetChanges()
             If changes Is Nothing Then Return True
             Dim cols As New List(Of String)
@@ -79,6 +85,8 @@ Namespace GUI
             Next
             Dim ok As Boolean = True
             For Each row As DataRow In changes.Rows
+                ' the grid under Mono adds an empty row where the user only entered its new row
+                If row.RowState = DataRowState.Added AndAlso Array.TrueForAll(row.ItemArray, Function(v) IsDBNull(v)) Then Continue For
                 Dim values As New List(Of Object)
                 Select Case row.RowState
                     Case DataRowState.Deleted

@@ -1,21 +1,19 @@
--- Export database of company 01 (data source GGExport01): the export engine's definitions and the
--- sales the sample export reads. Batch EXP1 (automatic, dates needed, last run 15.01.2025) runs export
--- SALES: the cash sales (limit CASH) of the days asked, one line each (date, ticket translated by TCK,
--- amount), into Export\Sales<counter>.txt under GPath, counter N1. Batch MAN is not run unattended.
-CREATE TABLE TableExp (Code varchar(10) COLLATE NOCASE NOT NULL PRIMARY KEY, Label varchar(50), SourceTable varchar(50), DateColumn varchar(50));
+-- Export database of company 01 (data source GGExport01): the export engine's definitions. Batch EXP1
+-- (automatic, dates needed, last run 14.01.2025) runs export SALES: the sales (limit SALE: sale operations)
+-- of the accounting (table SaleOperation of data source GAccount01) in the days asked, one line each (date,
+-- ticket translated by TCK, amount), into Export\Sales<counter>.txt under GPath, counter N1. Batch MAN is
+-- not run unattended.
+CREATE TABLE TableExp (Code varchar(10) COLLATE NOCASE NOT NULL PRIMARY KEY, Label varchar(50), SourceTable varchar(50), DateColumn varchar(50), DataSource varchar(50));
 CREATE TABLE ExportLine (ExportCode varchar(10) COLLATE NOCASE NOT NULL, Position integer NOT NULL, SourceColumn varchar(50), Width integer, Format varchar(20), TranslationCode varchar(10), PRIMARY KEY (ExportCode, Position));
 CREATE TABLE ExportDef (Code varchar(10) COLLATE NOCASE NOT NULL PRIMARY KEY, Label varchar(50), FileName varchar(255), TableExpCode varchar(10), Separator varchar(5), LimitCode varchar(10), CounterCode varchar(10));
 CREATE TABLE Translation (Code varchar(10) COLLATE NOCASE NOT NULL, SourceValue varchar(50) NOT NULL, TargetValue varchar(50), PRIMARY KEY (Code, SourceValue));
 CREATE TABLE ExportLimit (Code varchar(10) COLLATE NOCASE NOT NULL PRIMARY KEY, Label varchar(50), ColumnName varchar(50), Value varchar(50));
 CREATE TABLE NumCounter (Code varchar(10) COLLATE NOCASE NOT NULL PRIMARY KEY, Label varchar(50), Value integer NOT NULL DEFAULT 0);
 CREATE TABLE ExportBatch (Code varchar(10) COLLATE NOCASE NOT NULL PRIMARY KEY, Label varchar(50), AllowAutomatic bit NOT NULL DEFAULT 0, NeedDates bit NOT NULL DEFAULT 0, LastRun datetime, Exports varchar(255));
-CREATE TABLE Sale (SaleDate datetime, TicketCode varchar(5), PriceGroupCode varchar(5), PaymentCode varchar(5), Amount double);
-INSERT INTO TableExp VALUES ('SALE', 'Sales', 'Sale', 'SaleDate');
-INSERT INTO ExportLine VALUES ('SALES', 1, 'SaleDate', 8, 'yyyyMMdd', NULL), ('SALES', 2, 'TicketCode', 6, NULL, 'TCK'), ('SALES', 3, 'Amount', 10, '0.00', NULL);
-INSERT INTO ExportDef VALUES ('SALES', 'Cash sales', 'Export\Sales{counter}.txt', 'SALE', ';', 'CASH', 'N1');
+INSERT INTO TableExp VALUES ('SALE', 'Sales', 'SaleOperation', 'OperationDate', 'GAccount01');
+INSERT INTO ExportLine VALUES ('SALES', 1, 'OperationDate', 8, 'yyyyMMdd', NULL), ('SALES', 2, 'TicketCode', 6, NULL, 'TCK'), ('SALES', 3, 'Amount', 10, '0.00', NULL);
+INSERT INTO ExportDef VALUES ('SALES', 'Sales', 'Export\Sales{counter}.txt', 'SALE', ';', 'SALE', 'N1');
 INSERT INTO Translation VALUES ('TCK', 'DAY', 'D01'), ('TCK', 'WEEK', 'W01');
-INSERT INTO ExportLimit VALUES ('CASH', 'Cash only', 'PaymentCode', 'CASH');
+INSERT INTO ExportLimit VALUES ('SALE', 'Sale operations only', 'OperationType', '0');
 INSERT INTO NumCounter VALUES ('N1', 'Sales files', 0);
-INSERT INTO ExportBatch VALUES ('EXP1', 'Daily sales', 1, 1, '2025-01-15 00:00:00', 'SALES'), ('MAN', 'Sales on demand', 0, 0, NULL, 'SALES');
-INSERT INTO Sale VALUES ('2025-01-15 10:00:00', 'DAY', 'ADULT', 'CASH', 45.5), ('2025-01-16 09:30:00', 'DAY', 'ADULT', 'TP', 45.5),
-  ('2025-01-16 11:00:00', 'WEEK', 'CHILD', 'CASH', 150), ('2025-01-17 10:00:00', 'DAY', 'CHILD', 'CASH', 30);
+INSERT INTO ExportBatch VALUES ('EXP1', 'Daily sales', 1, 1, '2025-01-14 00:00:00', 'SALES'), ('MAN', 'Sales on demand', 0, 0, NULL, 'SALES');
