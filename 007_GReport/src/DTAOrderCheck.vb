@@ -30,7 +30,7 @@ Public Class GReportDTAOrder
 
         ' Earlier results are cleared first so each run stores only the orders found for this
         ' company and period.
-        GGlobal.MRDTAOrders.DeleteAllGRDTAOrders()
+        Make = GGlobal.MRDTAOrders.DeleteAllGRDTAOrders()
 
         GGDta.Init()
         Dim IntOrderList As List(Of IntegrationOrder) = GGDta.GetIntegratedOrder(Company, DateDeb, DateEnd)
@@ -61,7 +61,7 @@ Public Class GReportDTAOrder
 
 
         For Each testOrder As DTAOrderChecker In resultOrderList
-            GGlobal.MRDTAOrders.AddNewGRDTAOrder(testOrder)
+            Make = GGlobal.MRDTAOrders.AddNewGRDTAOrder(testOrder)
         Next
     End Function
     Private Function CheckAccount(ByVal intOrder As GDta.IntegrationOrder, ByRef accountAmount As Decimal) As Boolean

@@ -508,9 +508,9 @@ Public Class GReportAnomaliesBook
 
         GGlobal.GRI.CR.WindowTitle = GGlobal.GRI.CR.ReportTitle
 
-        ' Column header formulas start at index z, so z + 0 through z + 17 fill indices 4 through
-        ' 21.
-        z = 4
+        ' Column header formulas start at index z, after Header's FRHEndDate at 4, so z + 0
+        ' through z + 17 fill indices 5 through 22.
+        z = 5
 
         GGlobal.GRI.CR.FFormulas(z + 0) = "FGH1CashDeskModel='" & UpgradeSupport.GBasicGBGlobal_definst.GB.VBtoCR(GGlobal.MMessage.FindMessage(37, 21)) & "'"
         GGlobal.GRI.CR.FFormulas(z + 1) = "FGH1CashDesk='" & UpgradeSupport.GBasicGBGlobal_definst.GB.VBtoCR(GGlobal.MMessage.FindMessage(37, 22)) & "'"

@@ -170,9 +170,10 @@ Public Class GReportSTermBook
                     If Rec.Fields("OpType").Value = GetOperationCheckPayment Or Rec.Fields("OpType").Value = GetOperationBankCardPayment Then
                         
                         RSTermBook.OperationType = GDeclaration.EOperationType.EOTPayment
-                        ' Payments have no ticket, dates or deposit, so these are cleared for each
-                        ' payment row.
+                        ' Payments have no ticket, label, dates or deposit, so these are cleared
+                        ' for each payment row.
                         RSTermBook.Ticket.Value = ""
+                        RSTermBook.TicketLabel.Value = ""
                         RSTermBook.SaleDate.SetDateNull()
                         RSTermBook.StartValidityDate.SetDateNull()
                         RSTermBook.Deposit.Value = False

@@ -78,7 +78,13 @@ Public Class GReportTempoDoublon
                 LoadGlobal()
                 myResult.MoveNext()
             Loop
+            ' A run that ends the result set has no next barcode to write its last row.
+            If IsTempoDoublon Then
+                LoadTempoDoublon()
+                RTempoDoublon.AddNew(True)
             End If
+            End If
+        Make = RC
     End Function
     Public Sub Edit(ByRef destination As Short, ByRef Detail As Boolean)
         Dim C As String = String.Empty

@@ -17,6 +17,7 @@ Public Class AnomaliesBookTest
         book.Edit(0, g1, g2, g3, New GBString(""), Nothing)
         Dim shown = Report.Window()
         Assert.Contains("FRHEditComp='Company 1 (01)'", shown)
+        Assert.Contains("FRHEndDate='End Date: 01/31/2025'", shown)
         Assert.Contains("| 3 | Ticket not printed | ADMIN | D1 | 102", shown)
         Assert.Contains("| ADMIN (ADMIN)", shown)
         ' a user criterion that excludes the only cashier leaves nothing

@@ -85,10 +85,10 @@ Public Class SessionReportsTest
             Assert.True(gr.GetReportSListTerms(termList))
             Assert.Equal("V001", termList.Single().Voucher.Value)
 
-            ' the customer's sale (its day, whatever this machine's date format) and its term payment
+            ' the customer's sale (its day, whatever this machine's date format) and its term payment, without the sale's ticket label
             Dim book As New GReport.GReportSTermBook
             Assert.False(book.Make())
-            Assert.Equal({"1|DAY1|2025-01-15|1|20|0", "2||NULL|0|0|20"}, Report.Rows("SELECT OperationType, Ticket, IFNULL(DATE(SaleDate), 'NULL'), Quantity, Amount, TermAmount FROM RSTermBook ORDER BY OperationType"))
+            Assert.Equal({"1|DAY1|Day pass|2025-01-15|1|20|0", "2|||NULL|0|0|20"}, Report.Rows("SELECT OperationType, Ticket, TicketLabel, IFNULL(DATE(SaleDate), 'NULL'), Quantity, Amount, TermAmount FROM RSTermBook ORDER BY OperationType"))
             book.Edit(E, "Term book")
             Assert.Contains("FGF3Term='Term'", Report.Printed("STermBookEuro"))
             Dim termBook As New List(Of GReport.GRSTermBook)

@@ -23,15 +23,21 @@ Public Class TempoBooksTest
         Assert.Contains("PNbGrp;2;TRUE", text)
         Assert.Contains("ADMIN | Administrator  | 1234567 |  |  |  |  | 3 | 50 | 2 | -40", text)
 
-        ' the two credits of bar code BC0001
-        Dim doubles As New GReport.GReportTempoDoublon
-        doubles.Make(New GBString("01"), first, Report.Day("2025-01-31 23:59:59"), True)
-        Assert.Equal({"BC0001|09:20:00|20", "BC0001|09:25:00|20"}, Report.Rows("SELECT BarCode, substr(TempoDate, 12), Credit FROM TempoDoublon ORDER BY TempoDate"))
-        doubles.Header(company, "01", first, last, True)
-        doubles.Edit(0, True)
-        text = Report.Window()
-        Assert.Contains("FGHCardNumber='Card Number'", text)
-        Assert.Contains("BC0001 | 01/15/2025 09:25:00 | ADMIN | D1 | M1 | 1234567 | 20", text)
+        ' the two credits of bar code BC0001, and the run that ends the set whole: BC0003 credited at 09:30 and at 09:35
+        Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO CreditTemposki VALUES ('01', '01D120250115080000', 4, '2025-01-15 09:30:00', '1234567', 'BC0003', 15), ('01', '01D120250115080000', 5, '2025-01-15 09:35:00', '1234567', 'BC0003', 15)"), GB.Error.ToString())
+        Try
+            Dim doubles As New GReport.GReportTempoDoublon
+            Assert.True(doubles.Make(New GBString("01"), first, Report.Day("2025-01-31 23:59:59"), True), GB.Error.ToString())
+            Assert.Equal({"BC0001|09:20:00|20", "BC0001|09:25:00|20", "BC0003|09:30:00|15", "BC0003|09:35:00|15"}, Report.Rows("SELECT BarCode, substr(TempoDate, 12), Credit FROM TempoDoublon ORDER BY TempoDate"))
+            doubles.Header(company, "01", first, last, True)
+            doubles.Edit(0, True)
+            text = Report.Window()
+            Assert.Contains("FGHCardNumber='Card Number'", text)
+            Assert.Contains("BC0001 | 01/15/2025 09:25:00 | ADMIN | D1 | M1 | 1234567 | 20", text)
+            Assert.Contains("BC0003 | 01/15/2025 09:35:00 | ADMIN | D1 | M1 | 1234567 | 15", text)
+        Finally
+            GAccount.GA.ExecuteQuery("DELETE FROM CreditTemposki WHERE BarCode = 'BC0003'")
+        End Try
     End Sub
 
 End Class
