@@ -5,7 +5,8 @@ Namespace DAO
 
     Public Class Database
 
-        Friend Engine As SqlStandIn.SqliteDb
+        ''' <summary>The open file (GBasic.GMDBDAO runs the framework's own SQL on it, inside the engine's transaction).</summary>
+        Public Engine As SqlStandIn.SqliteDb
 
         Friend Sub New(ByVal engine As SqlStandIn.SqliteDb)
             Me.Engine = engine

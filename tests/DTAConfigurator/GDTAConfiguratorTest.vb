@@ -94,6 +94,25 @@ Public Class GDTAConfiguratorTest
     End Sub
 
     <Fact>
+    Public Sub AFailedImportLeavesTheModelAsItWas()
+        Using channel As New Channel
+            Try
+                Assert.True(GDTAConfigurator.Import(True, Evolis, channel.Config(), False), GDTAConfigurator.GetLastError())
+                Dim model As Func(Of String) = Function() String.Join("|", {"SaleChannel", "PointOfSaleConfig", "DeviceConfig", "Catalog"}.SelectMany(Function(t) ModelRows("SELECT * FROM " & t).Rows.Cast(Of DataRow).Select(Function(r) String.Join(";", r.ItemArray))))
+                Dim before As String = model()
+                File.AppendAllText(Path.Combine(channel.Folder, "SKI", "DTA1", "catalogs.txt"), "C400;Evening tickets" & vbLf)
+                File.AppendAllText(Path.Combine(channel.Folder, "SKI", "DTA1", "config.txt"), "Currency=CHF" & vbLf)
+                Assert.False(GDTAConfigurator.Import(True, Evolis, channel.Config(), False))
+                Assert.Contains("UNIQUE constraint failed: PointOfSaleConfig.Name", GDTAConfigurator.GetLastError())
+                Assert.Equal(before, model())
+                Assert.Equal(GDTAConfigurator.CheckImportNeededEnum.ImportNeeded, GDTAConfigurator.CheckImportNeeded())
+            Finally
+                Installation.Rebuild()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SetCatalogsEnabledForSaleAtTheChannelAndInTheModel()
         Using channel As New Channel
             Try

@@ -58,4 +58,14 @@ Public Class frmMainTest
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SettingsAreKeptBetweenRunsDefaultsIncluded()
+        Dim settings As Type = GetType(frmMain).Assembly.GetType("DTAConfigurator.My.MySettings")
+        Dim saved = CType(Activator.CreateInstance(settings, True), Configuration.ApplicationSettingsBase)
+        saved("Password") = "dta123"
+        saved.Save()
+        Dim read = CType(Activator.CreateInstance(settings, True), Configuration.ApplicationSettingsBase)
+        Assert.Equal({"SKI", "dta", "dta123", "http://localhost:8085/salechannel/", "DTA1"}, {"ShortName", "UserName", "Password", "BaseURL", "PointOfSaleName"}.Select(Function(n) CStr(read(n))))
+    End Sub
+
 End Class

@@ -70,6 +70,8 @@ Namespace GAutomat
             Dim db As GMDBDAO = Model()
             If db Is Nothing Then Return False
             Try
+                ' one transaction of the model: a failed import leaves it as it was (Dispose rolls back what is not committed)
+                If Not Checked(db.BeginTransaction()) Then Return False
                 If resetModel Then
                     If Not Empty(db) Then Return False
                     RaiseEvent ImportEvent("Model reset.")
@@ -88,10 +90,10 @@ Namespace GAutomat
                        Not Run(db, "INSERT INTO Catalog (Id, Name, SaleEnabled) VALUES (@p0, @p1, @p2)", c.Id, c.Name, Flag(c.SaleEnabled)) Then Return False
                     RaiseEvent ImportEvent("Catalog " & c.ToString() & " imported" & If(c.SaleEnabled, " (enabled for sale).", "."))
                 Next
+                If Not StoreDeviceConfig(db, dev, cfg.ReadSerialNumberOnly) OrElse Not Checked(db.EndTransaction(True)) Then Return False
             Finally
                 db.Dispose()
             End Try
-            If Not ChangeDeviceConfig(dev, cfg.ReadSerialNumberOnly) Then Return False
             RaiseEvent ImportEvent("Import done.")
             Return True
         End Function
@@ -124,12 +126,16 @@ Namespace GAutomat
             Dim db As GMDBDAO = Model()
             If db Is Nothing Then Return False
             Try
-                If Not Run(db, "DELETE FROM DeviceConfig") OrElse _
-                   Not Run(db, "INSERT INTO DeviceConfig (PrinterType, SerialPort, RotatePrint, Stack1, Stack2, KDModel, KDGateExt, ReadSerialNumberOnly) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)", _
-                           CInt(dev.PrinterType), dev.SerialPort, Flag(dev.RotatePrint), CInt(dev.Stack1), CInt(dev.Stack2), CInt(dev.KDModel), dev.KDGateExt, Flag(readSerialNumberOnly)) Then Return False
+                Return StoreDeviceConfig(db, dev, readSerialNumberOnly)
             Finally
                 db.Dispose()
             End Try
+        End Function
+
+        Private Shared Function StoreDeviceConfig(ByVal db As GMDBDAO, ByVal dev As DeviceConfig, ByVal readSerialNumberOnly As Boolean) As Boolean
+            If Not Run(db, "DELETE FROM DeviceConfig") OrElse _
+               Not Run(db, "INSERT INTO DeviceConfig (PrinterType, SerialPort, RotatePrint, Stack1, Stack2, KDModel, KDGateExt, ReadSerialNumberOnly) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)", _
+                       CInt(dev.PrinterType), dev.SerialPort, Flag(dev.RotatePrint), CInt(dev.Stack1), CInt(dev.Stack2), CInt(dev.KDModel), dev.KDGateExt, Flag(readSerialNumberOnly)) Then Return False
             RaiseEvent ImportEvent(String.Format("Printer {0} on serial port {1}{2}.", dev.PrinterType, dev.SerialPort, If(dev.RotatePrint, ", printing rotated", "")))
             RaiseEvent ImportEvent(String.Format("Stacks: {0}, {1}; key dispenser {2}, gate extension {3}.", dev.Stack1, dev.Stack2, dev.KDModel, dev.KDGateExt))
             RaiseEvent ImportEvent("Device configuration stored" & If(readSerialNumberOnly, " (read serial number only).", "."))
@@ -212,6 +218,12 @@ Namespace GAutomat
             If db.Execute(sql, values) Then Return True
             mLastError = GBGlobal.GB.Error.message.Message
             Return False
+        End Function
+
+        ''' <summary>ok; when not, the last error is the framework's.</summary>
+        Private Shared Function Checked(ByVal ok As Boolean) As Boolean
+            If Not ok Then mLastError = GBGlobal.GB.Error.message.Message
+            Return ok
         End Function
 
         Private Shared Function Empty(ByVal db As GMDBDAO) As Boolean

@@ -9,7 +9,6 @@ Namespace GBasic
 
         Private mEngine As DAO.DBEngine
         Private mBase As DAO.Database
-        Private mPath As String
 
         ''' <summary>Opens the file; False when it is missing or not a database.</summary>
         Public Function Init(ByVal path As String) As Boolean
@@ -17,7 +16,6 @@ Namespace GBasic
             Try
                 mEngine = New DAO.DBEngine
                 mBase = mEngine.OpenDatabase(path)
-                mPath = path
                 Return True
             Catch ex As Exception
                 GMDB.ReportError(ex)
@@ -37,12 +35,10 @@ Namespace GBasic
             End Get
         End Property
 
-        ''' <summary>Runs the framework's own query on the file, its values given as parameters @p0, @p1 ...; Nothing when it fails.</summary>
+        ''' <summary>Runs the framework's own query on the open file (inside its transaction), its values given as parameters @p0, @p1 ...; Nothing when it fails.</summary>
         Friend Function Query(ByVal sql As String, ByVal ParamArray values As Object()) As DataTable
             Try
-                Using file As SqlStandIn.SqliteDb = SqlStandIn.SqliteDb.Open(mPath, SqlStandIn.Dialect.Jet)
-                    Return file.Query(sql, values)
-                End Using
+                Return mBase.Engine.Query(sql, values)
             Catch ex As Exception
                 GMDB.ReportError(ex)
                 Return Nothing

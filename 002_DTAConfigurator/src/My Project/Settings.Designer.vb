@@ -37,6 +37,14 @@ Namespace My
             End Get
         End Property
 
+        'Mono's settings provider writes a setting still at its default as an empty value: each value is assigned first.
+        Public Overrides Sub Save()
+            For Each p As Global.System.Configuration.SettingsProperty In Me.Properties
+                Me(p.Name) = Me(p.Name)
+            Next
+            MyBase.Save()
+        End Sub
+
         <Global.System.Configuration.UserScopedSettingAttribute(), _
          Global.System.Configuration.DefaultSettingValueAttribute("SKI")> _
         Public Property ShortName() As String
