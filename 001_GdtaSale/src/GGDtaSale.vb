@@ -91,7 +91,7 @@ Public Class GGDtaSale
             Init = True
         End If
 
-        InitOK = True
+        InitOK = Init
 
         Return Init
     End Function
