@@ -482,7 +482,7 @@ Partial Public Class GSaleGenerator
                 ' produced a client. Each ticket qualifies if it has a CTNUM, its badge is
                 ' MilesNCash and the credit is non-zero. It then adds an LMAOT info holding the
                 ' credit, an LMCRD info holding the badge number, and a mile history record.
-                If MilesLoyaltyAllowed AndAlso Not aclient Is Nothing Then
+                If MilesLoyaltyAllowed AndAlso Not aclient Is Nothing AndAlso Not newTransaction Then
                     For Each TicketBadge In controller.Tickets
                         If String.IsNullOrEmpty(TicketBadge.CTNUM) Then
 
@@ -639,10 +639,10 @@ Partial Public Class GSaleGenerator
                     For Each TicketAttribute In Attributes
                         If SaleMoreInfoManager(pubTick, TicketAttribute.AKey.Value) = True Then
                             ' The info code is the part of AKey after the last "-", so "A-B-NAME"
-                            ' gives "NAME", and a key with no "-" is used whole. GMore.Add throws
-                            ' ArgumentException when one item yields the same code twice, counting
+                            ' gives "NAME", and a key with no "-" is used whole. GMore keeps one
+                            ' entry per code when one item yields the same code twice, counting
                             ' both order and ticket-item attributes.
-                            GMore.Add(TicketAttribute.AKey.Value.Substring(TicketAttribute.AKey.Value.LastIndexOf("-"c) + 1), TicketAttribute.AKey.Value)
+                            GMore(TicketAttribute.AKey.Value.Substring(TicketAttribute.AKey.Value.LastIndexOf("-"c) + 1)) = TicketAttribute.AKey.Value
                             newPass = 1
                             For Each valCtrl2 In controller.Tickets
                                 respPassBadgeInfo = New GSSaleMoreInfo
@@ -691,7 +691,7 @@ Partial Public Class GSaleGenerator
                 If StartTransaction = True Then
                     For Each TKAttribute In TicketAttributes
                         If SaleMoreInfoManager(pubTick, TKAttribute.AKey.Value) = True Then
-                            GMore.Add(TKAttribute.AKey.Value.Substring(TKAttribute.AKey.Value.LastIndexOf("-"c) + 1), TKAttribute.AKey.Value)
+                            GMore(TKAttribute.AKey.Value.Substring(TKAttribute.AKey.Value.LastIndexOf("-"c) + 1)) = TKAttribute.AKey.Value
                             newPass = 1
                             For Each valCtrl10 In controller.Tickets
                                 respPassBadgeInfo = New GSSaleMoreInfo
@@ -864,10 +864,10 @@ Partial Public Class GSaleGenerator
             Else
                 If TotalAmount >= 0 Then
                     GSO.OperationType = GSale.GDeclaration.EOperation.RatioP
-                    GSO.Amount.Value = OrderAmount
+                    GSO.Amount.Value = OrderAmount * -1
                 Else
                     GSO.OperationType = GSale.GDeclaration.EOperation.RatioM
-                    GSO.Amount.Value = OrderAmount * -1
+                    GSO.Amount.Value = OrderAmount
                 End If
             End If
 
