@@ -191,6 +191,7 @@ Partial Public Class GSaleGenerator
         AddSalesOfDTAOrder = GGC.BeginTransaction()
         If AddSalesOfDTAOrder = False Then
             AddSalesOfDTAOrder = GGC.EndTransaction(False)
+            TransactionEnded = GSL.EndTransaction(False)
             GGlobal.trace.Print(TraceLevel.Err, GGlobal.Error.message.Message)
             RaiseEvent ErrorEvent(GGlobal.Error)
             Return False
@@ -417,7 +418,8 @@ Partial Public Class GSaleGenerator
         ' Fin de la transaction pour GsaleManuel
         TransactionEnded = GSL.EndTransaction(AddSalesOfDTAOrder)
         ' Fin de la transaction pour GClient
-        TransactionEnded = GGC.EndTransaction(AddSalesOfDTAOrder)
+        TransactionEnded = GGC.EndTransaction(AddSalesOfDTAOrder) And TransactionEnded
+        AddSalesOfDTAOrder = AddSalesOfDTAOrder And TransactionEnded
     End Function
 
     Private Function MainTicketFirst(ByVal OrderCol As GBasic.GGenericCollection(Of IntegrationTicketOrder)) As GBasic.GGenericCollection(Of IntegrationTicketOrder)
