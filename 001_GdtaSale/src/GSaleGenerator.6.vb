@@ -79,6 +79,7 @@ Partial Public Class GSaleGenerator
                         TicketOrder.MainOrderItemID.Value = "0"
                         NewTicketOrderCol.Add(TicketOrder, , NewTicketOrderCol.IndexOf(OldOrder))
                         keycodeExists = True
+                        Exit For
                     End If
 
                 Next
@@ -248,6 +249,12 @@ Partial Public Class GSaleGenerator
                 ' order client.
                 If TypeOf CustomContact Is GDta.GB2CContact Then
                     ReturnSuccess = GPersonToClient.person2Client(CustomContact, Person, ST.OrderDate)
+                    If Not ReturnSuccess Then
+                        GGlobal.Error.Level = GBasic.GDeclaration.EErrorLevel.ERR_INFO
+                        trace.Print(TraceLevel.DError, GGlobal.Error.message.Message)
+                        RaiseEvent ErrorEvent(GGlobal.Error)
+                        Return False
+                    End If
                 Else
                     Person = client
                 End If
