@@ -434,7 +434,8 @@ Partial Public Class GSaleGenerator
             Next
 
             ' The last open shift is closed once all orders are handled.
-            If cashstatestarted Then res = GGlobal.GSaleGSLGlobal_definst.GSL.StopCashDesk(AccountingDate)
+            renew = True
+            If cashstatestarted Then renew = GGlobal.GSaleGSLGlobal_definst.GSL.StopCashDesk(AccountingDate)
 
             GGlobal.GSaleGSLGlobal_definst.GSL.DisconnectSCashState()
 
