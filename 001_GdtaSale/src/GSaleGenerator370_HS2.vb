@@ -206,22 +206,24 @@ Partial Public Class GSaleGenerator
                         ' The "370-Domain" property value is kept as Domain and also converted to
                         ' the cash desk id, so it must be numeric.
                         retour = GPP.Find(publishedTicket.CompanyCode, publishedTicket.InternalRef, New GBasic.GBString("370-Domain"))
-                        ' When the property is not found, EmitDomain, CashDeskCode and
-                        ' ControlNumber keep their earlier values, and UPID is still built from
-                        ' them below.
+                        ' When the property or its web cash desk is not found, EmitDomain,
+                        ' CashDeskCode and ControlNumber keep their earlier values, and UPID is
+                        ' still built from them below.
                         If retour Then
                             Domain = GPP.PValue.Value
                             idg7 = CInt(GPP.PValue.Value)
                             retour = g370CD.Find(publishedTicket.CompanyCode, idg7)
-                            idpr = New DTAReservationIdView
-                            idpr.ClientId = g370CD.ClientID.Value
-                            idpr.TicketItemId = OrderItem.TicketItemID.Value
+                            If retour Then
+                                idpr = New DTAReservationIdView
+                                idpr.ClientId = g370CD.ClientID.Value
+                                idpr.TicketItemId = OrderItem.TicketItemID.Value
 
-                            ids7p = GAccessControl.CurrentAccessControl.GetG7PermissionId(idpr, tick.ACReservationNumber.Value)
-                            CashDeskCode = ids7p.CashDeskCode
+                                ids7p = GAccessControl.CurrentAccessControl.GetG7PermissionId(idpr, tick.ACReservationNumber.Value)
+                                CashDeskCode = ids7p.CashDeskCode
 
-                            tick.ControlNumber = ids7p.SerialNumber
-                            EmitDomain = ids7p.CompanyCode
+                                tick.ControlNumber = ids7p.SerialNumber
+                                EmitDomain = ids7p.CompanyCode
+                            End If
                         End If
                     End If
                     ' UPID joins domain, cash desk and control number with underscores, e.g.
@@ -289,8 +291,11 @@ Partial Public Class GSaleGenerator
                 ' replaces the earlier photo.
                 strem = New IO.FileStream(Rep, IO.FileMode.Create)
 
-                strem.Write(img, 0, img.Length)
-                strem.Close()
+                Try
+                    strem.Write(img, 0, img.Length)
+                Finally
+                    strem.Close()
+                End Try
             Next
         End Sub
 
