@@ -490,12 +490,12 @@ Public Class GFiscalDevice
 	End Sub
 
 	Friend Sub LoadConfig(ByVal config As GBasic.GConfig)
-		GGlobal.GDevI.Config.ReadBoolean(_fiscalDevice, "Enabled", False, Params.Enabled)
+		config.ReadBoolean(_fiscalDevice, "Enabled", False, Params.Enabled)
 		Dim channel As String = Nothing
-		GGlobal.GDevI.Config.ReadString(_fiscalDevice, "CommunicationChannel", "", channel)
+		config.ReadString(_fiscalDevice, "CommunicationChannel", "", channel)
 		Me.Params.CommunicationChannel = Trim(channel)
 		Dim id As String = Nothing
-		GGlobal.GDevI.Config.ReadString(_fiscalDevice, "DeviceId", "", id)
+		config.ReadString(_fiscalDevice, "DeviceId", "", id)
 		Me.Params.DeviceId = Trim(id)
 	End Sub
 
