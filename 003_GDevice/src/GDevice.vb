@@ -236,9 +236,9 @@ Public Class GReader
     End Function
 
     Public Overrides Function GetHashCode() As Integer
-        ' The hash follows ReaderCode, so it changes whenever the reader's position in the
-        ' shared list changes.
-        Return CInt(Me.ReaderCode)
+        ' The hash follows identity, like Equals, so it stays the same when the reader's
+        ' position in the shared list changes.
+        Return MyBase.GetHashCode()
     End Function
     ''' <summary>
     ''' réinitialise complètement la collection
@@ -758,6 +758,7 @@ Public Class GPT
             ' Each "Payment<n>" entry is "type,mode", split at the first comma: "A, 2" gives
             ' type "A" and mode "2".
             lngPosition = InStr(strPaymentDetail, ",")
+            If lngPosition = 0 Then Continue For
             PaymentType = Trim$(Left(strPaymentDetail, lngPosition - 1))
             Linked = Trim$(Mid(strPaymentDetail, lngPosition + 1))
             ' For the Concert terminal, "0" and "1" are kept, "2" becomes "C", and any other
