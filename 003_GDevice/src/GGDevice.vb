@@ -66,6 +66,7 @@ Public Class GGDevice
 
     Public Function ConnectDB() As Boolean
 
+        DisconnectDB()
         MDB = New GMDB
         ConnectDB = MDB.Init(DSN)
 
