@@ -60,16 +60,24 @@ Friend Class GMRequest
                 Dim Pattern As String = printer.Connection & "\PRINT\WAIT\" & Critere
                 ' Dir with a pattern starts a listing and Dir() continues it. No other Dir call
                 ' may run inside this loop, or the listing is lost.
+                ' A file that cannot be deleted ends the cancellation, but the printer is resumed first.
+                On Error GoTo Resume_Printer
                 File = Dir(Pattern, FileAttribute.Normal)
                 While File <> ""
                     ' Dir returns only the file name, so the folder is prefixed again.
                     Kill(printer.Connection & "\PRINT\WAIT\" & File)
                     File = Dir()
                 End While
+                On Error GoTo 0
                 OK = StopPausePrint(printer.LocalPrinterCode)
             End If
         Next
 
+        Exit Sub
+Resume_Printer:
+        Dim Failure As Exception = Err.GetException()
+        OK = StopPausePrint(printer.LocalPrinterCode)
+        Throw Failure
     End Sub
 
     ''' <summary>
@@ -427,10 +435,21 @@ Friend Class GMRequest
     End Function
 
     ''' <summary>
-    ''' Deletes the pause file under GLocalPath. LocalPrinterCode is not used.
+    ''' Deletes the pause file under the printer's connection folder, or under GLocalPath when the
+    ''' printer code is unknown.
     ''' </summary>
     Public Function StopPausePrint(ByRef LocalPrinterCode As Short) As Boolean
-        StopPausePrint = GetFile(PauseTSKPrinting, True)
+        Dim O As GPrinter = GPrinter.GetPrinter(LocalPrinterCode)
+        If O Is Nothing Then
+            StopPausePrint = GetFile(PauseTSKPrinting, True)
+        Else
+            Dim FullFILE As String = O.Connection & "\" & PauseTSKPrinting
+            Dim Found As Boolean = Dir(FullFILE, FileAttribute.Normal) <> ""
+            If Found Then
+                Kill(FullFILE)
+            End If
+            StopPausePrint = Found
+        End If
     End Function
 
     ''' <summary>
