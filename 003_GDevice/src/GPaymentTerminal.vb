@@ -273,7 +273,7 @@ Public Class GPaymentTerminal
     ''' </summary>
     Private Shared Function Load(ByVal filename As String) As GPaymentTerminal
         Dim paymentterminal As GPaymentTerminal
-        Using o = New FileStream(filename, FileMode.Open)
+        Using o = New FileStream(filename, FileMode.Open, FileAccess.Read)
             Dim x As New XmlSerializer(GetType(GPaymentTerminal))
             paymentterminal = DirectCast(x.Deserialize(o), GPaymentTerminal)
             o.Close()
