@@ -321,6 +321,7 @@ Public Class GPrinterType
                 index = index + 1
             End If
         Next
+        ReDim Preserve result(index - 1)
         Return result
     End Function
 
@@ -334,8 +335,8 @@ Public Class GPrinterType
     ''' </summary>
     Public Shared Sub Init()
         Dim newtype As GPrinterType
-        ' EPTNone must be in the catalogue exactly once, because GetAllPrinterTypes sizes its
-        ' result on that.
+        ' GetAllPrinterTypes sizes its result on EPTNone being in the catalogue exactly once, and
+        ' trims any slots left unused.
         AddNewPrinterType(New GPrinterType(EPrinterType.EPTNone, 9600I, 8S, "N"c, 1S, EConnectType.EC232C, _
             EPictureType.Monochrone, 250S, 210S, EConnectType.EC232C, 0, New PrinterSource() {PrinterSource.Paper}))
         AddNewPrinterType(New GPrinterType(EPrinterType.EPTThomson, 9600I, 8S, "N"c, 1S, EConnectType.EC232C, _
