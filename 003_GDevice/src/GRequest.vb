@@ -116,7 +116,7 @@ Public Class GRequest
     '/  DATE MODIFICATION  : 03-01-2018
     Friend Function Load(ByVal path As String) As Boolean
         ' Reads the file with FileShare.None, so it waits until no other process holds it. It
-        ' retries every 30 ms until the read succeeds, with no limit.
+        ' retries every 30 ms until the read succeeds, with no limit, unless the file is missing.
         Dim fileContent As Byte() = Nothing
         Dim success As Boolean
         Do
@@ -126,6 +126,9 @@ Public Class GRequest
                 ReDim fileContent(CInt(file.Length - 1))
                 file.Read(fileContent, 0, CInt(file.Length))
                 file.Close()
+            Catch ex As IO.FileNotFoundException
+                GGlobal.TracePrint(GBasicCS.TraceLevel.tlError, "Request load error: " & path & " " & ex.Message)
+                Return False
             Catch ex As Exception
                 Threading.Thread.Sleep(30)
                 success = False
@@ -179,7 +182,7 @@ Public Class GRequest
                 Catch ex As IO.DirectoryNotFoundException                    ' folder does not exist
                     GGDevice.TraceWithRequest(GBasicCS.TraceLevel.tlError, "Cannot save request because directory does not exist:" & ex.ToString(), Me)
                     Return False
-                Catch ex As IO.IOException                              ' prevent sharing violation
+                Catch ex As IO.IOException When (ex.HResult And &HFFFF) = 32 OrElse (ex.HResult And &HFFFF) = 33 ' prevent sharing violation
                     Threading.Thread.Sleep(10)
                 Catch ex As Exception
                     ' Any other error counts toward a limit of 5 attempts before the save gives
