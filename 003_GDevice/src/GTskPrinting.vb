@@ -117,8 +117,8 @@ Public Class GTskPrinting
             Return False
         Else
             sPath = Nothing
-            ' WaitStatus has no timeout; it returns only after the task writes a status of at
-            ' least three characters.
+            ' WaitStatus has no timeout; it returns after the task writes a status of at
+            ' least three characters, or fails once the launched task has exited without one.
             bResult = WaitStatus(sPath)
             strError = sPath
             If Not bResult Then
@@ -162,9 +162,11 @@ Public Class GTskPrinting
         Dim spath As String
         Dim fi As FileInfo
         Dim strStatus As String
+        Dim bExited As Boolean
 
         spath = GB.GLocalPath & "\" & FILE_STATUS
         Do
+            bExited = ProcessTskPrinting IsNot Nothing AndAlso ProcessTskPrinting.HasExited
             If File.Exists(spath) Then
                 strStatus = ""
                 fi = New FileInfo(spath)
@@ -186,6 +188,10 @@ Public Class GTskPrinting
                     ' Only the "OK" prefix counts as success; "KO" or any other text fails.
                     Return (strStatus.StartsWith("OK"))
                 End If
+            End If
+            If bExited Then
+                strError = ""
+                Return False
             End If
             Thread.Sleep(250)
         Loop
@@ -210,6 +216,9 @@ Public Class GTskPrinting
             End If
             ' The reference is cleared whether or not a window was found, and the exit is not
             ' awaited.
+            If ProcessTskPrinting IsNot Nothing Then
+                ProcessTskPrinting.Dispose()
+            End If
             ProcessTskPrinting = Nothing
         End If
     End Sub
