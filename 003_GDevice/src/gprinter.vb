@@ -335,9 +335,9 @@ Public Class GPrinter
                         sPaper = Left(sTemp, lPos - 1)
                         sTemp = Right(sTemp, Len(sTemp) - lPos)
                     End If
-                    ' Each entry must contain "-". Without it, Left gets a length of -1 and
-                    ' throws.
+                    ' Each entry must contain "-". An entry without it is skipped.
                     lMinusPos = InStr(1, sPaper, "-")
+                    If lMinusPos = 0 Then Continue Do
                     tmpPaper = New GDevPaper()
                     tmpPaper.CompanyCode.Value = Trim(Left(sPaper, lMinusPos - 1))
                     tmpPaper.PaperCode.Value = Trim(Right(sPaper, Len(sPaper) - lMinusPos))
