@@ -28,7 +28,7 @@ Friend Class GGUIImport
         succes = GGPLApplication_definst.Init()
 
 
-        succes = GUIGUIGlobal_definst.GU.Init()
+        succes = GUIGUIGlobal_definst.GU.Init() And succes
 
         ' The splash is shown whatever the init results are. UnloadSplash below always runs,
         ' so the splash never stays open.
