@@ -57,7 +57,11 @@ Friend Module GGlobal
                     succes = UI.Init()
                     If succes Then
                         ' The main form runs only after a login confirmed with OK.
-                        If (New frmConnect).ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                        Dim Resultat As System.Windows.Forms.DialogResult
+                        Using dlgConnect As New frmConnect
+                            Resultat = dlgConnect.ShowDialog()
+                        End Using
+                        If Resultat = System.Windows.Forms.DialogResult.OK Then
                             System.Windows.Forms.Application.Run(frmMain.DefInstance)
                         End If
                     End If
@@ -157,6 +161,7 @@ Friend Module GGlobal
         End If
 
         NI.Dispose()
+        FormIcon.Dispose()
 
     End Function
 
