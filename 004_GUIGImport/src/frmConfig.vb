@@ -33,6 +33,7 @@ Friend Class frmConfig
         End If
         If Res Then
             GGlobal.UI.PictureName = Trim(mskLogo.Text)
+            Dim OldImage As System.Drawing.Image = frmMain.DefInstance.BackgroundImage
             If GGlobal.UI.PictureName <> "" Then
                 Try
                     ' A missing or unreadable picture clears the background instead of raising,
@@ -44,6 +45,7 @@ Friend Class frmConfig
             Else
                 frmMain.DefInstance.BackgroundImage = Nothing
             End If
+            If OldImage IsNot Nothing Then OldImage.Dispose()
         End If
         If Res Then
             Me.Close()
