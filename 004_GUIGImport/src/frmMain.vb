@@ -142,6 +142,7 @@ Friend Class frmMain
         ' waits until it closes.
         Dim frm As New frmConfig()
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 	Public Sub mnuExit_Popup(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuExit.Popup
         mnuExit_Click(eventSender, eventArgs)
