@@ -22,7 +22,7 @@ Friend Class GGUIExport
 		'- ----------------------
 
         bResult = GGPLApplication_definst.Init()
-		bResult = GUIGUIGlobal_definst.GU.Init
+		bResult = GUIGUIGlobal_definst.GU.Init And bResult
 		
         ' The splash is removed at the end of Init on every path.
         GUIGUIGlobal_definst.GU.ShowSplash(GPLApplication.ApplicationEnum.Export)
