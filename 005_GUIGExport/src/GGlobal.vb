@@ -100,7 +100,9 @@ Private Function RunAutomatic() As Boolean
 
 
         'Load company data into global object
-        bResult = GDataGDGlobal_definst.GD.FindCompany(sCashier.CompanyCode, GGExportGGExportGlobal_definst.GGEXP.Company)
+        If bResult Then
+            bResult = GDataGDGlobal_definst.GD.FindCompany(sCashier.CompanyCode, GGExportGGExportGlobal_definst.GGEXP.Company)
+        End If
 
     End If
 
