@@ -77,6 +77,7 @@ Friend Class frmConfig
 			' Administrators keep their current main-window background; the choice is still saved
 			' to the configuration above.
 			If Not GGExportGGExportGlobal_definst.GGEXP.Cashier.IsAdmin Then
+				Dim oOldImage As System.Drawing.Image = frmMain.DefInstance.BackgroundImage
 				If GGlobal.UI.PictureName <> "" Then
 					Try 
 						frmMain.DefInstance.BackgroundImage = system.Drawing.Image.FromFile(GGlobal.UI.PictureName)
@@ -86,6 +87,7 @@ Friend Class frmConfig
 				Else
 					frmMain.DefInstance.BackgroundImage = Nothing
 				End If
+				If Not oOldImage Is Nothing Then oOldImage.Dispose()
 			End If
 		End If
 		
