@@ -535,6 +535,7 @@ Public Class GControlSale
             " ORDER BY InternalRef"
         ok = MDBCS.ExecuteQueryWithResult(req, rsCS, nbr)
         If Not ok Then
+            MDBCCS.Dispose()
             Exit Function
         End If
 
@@ -544,6 +545,8 @@ Public Class GControlSale
             " ORDER BY InternalRef"
         ok = MDBCCS.ExecuteQueryWithResult(req, rsCCS, nbr)
         If Not ok Then
+            rsCS.Close()
+            MDBCCS.Dispose()
             Exit Function
         End If
 
@@ -668,8 +671,8 @@ Public Class GControlSale
         req = req & " AND PositionNumber= " & CCashState.PositionNumber
         req = req & " AND AccountingDate=" & CCashState.AccountingDate.DateVBtoSQL(GBasic.GDeclaration.EDBDriverType.EDBTAccess)
 
-        ' The return value reflects only this second delete.
-        ok = MDBCS.ExecuteQuery(req)
+        ' The return value reflects both deletes.
+        ok = MDBCS.ExecuteQuery(req) And ok
 
         DeleteCCashState = ok
     End Function
