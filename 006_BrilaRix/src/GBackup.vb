@@ -113,7 +113,7 @@ Public Class GBackup
         ' Restore does not read the manifest. Callers are expected to pass content that
         ' GetBackupContent reports for this folder, because a selected item whose archive file is
         ' missing fails the whole restore.
-        hidden = dbInformation.Attributes And FileAttributes.Hidden = FileAttributes.Hidden
+        hidden = (dbInformation.Attributes And FileAttributes.Hidden) = FileAttributes.Hidden
 
         GGlobal.GADMI.DisconnectAll()
         ' Unlike Archive, this also drops the database connection before the restore tasks
@@ -157,7 +157,8 @@ Public Class GBackup
             shellProcess = Shell(GGBasic.GetExePath() & "\GVersion.exe -admin", AppWinStyle.NormalFocus)
             GB.FSystem.WaitForEndOfProcess(shellProcess)
 
-            If hidden And (dbInformation.Attributes And FileAttributes.Hidden = 0) Then
+            dbInformation.Refresh()
+            If hidden And ((dbInformation.Attributes And FileAttributes.Hidden) = 0) Then
                 LogFile.Log(GBasicCS.TraceLevel.Verbose, "Set DB directory hidden")
                 dbInformation.Attributes = dbInformation.Attributes Or FileAttributes.Hidden
             End If
@@ -630,6 +631,9 @@ Public Class GBackup
 						Return TaskResultEnum.Failure
 					End If
 					Return SaveSQLServerDB(dsn, content, path, sqlServerBackupDirectory)
+				Case Else
+					GADMI.Error.InitWithString("Invalid DSN type", EErrorLevel.eError, Me.GetType().Name, "Archive", dsn.Name & " " & CInt(dsn.Type))
+					Return TaskResultEnum.Failure
             End Select
         End Function
 
@@ -842,14 +846,14 @@ Public Class GBackup
             Dim sourceFiles() As String
 
             ' Only a failed database step stops the photo step. After NothingDone from the
-            ' database, the method's result comes from the photo step.
+            ' database, the method's result comes from the photo step when photos exist.
             result = ArchiveDatabase(GGC.GetDSN(companyCode), EBackupContent.CRM, season, path)
             If result = TaskResultEnum.Failure Then
                 Return result
             End If
 
-            ' An empty photo path is a failure. A missing folder or a folder without .jpg files is
-            ' a success, and no Photos.zip is written.
+            ' An empty photo path is a failure. A missing folder or a folder without .jpg files
+            ' keeps the database step's result, and no Photos.zip is written.
             If String.IsNullOrEmpty(GGC.GClientPhotoPath) Then
                 GADMI.Error.InitWithString("GClientPhotoPath is empty", EErrorLevel.eError, Me.GetType().Name, "Archive", "", "")
                 Return TaskResultEnum.Failure
@@ -857,7 +861,7 @@ Public Class GBackup
 
             If Not Directory.Exists(GGC.GClientPhotoPath) OrElse Directory.GetFiles(GGC.GClientPhotoPath, "*.jpg").Length = 0 Then
                 LogFile.Log(GBasicCS.TraceLevel.Information, String.Format("No photo files found in [{0}]", GGC.GClientPhotoPath))
-                Return TaskResultEnum.Success
+                Return result
             End If
 
             LogFile.Log(GBasicCS.TraceLevel.Information, "Archive photo files")
