@@ -251,6 +251,7 @@ Public Class GGAdmin
 
         DisconnectAll()
 
+        retBool = True
         If moveData Then
             Season.FindCurrent()
             retBool = MFileSeason.MoveSeason(Season, dest, False, True)
@@ -258,7 +259,7 @@ Public Class GGAdmin
 
         ' dest must contain accessible DB and INI folders; otherwise the DSN and paths are left as
         ' they were.
-        retBool = GBasicGBGlobal_definst.GB.DirIsAccessible(dest & "\DB", True)
+        If retBool Then retBool = GBasicGBGlobal_definst.GB.DirIsAccessible(dest & "\DB", True)
         If retBool Then retBool = GBasicGBGlobal_definst.GB.DirIsAccessible(dest & "\INI", True)
 
         ' The DSN is changed before the paths, and each step runs only if the previous one
