@@ -124,7 +124,7 @@ Module GGlobal
         CleanInvoicing = GBasicGBGlobal_definst.GB.MakeDirectory(GBasicGBGlobal_definst.GB.Temp)
         If CleanInvoicing Then
             pathDB = GBasicGBGlobal_definst.GB.Temp + "\GInvoicing.mdb"
-            CopyFile(GBasicGBGlobal_definst.GB.G7Path + "\ModelDB\GInvoicing.mdb", pathDB)
+            CleanInvoicing = CopyFile(GBasicGBGlobal_definst.GB.G7Path + "\ModelDB\GInvoicing.mdb", pathDB)
         End If
 
         If CleanInvoicing Then
@@ -175,7 +175,9 @@ Module GGlobal
             ' failed, path is left untouched.
             db.Dispose()
 
-            CopyFile(pathDB, path)
+            CleanInvoicing = CopyFile(pathDB, path)
+        Else
+            db.Dispose()
         End If
 
     End Function
@@ -196,10 +198,10 @@ Module GGlobal
             CleanTransmission = db.ExecuteQuery(sql)
 
             sql = "DELETE FROM SCTransmissionState"
-            CleanTransmission = db.ExecuteQuery(sql)
+            CleanTransmission = db.ExecuteQuery(sql) And CleanTransmission
 
             sql = "DELETE FROM TransmissionState"
-            CleanTransmission = db.ExecuteQuery(sql)
+            CleanTransmission = db.ExecuteQuery(sql) And CleanTransmission
         End If
 
         db.Dispose()
@@ -248,6 +250,8 @@ Module GGlobal
         If CleanLastTicketNumberInGDeviceMDB Then
             CleanLastTicketNumberInGDeviceMDB = db.ExecuteQuery("DELETE FROM LastTicketNumber")
         End If
+
+        db.Dispose()
 
         LogFile.LogStatus(TraceLevel.Verbose, "Delete last ticket number", CleanLastTicketNumberInGDeviceMDB)
     End Function
@@ -302,6 +306,8 @@ Module GGlobal
             ' EndTransaction.
             db.EndTransaction(TranslateAllPeriods)
         End If
+
+        db.Dispose()
 
     End Function
 
