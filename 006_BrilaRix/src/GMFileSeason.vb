@@ -132,7 +132,7 @@ Public Class GMFileSeason
             GGlobal.DeleteFile(season.path.Value & "\" & season.Code.Value & "\INI\GUIAdmin.ini")
             GGlobal.DeleteFile(season.path.Value & "\" & season.Code.Value & "\DB\BrilaRix.mdb")
 
-            ' This also sets GB.ActiveSeasonLabel to the new season's label.
+            ' This also sets GB.ActiveSeasonLabel to the new season's label when it is active.
             UpdateGSeasonINI(season, True)
 
         End If
@@ -201,6 +201,10 @@ ErrorHandler:
         ' are copied to a temporary folder before the destination is cleaned. RestoreAllProtected
         ' puts them back, so the move never leaves a copied version in their place.
         protectedFiles = CopyAllProtected(root, dest, tmpDir)
+        If protectedFiles Is Nothing Then
+            MoveSeason = False
+            Exit Function
+        End If
 
         LogFile.Log(TraceLevel.Info, String.Format("Clean destination path [{0}]", dest))
         ' DeleteData ignores errors, so missing subfolders at the destination do not stop the
@@ -351,15 +355,15 @@ ErrorHandler:
             GGlobal.CopyAllDirectory(modelPath, newPath, "Transmission\UserModel")
             ' Copy local data
             tmp = GGlobal.CopyAllDirectory(GB.GLocalPath & "\LocalINI\" & SModel.Code.Value, GB.GLocalPath & "\LocalINI\" & SNew.Code.Value)
-            tmp = GGlobal.CopyAllDirectory(GB.GLocalPath & "\LocalDB\" & SModel.Code.Value, GB.GLocalPath & "\LocalDB\" & SNew.Code.Value)
+            tmp = GGlobal.CopyAllDirectory(GB.GLocalPath & "\LocalDB\" & SModel.Code.Value, GB.GLocalPath & "\LocalDB\" & SNew.Code.Value) And tmp
             ' Copy the GSale model
             GGlobal.CopyFile(GB.G7Path & "\ModelDB\GSale.mdb", newPath & "\DB\GSale.mdb")
             ' With SQL invoicing, the configuration tables are copied through the databases.
             ' Otherwise each company folder's GInvoicing.mdb file is copied and cleaned.
             If GGlobal.IsInvoicingSQL(modelPath, invConfStr) Then
-                tmp = CopyConfInvoicing(modelPath, newPath & "\DB")
+                tmp = CopyConfInvoicing(modelPath, newPath & "\DB") And tmp
             Else
-                tmp = CopyInvoicing(modelPath & "\DB", newPath & "\DB")
+                tmp = CopyInvoicing(modelPath & "\DB", newPath & "\DB") And tmp
             End If
         End If
         ' Copy the GuiSale Model
@@ -431,8 +435,8 @@ ErrorHandler:
             If Dir(root & "\" & name & "\GInvoicing.mdb") <> "" Then
                 GB.MakeDirectory(dest & "\" & name)
                 files.Path = root & "\" & name & "\GInvoicing.mdb"
-                tmp = files.Copy(dest & "\" & name & "\GInvoicing.mdb", True)
-                tmp = GGlobal.CleanInvoicing(dest & "\" & name & "\GInvoicing.mdb")
+                tmp = files.Copy(dest & "\" & name & "\GInvoicing.mdb", True) And tmp
+                tmp = GGlobal.CleanInvoicing(dest & "\" & name & "\GInvoicing.mdb") And tmp
             End If
             exist = seasonDir.FindNextSubDirectory(name)
         Loop
@@ -453,7 +457,7 @@ ErrorHandler:
             LogFile.Log(TraceLevel.Verbose, String.Format("Update season label in [{0}]", dir & "\INI\GSeason.ini"))
             tmp = config.WriteString("Season", "Label", season.Label.Value)
         End If
-        If tmp Then
+        If tmp And season.isActive Then
             GB.ActiveSeasonLabel = season.Label.Value
         End If
         ' With UpdateCode False, the code already in GSeason.ini is kept.
@@ -555,12 +559,12 @@ ErrorHandler:
                     ' the folder is swapped. A DSN on "C:\Old\DB\Stock.mdb" with newpath "E:\S2"
                     ' becomes "E:\S2\DB\Stock.mdb".
                     dsn.InitAccess(Labels_Renamed(i), newpath & "\DB\" & Right(errInfo.Value, Len(errInfo.Value) - errInfo.LastPosition("\")))
-                    tmp = SaveDSN(dsn, GBasic.GDeclaration.EDBDriverType.DBTypeAccess)
+                    tmp = SaveDSN(dsn, GBasic.GDeclaration.EDBDriverType.DBTypeAccess) And tmp
                 End If
             Next i
         End If
 
-        ChangeDSN_SharedDB = True
+        ChangeDSN_SharedDB = tmp
     End Function
 
     '-------------------------------------------------------
@@ -589,11 +593,11 @@ ErrorHandler:
                 If dsn.Find(Data(i), GBasic.GDeclaration.EDBDriverType.DBTypeAccess) Then
                     errInfo.Value = dsn.AccessDBQ
                     dsn.InitAccess(Data(i), newpath & "\DB\" & Right(errInfo.Value, Len(errInfo.Value) - errInfo.LastPosition("\")))
-                    tmp = SaveDSN(dsn, GBasic.GDeclaration.EDBDriverType.DBTypeAccess)
+                    tmp = SaveDSN(dsn, GBasic.GDeclaration.EDBDriverType.DBTypeAccess) And tmp
                 End If
             Next i
         End If
-        ChangeDSN = True
+        ChangeDSN = tmp
     End Function
 
     Private Function SaveDSN(ByVal DSN As GBasic.GDsn, ByVal type As GBasic.GDeclaration.EDBDriverType) As Boolean
@@ -640,15 +644,20 @@ ErrorHandler:
                         ' "D:\DATA\S1\DB\Stock.mdb". Databases outside both DB folders are left
                         ' alone.
                         If dsn.AccessDBQ.ToUpper.StartsWith(System.IO.Path.Combine(path1, "DB").ToUpper) Or dsn.AccessDBQ.ToUpper.StartsWith(System.IO.Path.Combine(path2, "DB").ToUpper) Then
-                            ' The path is recorded before the copy is tried. If the copy throws,
-                            ' the error is swallowed, and restore later skips this path because no
-                            ' file exists under its name in tmpDir.
+                            ' The path is recorded before the copy is tried. If the copy throws
+                            ' for a missing file, the error is swallowed, and restore later skips
+                            ' this path because no file exists under its name in tmpDir. If an
+                            ' existing file cannot be copied, Nothing is returned.
                             lst.Add(dsn.AccessDBQ)
                             ' Files are stored flat in tmpDir under their file name only. Restore
                             ' looks them up by that same name.
                             System.IO.File.Copy(dsn.AccessDBQ, System.IO.Path.Combine(tmpDir, fi.Name), True)
                         End If
                     Catch ex As Exception
+                        If fi.Exists Then
+                            lst = Nothing
+                            Exit For
+                        End If
                     End Try
                 End If
             Next
@@ -725,7 +734,7 @@ ErrorHandler:
             For i = 0 To maxData - 1
                 If dsn.Find(Labels(i), GBasic.GDeclaration.EDBDriverType.DBTypeAccess) Then
                     f.Path = dsn.AccessDBQ
-                    tmp = tmp & "DB\" & f.GetName
+                    tmp = tmp & CStr(IIf(tmp = "", "", ";")) & "DB\" & f.GetName
                 End If
             Next
         End If
@@ -755,6 +764,8 @@ ErrorHandler:
         Dim GTmp As New GBasic.GBString
         Dim strBlob As Byte()
         Dim strClause As String
+        Dim oldDsn As New GDsn
+        Dim dsnFound As Boolean = False
 
         dbSource = New GMDB
         dbDest = New GMDB
@@ -779,11 +790,13 @@ ErrorHandler:
 
         tmpRes = dbSource.ExecuteQueryWithResultNoNbr(sqlTmp, dtTmp)
         If Not tmpRes Then
+            dbSource.Dispose()
             CopyConfInvoicing = tmpRes
             Exit Function
         End If
         ' With no company row, or with several, the function returns True and copies nothing.
         If dtTmp.Rows.Count <> 1 Then
+            dbSource.Dispose()
             CopyConfInvoicing = tmpRes
             Exit Function
         End If
@@ -814,9 +827,11 @@ ErrorHandler:
         If tmpRes Then
             valueDBTmp = GB.ConcatDirectoryFile(dest & "\" & Trim(valueTmp), "\GInvoicing.mdb")
             ' The DSN is named after the file name without its extension, "GInvoicing". It is
-            ' deleted again after the copy.
+            ' deleted again after the copy, or set back as it was if it already existed.
             tmpRes = myDsn.Find(System.IO.Path.GetFileNameWithoutExtension(valueDBTmp))
             If tmpRes Then
+                dsnFound = oldDsn.Find(System.IO.Path.GetFileNameWithoutExtension(valueDBTmp))
+                myDsn.InitAccess(System.IO.Path.GetFileNameWithoutExtension(valueDBTmp), dest & "\" & Trim(valueTmp) & "\GInvoicing.mdb")
                 tmpRes = myDsn.Save(False)
             Else
                 myDsn.InitAccess(System.IO.Path.GetFileNameWithoutExtension(valueDBTmp), dest & "\" & Trim(valueTmp) & "\GInvoicing.mdb")
@@ -881,7 +896,11 @@ ErrorHandler:
 
         dbSource.Dispose()
 
-        myDsn.Delete(False)
+        If dsnFound Then
+            oldDsn.Save(False)
+        Else
+            myDsn.Delete(False)
+        End If
 
         CopyConfInvoicing = tmpRes
 
