@@ -80,6 +80,7 @@ Friend Class GMSeason
         ret = MDB.ExecuteQueryWithResult(req, rs, count)
         ' A lookup succeeds only when exactly one row matches. Zero or duplicate rows give False
         ' and leave season unchanged.
+        If ret AndAlso Not rs Is Nothing AndAlso count <> 1 Then rs.Close()
         ret = ret And (count = 1)
 
         If ret Then
@@ -110,7 +111,7 @@ Friend Class GMSeason
         req = req & " WHERE Code" & Code.VBtoSQLEgal
 
         If GCommit Then ret = MDB.BeginTransaction()
-        ret = MDB.ExecuteQuery(req)
+        If ret Then ret = MDB.ExecuteQuery(req)
         If GCommit Then MDB.EndTransaction(ret)
 
         LogFile.LogStatus(CType(3, GBasicCS.TraceLevel), String.Format("Delete season ({0})", Code.Value), ret)
@@ -130,8 +131,9 @@ Friend Class GMSeason
         req = req & " WHERE Code" & Code.VBtoSQLEgal
         req = req & " AND Status=" & ESeasonStatus.SeasonStatus_Opened
 
+        ret = True
         If GCommit Then ret = MDB.BeginTransaction()
-        ret = MDB.ExecuteQuery(req)
+        If ret Then ret = MDB.ExecuteQuery(req)
         If GCommit Then MDB.EndTransaction(ret)
 
         LogFile.LogStatus(CType(3, GBasicCS.TraceLevel), "Update season status", ret)
@@ -169,6 +171,7 @@ Friend Class GMSeason
         req = req & " WHERE Status= " & ESeasonStatus.SeasonStatus_Opened
 
         ret = MDB.ExecuteQueryWithResult(req, rs, count)
+        If ret AndAlso Not rs Is Nothing AndAlso count <> 1 Then rs.Close()
         ret = ret And (count = 1)
 
         If ret Then
@@ -204,6 +207,7 @@ Friend Class GMSeason
         req = req & " WHERE Code" & GADMI.ADMConfig.ActiveSeason.VBtoSQLEgal
 
         ret = MDB.ExecuteQueryWithResult(req, rs, count)
+        If ret AndAlso Not rs Is Nothing AndAlso count <> 1 Then rs.Close()
         ret = ret And (count = 1)
 
         If ret Then
