@@ -131,6 +131,7 @@ Friend Class frmAccountAnalyser
         F.CSIRef = CSIRef
         F.Icon = Icon
         F.ShowDialog()
+        F.Dispose()
         Cursor = Cursors.Default
     End Sub
 
