@@ -589,6 +589,11 @@ Friend Class frmCSAnalyserDetail
         OpText = ""
         NbOpResult = nbOp
 
+        ' The descending pass leaves its result open; it is closed before the query runs again.
+        On Error Resume Next
+        GetResult().Close()
+        On Error GoTo 0
+
         Found = FindFirstSOperation(SOperation, True)
         ' The query call overwrites nbOp (DAO sets the row count, RDO restarts at one), so the row
         ' count built by AnalyseDesc, header rows included, is put back.
@@ -633,7 +638,7 @@ Friend Class frmCSAnalyserDetail
                 If UpgradeSupport.GSaleGSLGlobal_definst.GSL.IsMainOperation(SOperation.OperationType) Then
                     OpText = CStr(SOperation.InternalRef)
                 ElseIf UpgradeSupport.GSaleGSLGlobal_definst.GSL.IsLinkOperation(SOperation.OperationType) Then
-                    If SOperation.MainInternalRef <> CDbl(OpText) Then
+                    If OpText = "" OrElse SOperation.MainInternalRef <> CDbl(OpText) Then
                         Call AddError(EState.EErrMainLinkTicket, Index)
                     End If
                 End If
@@ -643,6 +648,9 @@ Friend Class frmCSAnalyserDetail
 
             Found = Me.FindNextSOperation(GetResult, SOperation)
         Loop
+
+        ' Reads in RDO mode raise nbOp again, so the grid row count is put back once more.
+        nbOp = NbOpResult
 
     End Sub
 
