@@ -147,6 +147,10 @@ Friend Class frmCSAnalyserList
          ' The session file is connected here. It is disconnected only after the detail dialog
          ' closes, so the dialog can use it.
          opResult = GSaleGSLGlobal_definst.GSL.GetSCashStateFromFile(GBasicFile.Path)
+      Else
+         Call GErrorMessage.Display(GBasicGBGlobal_definst.GB.Error, True, "")
+         Cursor = Cursors.Default
+         Exit Sub
       End If
       If opResult Then
          CurrentState.CompanyCode = CompanyCode
@@ -439,6 +443,8 @@ Friend Class frmCSAnalyserList
 
       End With
 
+      UpdateContext()
+
    End Sub
 
    '*****************************************************************************
@@ -614,6 +620,8 @@ Friend Class frmCSAnalyserList
       End If
 
       PrevIndex = SSTab.SelectedIndex
+
+      UpdateContext()
 
    End Sub
 
