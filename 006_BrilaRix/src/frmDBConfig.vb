@@ -228,7 +228,7 @@ Friend Class frmDBConfig
         Panel2.BackColor = System.Drawing.SystemColors.Control
         fraDBPotoPath.Visible = ShowPotoPath
         ' The backup folder row is shown only for a SQL Server DSN of a user job.
-        fraBackupLocation.Visible = DSN.Type = GBasic.GDeclaration.EDBDriverType.EDBSQLServer And Component.JobType = GBasic.GDeclaration.EDBJob.EDBJUser
+        fraBackupLocation.Visible = Not DSN Is Nothing AndAlso DSN.Type = GBasic.GDeclaration.EDBDriverType.EDBSQLServer And Component.JobType = GBasic.GDeclaration.EDBJob.EDBJUser
 
         LoadMessage()
 
@@ -347,7 +347,7 @@ Friend Class frmDBConfig
         ' The old DSN is deleted and added again under the same name with the SQL Server settings.
         If Not cancel.Value Then
             DSN.Delete()
-            DSN.InitSQLServer(DSN.Name, DBSQLServerName.Value, Component.SQLServerDBName(CompanyCode.Value, GBasicGBGlobal_definst.GB.ActiveSeasonCode))
+            DSN.InitSQLServer(DSN.Name, DBSQLServerName.Value, OldPass.Value)
             DSN.AddNew()
             ' Account and invoicing components also keep the driver type in their own config and
             ' are reinitialised on SQL Server; for any other component only the DSN changes.
