@@ -140,6 +140,7 @@ Friend Class frmDBCreate
 			If Retour.Length > 0 Then
 				txtDatabaseName.Text = Retour(0).ToString
 			End If
+			SQLServer.Disconnect()
 			
 		End If
 		
@@ -202,6 +203,7 @@ Friend Class frmDBCreate
 					' In this mode the database must already exist; a missing one raises message
 					' 12/2 with the name.
 					Result = SQLServer.IsExistDatabase(txtDatabaseName.Text)
+					SQLServer.Disconnect()
 					If Not Result Then
                         GB.Error.Init(GGlobal.MMessage, 12, 2, GBasic.GDeclaration.EErrorLevel.ERRORLEVELSTOP, "", "", txtDatabaseName.Text, "", 0, "")
 					End If
@@ -253,7 +255,7 @@ Friend Class frmDBCreate
 		
 		If Result Then
 			Result = SQLServer.CreateDatabase((txtDatabaseName.Text), (txtScriptPath.Text))
-            LogFile.LogStatus(GBasicCS.TraceLevel.NL_LEVEL_INFO, String.Format("Database creation finished", txtDatabaseName.Text), Result)
+            LogFile.LogStatus(GBasicCS.TraceLevel.NL_LEVEL_INFO, String.Format("Database creation finished [{0}]", txtDatabaseName.Text), Result)
 		End If
 		' Disconnects on both the success and failure paths.
 		SQLServer.Disconnect()
@@ -297,7 +299,7 @@ Friend Class frmDBCreate
 		
 		Result = True
 		Result = Result And GU.IsFieldValid((Trim(cmbDBSQLServerName.Text) <> ""), Me.lblDBSQLServerName)
-        Result = Result And GU.IsFieldValid(Trim((txtDatabaseName.Text <> "")), Me.lblDatabaseName)
+        Result = Result And GU.IsFieldValid((Trim(txtDatabaseName.Text) <> ""), Me.lblDatabaseName)
 		' The script path is checked only outside AskParam mode and only when the fields are
 		' locked.
 		If Mode <> GDeclaration.EDBCreateMode.EDBCAskParam And Not AllowParam Then
