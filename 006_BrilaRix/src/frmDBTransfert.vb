@@ -100,6 +100,7 @@ Friend Class frmDBTransfert
             Dim vResult As Object() = UpgradeSupport.GUIGUIGlobal_definst.GU.AskItems(MSQLServer.GetDatabaseNames(), Nothing, Title, Message, SelectionMode.One, False, True, Icon)
             ' Cancelling the selection returns no items and leaves the name unchanged.
             If vResult.Length > 0 Then txtDatabaseName.Text = vResult(0).ToString()
+            MSQLServer.Disconnect()
         End If
         ' The cursor is restored before any error dialog is shown.
         Me.Cursor = Cursors.Default
@@ -137,8 +138,7 @@ Friend Class frmDBTransfert
             txtScriptPath.Text = .FileName
         End With
 
-        ' txtScriptPath has no TextChanged handler, so the OK button state must be refreshed here
-        ' after a file is picked.
+        ' The OK button state is refreshed here after a file is picked.
         UpdateContext()
     End Sub
     Private Sub cmdShowLog_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdShowLog.Click
@@ -621,7 +621,7 @@ Friend Class frmDBTransfert
         If Res Then
             sFields = ""
             For i = 0 To SourceTableDef.Fields.Count - 1
-                sFields = sFields & SourceTableDef.Fields(i).Name
+                sFields = sFields & "[" & SourceTableDef.Fields(i).Name & "]"
                 If i <> SourceTableDef.Fields.Count - 1 Then
                     sFields = sFields & ", "
                 End If
@@ -663,7 +663,7 @@ Friend Class frmDBTransfert
                                     If IsDBNull(frs.Fields(i).Value) Then
                                         sql = sql & "NULL"
                                     Else
-                                        sql = sql & frs.Fields(i).Value
+                                        sql = sql & Convert.ToString(frs.Fields(i).Value, System.Globalization.CultureInfo.InvariantCulture)
                                     End If
                                 Case DAO.DataTypeEnum.dbDouble
                                     DblField = New GBasic.GBDouble
@@ -688,9 +688,11 @@ Friend Class frmDBTransfert
                                 Case DAO.DataTypeEnum.dbGUID
                                     sql = sql & "NULL"
                                 Case DAO.DataTypeEnum.dbBinary, DAO.DataTypeEnum.dbLongBinary, DAO.DataTypeEnum.dbVarBinary
+                                    sql = sql & "0x" & System.BitConverter.ToString(CType(frs.Fields(i).Value, Byte())).Replace("-", "")
                                 Case Else
                                     Ch = ""
-                                    System.Diagnostics.Debugger.Break()
+                                    sql = sql & "NULL"
+                                    If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
                             End Select
                         End If
                         ' A separator is added after every value except the last.
@@ -840,6 +842,9 @@ Friend Class frmDBTransfert
         UpdateContext()
     End Sub
     Private Sub txtDBAccessPath_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtDBAccessPath.TextChanged
+        UpdateContext()
+    End Sub
+    Private Sub txtScriptPath_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtScriptPath.TextChanged
         UpdateContext()
     End Sub
     Private Sub cmbDBSQLServerName_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmbDBSQLServerName.TextChanged
