@@ -79,8 +79,11 @@ Partial Friend Class frmEncryption
 		Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
 		' LoadFile already calls UpdateContext, but before lastOperation is set, so the call below
 		' is what enables Encrypt and Decrypt.
-		LoadFile((txtPath.Text))
-		lastOperation = EFileOperation.EFOLoad
+		If LoadFile((txtPath.Text)) Then
+			lastOperation = EFileOperation.EFOLoad
+		Else
+			lastOperation = EFileOperation.EFONone
+		End If
 		UpdateContext()
 		Me.Cursor = System.Windows.Forms.Cursors.Default
 	End Sub
@@ -163,12 +166,14 @@ Partial Friend Class frmEncryption
 		txtFile.Text = ""
 		res = GBasicGBGlobal_definst.GB.FileIsAccessible(path)
 		If Not res Then
+			GUI.GErrorMessage.Display(GBasicGBGlobal_definst.GB.Error)
 			Exit Function
 		End If
 		Try 
 			File = New System.IO.StreamReader((path), System.Text.Encoding.Default)
 		Catch err
 			GGlobal.GADMI.Error.InitWithString(err.Message, GBasic.GDeclaration.EErrorLevel.ELError, "frmEncryption", "LoadFile", path)
+			GUI.GErrorMessage.Display(GGlobal.GADMI.Error)
 			Exit Function
 		End Try
 		
