@@ -368,6 +368,7 @@ Module GGlobal
                     rs.MoveNext()
                     i = i + 1
                 Loop
+                rs.Close()
                 If i > 0 Then reqPeriods = reqPeriods & ")"
             End If
         End If
@@ -396,6 +397,9 @@ Module GGlobal
             period.StartDate.Value = CDate(rs.Fields("StartDate").Value)
             period.EndDate.Value = CDate(rs.Fields("EndDate").Value)
             period.PeriodType_Code.Value = Trim(rs.Fields("Label").Value)
+        End If
+        If rs IsNot Nothing Then
+            rs.Close()
         End If
         Return ret
 
@@ -444,6 +448,7 @@ Module GGlobal
                 Ts.Add(T, Trim(rs.rdoColumns("CompanyCode").Value) & Trim(rs.rdoColumns("Code").Value) & Trim(rs.rdoColumns("MinUnit").Value))
                 rs.MoveNext()
             Loop
+            rs.Close()
         Else
             Dim crit As GBasic.GBString
             crit = GD.GetGroupTypeCode(EGroupTypeCode.EGECTicket)
@@ -833,6 +838,7 @@ GerError:
             InfoListCodes.Add(code, Trim(rs.rdoColumns("Code").Value))
             rs.MoveNext()
         Loop
+        rs.Close()
 
         'Regarde les valeurs possibles 
         req = "SELECT ILI.InfoList_Code AS ILICode, ILI.Code, ILI.Label, MI.Code AS MICode"
@@ -852,6 +858,7 @@ GerError:
             InfoListLabels.Add(code, Trim(rs.rdoColumns("MICode").Value) & Trim(rs.rdoColumns("ILICode").Value) & Trim(rs.rdoColumns("Code").Value))
             rs.MoveNext()
         Loop
+        rs.Close()
 
         'Regarde les valeurs possibles de types de ligne PeriodType
         req = "SELECT PT.Calendar_Code AS CCode, PT.Code, PT.Label, MI.Code AS MICode"
@@ -871,6 +878,7 @@ GerError:
             InfoListLabels.Add(code, Trim(rs.rdoColumns("MICode").Value) & Trim(rs.rdoColumns("CCode").Value) & Trim(rs.rdoColumns("Code").Value))
             rs.MoveNext()
         Loop
+        rs.Close()
 
         Return ret
 
