@@ -1,5 +1,6 @@
 Imports GData.GDataDTO.GMR
 Imports GBasic
+Imports System.Globalization
 
 Public Class GMRDTAOrders
 
@@ -37,10 +38,10 @@ Public Class GMRDTAOrders
         ' columns of the other tables use DateTimeVBtoSQL.
         sSQL &= "VALUES (" & order.AccountingDate.DateVBtoSQL(GGlobal.MDB.BaseType)
         sSQL &= "," & order.ConfirmationNumber.VBtoSQL
-        ' The three amounts are written as their ToString text, with no quoting.
-        sSQL &= "," & order.DTAAmount.ToString
-        sSQL &= "," & order.AccountAmount.ToString
-        sSQL &= "," & order.CRMAmount.ToString
+        ' The three amounts are written as their invariant-culture ToString text, with no quoting.
+        sSQL &= "," & order.DTAAmount.ToString(CultureInfo.InvariantCulture)
+        sSQL &= "," & order.AccountAmount.ToString(CultureInfo.InvariantCulture)
+        sSQL &= "," & order.CRMAmount.ToString(CultureInfo.InvariantCulture)
         sSQL &= ")"
 
         Dim Res As Boolean = GGlobal.MDB.ExecuteQuery(sSQL)
