@@ -92,6 +92,7 @@ Imports GUI
         ' cannot be carried in INSERT text.
         Dim lTableDAO As DAO.Recordset = GGlobal.MDB.Base.OpenRecordset("FreeBook", DAO.RecordsetTypeEnum.dbOpenTable)
 
+        Try
         With lTableDAO
             .AddNew()
             ' Each text field goes through GBStringToDAO. A Nothing or empty value is stored
@@ -159,8 +160,10 @@ Imports GUI
             ' row.
             .Update()
         End With
+        Finally
         'on doit fermer explicitement lTableDAO
         lTableDAO.Close()
+        End Try
 
         ' The method has no False return. Any failure leaves it by exception.
         Return True
