@@ -16,8 +16,10 @@ Public Class GMRMIPaymentBook
         ' GCommit is True. EndTransaction is given the outcome of the delete.
         If GCommit Then lRes = GGlobal.MDB.BeginTransaction
         Sql = "DELETE FROM MIPaymentBook"
-        lRes = GGlobal.MDB.ExecuteQuery(Sql)
-        If GCommit Then GGlobal.MDB.EndTransaction(lRes)
+        If lRes Then
+            lRes = GGlobal.MDB.ExecuteQuery(Sql)
+            If GCommit Then GGlobal.MDB.EndTransaction(lRes)
+        End If
         If Not lRes Then
             With GB.Error
                 .Class = "GMRMIPaymentBook"
