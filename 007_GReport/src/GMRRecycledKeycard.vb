@@ -92,7 +92,7 @@ Public Class GMRRecycledKeycard
 		
 		If p_GCommit Then GCheck = MDB.BeginTransaction
 		
-		GCheck = MDB.ExecuteQuery(SQLQueryStr)
+		If GCheck Then GCheck = MDB.ExecuteQuery(SQLQueryStr)
 		
 		If p_GCommit Then MDB.EndTransaction(GCheck)
 		
@@ -119,7 +119,7 @@ Public Class GMRRecycledKeycard
 		
 		If p_GCommit Then GCheck = MDB.BeginTransaction
 		
-		GCheck = MDB.ExecuteQuery(SQLQueryStr)
+		If GCheck Then GCheck = MDB.ExecuteQuery(SQLQueryStr)
 		If p_GCommit Then MDB.EndTransaction(GCheck)
 		
 		If GCheck = False Then
