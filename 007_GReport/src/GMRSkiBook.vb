@@ -81,6 +81,7 @@ Friend Class GMRSkiBook
 			SQLQueryStr = SQLQueryStr & " where col1 " & RSkiBook.Col1.VBtoSQLEgal()
 			SQLQueryStr = SQLQueryStr & " and col2 " & RSkiBook.Col2.VBtoSQLEgal()
 		End If
+		If Not ResultRS Is Nothing Then ResultRS.Close()
 		
 		If GCheck Then GCheck = MDB.ExecuteQuery(SQLQueryStr)
 		
