@@ -29,8 +29,8 @@ Public Class GRSHeader
 	Public ConnectCompanyCode As New GBasic.GBString
 	
 	''' <summary>
-	''' Set by Make. It always ends with " AND ", so the caller can append one more condition
-	''' directly.
+	''' Set by Make. Unless every collection is empty it ends with " AND ", so the caller can
+	''' append one more condition directly.
 	''' </summary>
 	Public ReqCritere As String
 	
@@ -83,19 +83,19 @@ Public Class GRSHeader
 		bCritere = True
 		rs = Nothing
 		
-		ReqCritere = MakeCritere("CashState.CompanyCode", CompanyCodes, True) & " AND "
-		ReqCritere = ReqCritere & MakeCritere("UserCode", UserCodes, True) & " AND "
-		ReqCritere = ReqCritere & MakeCritere("CashDeskModelCode", CashDeskModelCodes, True) & " AND "
-		ReqCritere = ReqCritere & MakeCritere("CashDeskCode", CashDeskCodes, True) & " AND "
+		ReqCritere = AndCritere("CashState.CompanyCode", CompanyCodes, True)
+		ReqCritere = ReqCritere & AndCritere("UserCode", UserCodes, True)
+		ReqCritere = ReqCritere & AndCritere("CashDeskModelCode", CashDeskModelCodes, True)
+		ReqCritere = ReqCritere & AndCritere("CashDeskCode", CashDeskCodes, True)
 		' Objet False puts the position numbers into the SQL unquoted, as in "(PositionNumber=3)".
-		ReqCritere = ReqCritere & MakeCritere("PositionNumber", PositionNumbers, False) & " AND "
+		ReqCritere = ReqCritere & AndCritere("PositionNumber", PositionNumbers, False)
 		
 		' A is the selected company that owns the cash-desk model, and B is each company linked to
 		' it through CashDeskModelCompany. B.Name is aliased CompName.
 		Critere = "SELECT B.Code,B.Name As CompName"
 		Critere = Critere & " FROM Company A, CashDeskModelCompany C,Company B"
 		Critere = Critere & " WHERE A.Code=C.CashDeskModel_CompanyCode AND C.Company_Code=B.Code"
-		Critere = Critere & " AND " & MakeCritere("A.Code", CompanyCodes, True)
+		Critere = Critere & " AND (" & MakeCritere("A.Code", CompanyCodes, True) & ")"
 		
 		bCritere = GDataGDGlobal_definst.GD.ExecuteQueryWithResult(Critere, rs, iCount)
 		If bCritere Then
@@ -128,9 +128,9 @@ Public Class GRSHeader
 		' Cashiers of the selected companies, narrowed to the selected user codes. The names are
 		' built the same way as the company names above.
 		Critere = "SELECT Code, Name FROM Cashier WHERE "
-		Critere = Critere & MakeCritere("CompanyCode", CompanyCodes, True)
+		Critere = Critere & "(" & MakeCritere("CompanyCode", CompanyCodes, True) & ")"
 
-		Critere = Critere & " AND " & MakeCritere("Code", UserCodes, True)
+		Critere = Critere & " AND (" & MakeCritere("Code", UserCodes, True) & ")"
 		bCritere = GDataGDGlobal_definst.GD.ExecuteQueryWithResult(Critere, rs, iCount)
 		If bCritere Then
 			If iCount Then 
@@ -138,7 +138,7 @@ Public Class GRSHeader
 					If iCount = 1 Then 
 						MainUserName = GGlobal.TrimObj(rs.rdoColumns("Name").Value)
 					Else
-                        If GGlobal.TrimObj(rs.rdoColumns("Code").Value) = CompanyCodes.Item(2) Then
+                        If GGlobal.TrimObj(rs.rdoColumns("Code").Value) = UserCodes.Item(1) Then
                             MainUserName = MainUserName & GGlobal.TrimObj(rs.rdoColumns("Name").Value)
                         Else
                             UserName = UserName & " " & GGlobal.TrimObj(rs.rdoColumns("Name").Value) & " (" & GGlobal.TrimObj(rs.rdoColumns("Code").Value) & ")"
@@ -152,9 +152,9 @@ Public Class GRSHeader
 
         ' Cash-desk models of the selected companies, narrowed to the selected model codes.
         Critere = "SELECT Code,Label FROM CashDeskModel WHERE "
-        Critere = Critere & MakeCritere("CompanyCode", CompanyCodes, True)
+        Critere = Critere & "(" & MakeCritere("CompanyCode", CompanyCodes, True) & ")"
 
-        Critere = Critere & " And " & MakeCritere("Code", CashDeskModelCodes, True)
+        Critere = Critere & " And (" & MakeCritere("Code", CashDeskModelCodes, True) & ")"
         bCritere = GDataGDGlobal_definst.GD.ExecuteQueryWithResult(Critere, rs, iCount)
         If bCritere Then
             If iCount Then
@@ -162,7 +162,7 @@ Public Class GRSHeader
                     If iCount = 1 Then
                         MainCashDeskModelLabel = GGlobal.TrimObj(rs.rdoColumns("Label").Value)
                     Else
-                        If GGlobal.TrimObj(rs.rdoColumns("Code").Value) = CompanyCodes.Item(3) Then
+                        If GGlobal.TrimObj(rs.rdoColumns("Code").Value) = CashDeskModelCodes.Item(1) Then
                             MainCashDeskModelLabel = MainCashDeskModelLabel & GGlobal.TrimObj(rs.rdoColumns("Label").Value)
                         Else
                             CashDeskModelLabel = CashDeskModelLabel & " " & GGlobal.TrimObj(rs.rdoColumns("Label").Value) & " (" & GGlobal.TrimObj(rs.rdoColumns("Code").Value) & ")"
@@ -204,6 +204,15 @@ Public Class GRSHeader
                 MakeCritere = MakeCritere & "(" & Label & "=" & oString & ")"
             Next
         End If
+	End Function
+	
+	''' <summary>
+	''' Returns the OR group of MakeCritere in parentheses followed by " AND ", or "" when the
+	''' collection is empty.
+	''' </summary>
+	Private Function AndCritere(ByRef Label As String, ByRef Criteres As GBasic.GCollectionString, ByRef Objet As Boolean) As String
+		AndCritere = MakeCritere(Label, Criteres, Objet)
+		If AndCritere <> String.Empty Then AndCritere = "(" & AndCritere & ") AND "
 	End Function
 	
 	''' <summary>
