@@ -156,7 +156,7 @@ Public Class GRTempoBook
 	''' </summary>
 	Private Sub Class_Initialize_Renamed()
 		mvarCompanyCode.Value = ""
-		mvarCompanyCode.Value = ""
+		mvarCompanyName.Value = ""
 		mvarCardNumber.Value = ""
 		mvarQuantityS.Value = 0
 		mvarQuantityR.Value = 0
