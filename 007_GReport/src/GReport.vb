@@ -22,8 +22,8 @@ Public Class GGReport
 	
 	Public Function Init() As Boolean
 		Init = True
-		' InitOK is set whatever the outcome, so later calls return True without repeating the
-		' steps. Each step runs only while the previous ones succeeded.
+		' InitOK is set only when every step succeeds, so later calls return True without
+		' repeating the steps. Each step runs only while the previous ones succeeded.
 		If InitOK = False Then
 			If Init Then Init = GBasicGBGlobal_definst.GB.Init(True)
 			If Init Then Init = GSafeGSGlobal_definst.GSA.Init
@@ -31,7 +31,7 @@ Public Class GGReport
 			If Init Then Init = GSaleGSLGlobal_definst.GSL.Init
 			If Init Then Init = MyGdevice.GDev.Init
 			If Init Then Init = InitRessources
-			InitOK = True
+			InitOK = Init
 		End If
 	End Function
 	
@@ -236,9 +236,11 @@ Public Class GGReport
 			
 			IsStatGroupDisconnected = GDataGDGlobal_definst.GD.ExecuteQueryWithResult(query, RS, NbRecord)
 			' Any returned row means a ticket is shared between groups, so the stat groups are
-			' not disconnected. The query's own success value is replaced here.
-			IsStatGroupDisconnected = (NbRecord = 0)
-			Call RS.Close()
+			' not disconnected. A failed query leaves the result False.
+			If IsStatGroupDisconnected Then
+				IsStatGroupDisconnected = (NbRecord = 0)
+				Call RS.Close()
+			End If
 		End If
 		
 		' Messages 38/0 and 38/1 are joined into one info-level error for the caller to show.
