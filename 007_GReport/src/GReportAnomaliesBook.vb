@@ -118,7 +118,7 @@ Public Class GReportAnomaliesBook
         ' MakeTMPPeriods puts a WHERE fragment into Cal. That fragment replaces the
         ' DateDeb/DateEnd bounds further down, and Cal stays empty without a calendar.
         If CalendarCode IsNot Nothing Then
-            boRes = GGlobal.MakeTMPPeriods(Company, CalendarCode, Cal)
+            If boRes Then boRes = GGlobal.MakeTMPPeriods(Company, CalendarCode, Cal)
         End If
 
         sqstring = "SELECT CS.CashDeskModelCode, CS.CashDeskCode, CS.UserCode, CS.PositionNumber,"
@@ -266,22 +266,22 @@ Public Class GReportAnomaliesBook
         ' The highest TransactionCode comes first, then the highest InternalRef.
         sqstring = sqstring & " ORDER BY S.TransactionCode DESC,S.InternalRef DESC"
 
-        boRes = UpgradeSupport.GAccountGAGlobal_definst.GA.ExecuteQueryWithResultNoNbr(sqstring, myResult)
+        If boRes Then boRes = UpgradeSupport.GAccountGAGlobal_definst.GA.ExecuteQueryWithResultNoNbr(sqstring, myResult)
         If boRes Then
             ' Label lists are reloaded for the company on every run. Col4 and Col6 are only
             ' refreshed when their level is used.
             boRes = GGlobal.MakeColLabel(Col2, Company, grp1)
             If nbgrp >= 2 Then
-                boRes = GGlobal.MakeColLabel(Col4, Company, grp2)
+                boRes = boRes AndAlso GGlobal.MakeColLabel(Col4, Company, grp2)
             End If
             If nbgrp >= 3 Then
-                boRes = GGlobal.MakeColLabel(Col6, Company, grp3)
+                boRes = boRes AndAlso GGlobal.MakeColLabel(Col6, Company, grp3)
             End If
             If boRes Then
                 If Not myResult.EOF Then
                     ' The loop ends at the end of the results or at the first failed AddNew.
-                    ' MoveNext runs only after a successful AddNew, and the False result is
-                    ' returned to the caller.
+                    ' MoveNext runs only after a successful AddNew or a row that falls in no
+                    ' period, and the False result is returned to the caller.
                     Do While Not (myResult.EOF Or Not boRes)
 
                         ' Without a calendar, Suc stays True and aPeriod is never filled, so the
@@ -308,9 +308,12 @@ Public Class GReportAnomaliesBook
 
                             MRSaleBook.TicketQuantity = CShort(myResult.rdoColumns("TicketQuantity").Value)
 
-                            ' TicketNumber can be NULL. It is only copied when a value is present.
+                            ' TicketNumber can be NULL. It is copied when a value is present and
+                            ' set to 0 otherwise.
                             If Not IsDBNull(myResult.rdoColumns("TicketNumber").Value) Then
                                 MRSaleBook.TicketNumber = CInt(myResult.rdoColumns("TicketNumber").Value)
+                            Else
+                                MRSaleBook.TicketNumber = 0
                             End If
 
                             MRSaleBook.NumFirstTicket = CInt(myResult.rdoColumns(FirstTicket).Value)
@@ -342,9 +345,9 @@ Public Class GReportAnomaliesBook
                             End If
 
                         End If
-                        boRes = MRSaleBook.AddNew(True)
+                        If Suc Then boRes = MRSaleBook.AddNew(True)
 
-                        If boRes Then
+                        If boRes And Suc Then
                             Nb = Nb + 1
                             ' The status bar is refreshed every 50 inserted rows, for example at
                             ' 50, 100 and 150.
