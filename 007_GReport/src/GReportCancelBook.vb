@@ -216,11 +216,13 @@ Public Class GReportCancelBook
         ' Every GRCancelBook row is deleted before refilling, so a failed run leaves the table
         ' partly filled or empty, never mixed with an earlier run.
         Res = GGlobal.MRCancelBook.DeleteAllGRCancelBook(True)
+        If Not Res Then Return Res
 
         If CalendarCode IsNot Nothing Then
             ' With a calendar, OperationFilter replaces the date range in the WHERE clause below.
             ' It starts empty, and the SQL only gets a date limit here if MakeTMPPeriods fills it.
             Res = GGlobal.MakeTMPPeriods(Company, CalendarCode, OperationFilter)
+            If Not Res Then Return Res
         End If
 
         'Calcul la table de base des ventes
@@ -536,6 +538,7 @@ Public Class GReportCancelBook
         ' and min unit. The Stats, Accs, Types and Tickets criteria take effect through this
         ' collection: a row whose key is missing or has an empty label is skipped below.
         Res = GGlobal.MakeTS(Company, Stats, Accs, Types, Tickets, SaleOperationBaseFilter)
+        If Not Res Then Return Res
 
         Res = GGlobal.MakeColLabel(Col2, Company, grp1)
 
@@ -1124,7 +1127,7 @@ Public Class GReportCancelBook
                     'Bar type
                     GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;SIDEBYSIDE"
                 Case EGraphicType.EGTPie
-                    GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;LINE"
+                    GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;PIE"
             End Select
 
             GGlobal.GRI.CR.SectionFormat(0) = "REPORTFTR.0.0;F;;;;;;;;"
