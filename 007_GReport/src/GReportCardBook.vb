@@ -607,8 +607,10 @@ Make_Quit:
                     ' Reads the InfoCompany alias that Make adds to the query when a level groups
                     ' by card company.
                     colCode.SQLToVB(myResult.rdoColumns("InfoCompany").Value)
+                    colLabel.Value = colCode.Value
                 Case ECardBookGrpCriteria.ECBGCCardNumber
                     colCode.SQLToVB(myResult.rdoColumns("InfoCard").Value)
+                    colLabel.Value = colCode.Value
             End Select
 
             'Détermination du label du code colonne
@@ -617,9 +619,11 @@ Make_Quit:
                     colLabel.Value = GGlobal.FindBestValidityLabel(Ticket.Unit_CompanyCode.Value, Ticket.Unit_Code.Value, TicketUsage)
 
                 Case ECardBookGrpCriteria.ECBGCTicket
-                    ' With detail on, the label is not set here.
+                    ' With detail on, the label is left empty here.
                     If Not detail Then
                         colLabel.Value = Ticket.Label.Value
+                    Else
+                        colLabel.Value = String.Empty
                     End If
 
                 Case ECardBookGrpCriteria.ECBGCDate, ECardBookGrpCriteria.ECBGCCardCompany, ECardBookGrpCriteria.ECBGCCardNumber
