@@ -94,6 +94,7 @@ Public Class GReportCashState
                 Rs1.MoveNext()
                 CodePT = Nothing
             End While
+            Rs1.Close()
         End If
 
 
@@ -182,6 +183,7 @@ Public Class GReportCashState
                     PTBase.Add(AddPT, AddPT.Value, Nothing, Nothing)
                     Rs2.MoveNext()
                 Next i
+                Rs2.Close()
             End If
 
             ' This reads back the codes written by the first query's rows. It must run after them,
