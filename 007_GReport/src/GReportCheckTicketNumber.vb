@@ -145,6 +145,7 @@ Public Class GReportCheckTicketNumber
             myResult.MoveNext()
 
         Loop
+        myResult.Close()
 
         ' Gives the result of the last AddNew only. With no rows it is the query result.
         Return RQ
