@@ -217,8 +217,8 @@ Public Class GReportCrowdsBook
         If blnResult Then
             ' Col2, Col4 and Col6 receive the labels of the first, second and third group levels.
             blnResult = GGlobal.MakeColLabel(Col2, Company, grp1)
-            If NbGrp >= 2 Then blnResult = GGlobal.MakeColLabel(Col4, Company, grp2)
-            If NbGrp >= 3 Then blnResult = GGlobal.MakeColLabel(Col6, Company, grp3)
+            If NbGrp >= 2 AndAlso blnResult Then blnResult = GGlobal.MakeColLabel(Col4, Company, grp2)
+            If NbGrp >= 3 AndAlso blnResult Then blnResult = GGlobal.MakeColLabel(Col6, Company, grp3)
 
             ' lngNbValCol1 counts how often Col1 changes from one row to the next. It stays in the
             ' field for Edit, so Make must run before Edit.
@@ -469,7 +469,7 @@ Public Class GReportCrowdsBook
             End If
             Select Case Graph
                 Case GDeclaration.EGraphicType.EGTBars : GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.3;0;SIDEBYSIDE"
-                Case GDeclaration.EGraphicType.EGTPie : GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.3;0;LINE"
+                Case GDeclaration.EGraphicType.EGTPie : GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.3;0;PIE"
             End Select
 
             GGlobal.GRI.CR.SectionFormat(0) = "REPORTFTR.0.0;F;;;;;;;;"
