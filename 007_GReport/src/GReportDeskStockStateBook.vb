@@ -34,6 +34,7 @@ Public Class GReportDeskStockStateBook
 		' Both model tables are emptied before filling, so rows from an earlier run never mix with
 		' this one.
 		R = GGlobal.MRModelStockStateBook.DeleteAllGRModelStockStateBook(True)
+		If Not R Then Exit Function
 		R = GGlobal.MRModelStockStateBook2.DeleteAllGRModelStockStateBook(True)
 		If Not R Then Exit Function
 		' The three paper lookups must be filled before either query below, because every row is
