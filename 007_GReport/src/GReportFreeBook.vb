@@ -192,11 +192,17 @@ Public Class GReportFreeBook
 
         ' The report table is emptied first, so each call replaces the previous report's rows.
         FileSucceded = MRFreeBook.DeleteAllGRFreeBook(True)
+        If Not FileSucceded Then
+            Return False
+        End If
 
         ' With a calendar, MakeTMPPeriods fills QCalendarLimit. Every query then uses it in place
         ' of DateDeb and DateEnd, so the two dates are ignored.
         If Not CalendarCode Is Nothing Then
             FileSucceded = MakeTMPPeriods(Company.Code, CalendarCode, QCalendarLimit)
+            If Not FileSucceded Then
+                Return False
+            End If
         End If
 
         ' An Info filter is active only when its collection is non-empty. Nothing and an empty
@@ -941,7 +947,7 @@ Public Class GReportFreeBook
                         NumFirstTicket = CInt(MyResult.rdoColumns("NumTicket").Value)
                     End If
                     ' The loop also stops as soon as a write fails. The last pending row is then
-                    ' still written after the loop.
+                    ' not written after the loop.
                     Do While Not (MyResult.EOF Or Not FileSucceded)
                         'Final Select
                         rfBo.PriceGroupCode.SQLToVB(MyResult.rdoColumns("PriceGroupCode").Value)
@@ -1105,7 +1111,7 @@ Public Class GReportFreeBook
 
                                     ' ReturnFree becomes a copy of this row and is the pending
                                     ' record for the next comparison.
-                                    FileSucceded = CopyRFreeBook(ReturnFree, rfBo)
+                                    FileSucceded = CopyRFreeBook(ReturnFree, rfBo) And FileSucceded
 
                                 End If
 
@@ -1115,9 +1121,13 @@ Public Class GReportFreeBook
                         MyResult.MoveNext()
                     Loop
 
-                    ' The last pending row is still in rfBo when the loop ends, so it is written
-                    ' here with whatever values rfBo holds after the last row read.
-                    FileSucceded = rfBo.AddNew(True, MI1Ok, MI2Ok)
+                    ' The last pending record is still in ReturnFree when the loop ends, so it is
+                    ' written here with the ticket number of the first row of its merged run.
+                    If FileSucceded And ReturnFree.PriceGroupCode.Value <> String.Empty _
+                            And ReturnFree.Ticket.Value <> String.Empty Then
+                        ReturnFree.NumTicket = NumFirstTicket
+                        FileSucceded = ReturnFree.AddNew(True, MI1Ok, MI2Ok)
+                    End If
 
                     If FileSucceded Then
                         I = I + 1
@@ -1551,10 +1561,10 @@ Public Class GReportFreeBook
                 Case GDeclaration.EGraphicType.EGTBars
                     GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;SIDEBYSIDE"
                 Case GDeclaration.EGraphicType.EGTPie
-                    GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;LINE"
+                    GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;PIE"
             End Select
             ' With a chart, the report footer gets this format and FGraph switches the chart on.
-            GRI.CR.SectionFormat(0) = "REPORTFTR.0.0;F;;;;;;;;"
+            GRI.CR.SectionFormat(1) = "REPORTFTR.0.0;F;;;;;;;;"
             GRI.CR.FFormulas(Section + 16) = "FGraph='TRUE'"
             GRI.CR.GraphText(0) = "REPORTHDR.0.4;0;;;;;;;" & MMessage.FindMessage(14, 52) & ";"
         Else
