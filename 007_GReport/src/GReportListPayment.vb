@@ -138,7 +138,10 @@ Public Class GReportListPayment
 
         ' AccountingDateString receives the period condition used in the WHERE clause below
         ' instead of the DateDeb to DateEnd range.
-        If CalendarCode IsNot Nothing Then Res = MakeTMPPeriods(Company, CalendarCode, AccountingDateString)
+        If CalendarCode IsNot Nothing Then
+            Res = MakeTMPPeriods(Company, CalendarCode, AccountingDateString)
+            If Not Res Then Return Res
+        End If
 
         decim.Value = GD.MainCurrency.CFormat.Value
         ' Remove all "#" from the format
@@ -316,6 +319,7 @@ Public Class GReportListPayment
 
         ' Both lookup lists are rebuilt on every run, so they reflect the current tables.
         Res = MakePaymentType()
+        If Not Res Then Return Res
         Res = MakeCurrencies()
 
         'compute 3 columns 
@@ -725,7 +729,7 @@ Public Class GReportListPayment
                 Case EGraphicType.EGTBars
                     GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;SIDEBYSIDE"
                 Case EGraphicType.EGTPie
-                    GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;LINE"
+                    GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;PIE"
             End Select
             GRI.CR.SectionFormat(0) = "REPORTFTR.0.0;F;;;;;;;;"
             GRI.CR.FFormulas(k + 27) = "FGraph='TRUE'"
@@ -841,7 +845,7 @@ Public Class GReportListPayment
             k = IIf(j >= grps.Count, 1, j + 1)
             ' Only combinations for which IsStatGroupDisconnected returns True are run.
             If GRI.IsStatGroupDisconnected(CompanyCode, CType(grps(i).Code, ESaleBookGrpCriteria), CType(grps(j).Code, ESaleBookGrpCriteria), CType(grps(k).Code, ESaleBookGrpCriteria), Nothing) Then
-                Res = BasicTest(StatusBar, BLog, CompanyCode, StartDate, EndDate, CType(grps(i).Code, ESaleBookGrpCriteria), CType(grps(j).Code, ESaleBookGrpCriteria), CType(grps(k).Code, ESaleBookGrpCriteria))
+                Res = BasicTest(StatusBar, BLog, CompanyCode, StartDate, EndDate, CType(grps(i).Code, ESaleBookGrpCriteria), CType(grps(j).Code, ESaleBookGrpCriteria), CType(grps(k).Code, ESaleBookGrpCriteria)) And Res
             End If
         Next
 
