@@ -126,6 +126,7 @@ Public Class GReportMIPaymentBook
 
             ' Displayed receives the period condition that replaces the fixed date range in the
             ' WHERE clause.
+            Make = True
             If CalendarCode Is Nothing = False Then
                 Make = GGlobal.MakeTMPPeriods(CompanyCode, CalendarCode, Displayed)
             End If
@@ -301,7 +302,7 @@ Public Class GReportMIPaymentBook
                 End If
             End If
 
-            Make = GAccountGAGlobal_definst.GA.ExecuteQueryWithResultNoNbr(Query, rs)
+            If Make Then Make = GAccountGAGlobal_definst.GA.ExecuteQueryWithResultNoNbr(Query, rs)
 
             ' The label lists are needed only when grouping. FillData looks each group label up in
             ' them.
@@ -321,11 +322,11 @@ Public Class GReportMIPaymentBook
             End If
 
             'Creation de la liste des Contrat/Client
-            If GFCCP Or GFTCP Or GFCP Or GFTCCP _
+            If Make And (GFCCP Or GFTCP Or GFCP Or GFTCCP _
             Or CCs Is Nothing = False _
             Or TCCs Is Nothing = False _
             Or TCs Is Nothing = False _
-            Or Cs Is Nothing = False Then
+            Or Cs Is Nothing = False) Then
                 Make = GGlobal.MakeContractCustomer(CompanyCode, Clients, TCCs, TCs, Cs, CCs)
             End If
 
@@ -368,6 +369,8 @@ Public Class GReportMIPaymentBook
                             Make = GDataGDGlobal_definst.GD.MainCurrency.Convert(MiPaymentToAdd.Amount.Value, GDataGDGlobal_definst.GD.SecondCurrency, TheAmount)
                             If Make Then
                                 MiPaymentToAdd.EuroAmount.Value = TheAmount
+                            Else
+                                MiPaymentToAdd.EuroAmount.Value = 0
                             End If
                         End If
 
@@ -377,7 +380,7 @@ Public Class GReportMIPaymentBook
                         For cpt = 1 To nbInfos
                             cr = String.Empty
                             If cpt > 1 Then
-                                If Right(MiPaymentToAdd.Col1.Value, 2) <> vbCrLf Then
+                                If Right(MIList, 2) <> vbCrLf Then
                                     ' The separator before each later value is a line break when
                                     ' this value or the previous one contains a line break,
                                     ' otherwise a single space. The first value gets none.
