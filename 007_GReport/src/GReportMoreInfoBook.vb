@@ -505,22 +505,22 @@ Public Class GReportMoreInfoBook
 
         ' TicketAccs maps company, ticket code and min unit to the accounting group. FillData
         ' looks it up when a level groups by accounting group.
-        If grp1 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketacc Or grp2 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketacc Or grp3 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketacc Then    'traitement différent...
+        If ret And (grp1 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketacc Or grp2 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketacc Or grp3 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketacc) Then    'traitement différent...
             ret = MakeGroupLabel(Company, Accs, TicketAccs, GDataGDGlobal_definst.GD.GetGroupTypeCode(GData.GDeclaration.EGroupTypeCode.Acc))
         End If
 
-        If ret And (grp1 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketType Or grp2 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketType Or Types IsNot Nothing) Then
+        If ret And (grp1 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketType Or grp2 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketType Or grp3 = GDeclaration.ESaleBookGrpCriteria.ESBGCTicketType Or Types IsNot Nothing) Then
             ret = MakeGroupLabel(Company, Types, TicketTypes, GDataGDGlobal_definst.GD.GetGroupTypeCode(GData.GDeclaration.EGroupTypeCode.Type))
         End If
 
-        If ret And grp1 = GDeclaration.ESaleBookGrpCriteria.ESBGCStatGroup Or grp2 = GDeclaration.ESaleBookGrpCriteria.ESBGCStatGroup Or grp3 = GDeclaration.ESaleBookGrpCriteria.ESBGCStatGroup Then
+        If ret And (grp1 = GDeclaration.ESaleBookGrpCriteria.ESBGCStatGroup Or grp2 = GDeclaration.ESaleBookGrpCriteria.ESBGCStatGroup Or grp3 = GDeclaration.ESaleBookGrpCriteria.ESBGCStatGroup) Then
             ret = MakeGroupLabel(Company, Stats, TicketStats, GDataGDGlobal_definst.GD.GetGroupTypeCode(GData.GDeclaration.EGroupTypeCode.Stat))
         End If
 
         ' Clients is loaded for contract groupings and for contract filters alike. It serves both
         ' as the contract customer filter and as the source of customer type, contract and
         ' contract type.
-        If HaveContract Or HasContractType Or HasContract2 Or HasStatCrit Or CCs IsNot Nothing Or TCCs IsNot Nothing Or TCs IsNot Nothing Or Cs IsNot Nothing Then
+        If ret And (HaveContract Or HasContractType Or HasContract2 Or HasStatCrit Or CCs IsNot Nothing Or TCCs IsNot Nothing Or TCs IsNot Nothing Or Cs IsNot Nothing) Then
             ret = MakeContractCustomer(Company, Clients, TCCs, TCs, Cs, CCs)
         End If
 
