@@ -74,7 +74,7 @@ Public Class GReportPrintedOnDesk
 
     Make = UpgradeSupport.GAccountGAGlobal_definst.GA.ExecuteQueryWithResultNoNbr(lStSReq, lRs)
     ' A failed AddNew sets Make to False, which skips MoveNext and ends the loop on that row.
-    While Not lRs.EOF And Make
+    While Make AndAlso Not lRs.EOF
       ' The lookup key is the trimmed paper code, matching the trimmed codes used as keys in
       ' MakePaper.
       lStockOnDeskBook.PaperLabel = UpgradeSupport.GBasicGBGlobal_definst.GB.FindColItem(LabelPapers, Trim(lRs.rdoColumns("PapCode").Value))
