@@ -136,7 +136,11 @@ Public Class GReportRecycledKeycard
         ' The calendar condition is appended only when MakeTMPPeriods succeeded. Without a
         ' calendar, both accounting-date bounds are inclusive.
         If p_calendarCode IsNot Nothing Then
-            If Ok Then mySQL = mySQL & Tmp
+            If Not Ok Then
+                Make = Ok
+                Exit Function
+            End If
+            mySQL = mySQL & Tmp
         Else
             ' Dates are turned into SQL literals for the current database type, so the same code
             ' serves each supported engine.
