@@ -516,7 +516,7 @@ Public Class GReportRefUnitBook
 
                         ' The amount is converted only when a second currency exists. If the
                         ' conversion fails, Make becomes False and the loop ends after this row.
-                        ' euroAmount then keeps its previous value for the row inserted next.
+                        ' That row is then not inserted.
                         If Not GDataGDGlobal_definst.GD.SecondCurrency Is Nothing Then
                             Make = GDataGDGlobal_definst.GD.MainCurrency.Convert(MyRoot.Amount.Value, GDataGDGlobal_definst.GD.SecondCurrency, ctt)
                             If Make Then
@@ -577,7 +577,7 @@ Public Class GReportRefUnitBook
 
                         ' Each kept row is inserted as its own record in the work table. A failed
                         ' insert stops the whole loop.
-                        Make = MyRoot.AddNew(True)
+                        If Make Then Make = MyRoot.AddNew(True)
 
                         If Make Then
                             counter = counter + 1
@@ -619,7 +619,7 @@ Public Class GReportRefUnitBook
                 colLabel.Value = GDataGDGlobal_definst.GD.MainCurrency.FormatCurrency(myResult.rdoColumns("TicketPrice").Value, True)
 
             Case ESaleBookGrpCriteria.ESBGCVoucher
-                colCode.SQLToVB(myResult.rdoColumns("Voucher"))
+                colCode.SQLToVB(myResult.rdoColumns("Voucher").Value)
                 PriceGroup.Value = colCode.Value
 
             Case ESaleBookGrpCriteria.ESBGCTime
