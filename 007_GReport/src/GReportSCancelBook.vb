@@ -68,6 +68,7 @@ Public Class GReportSCancelBook
         ' row.
         sSql = sSql & " GROUP BY S.TicketCompanyCode,S.TicketCode,S.Usage,S.TicketLabel,S.TicketPrice,S." & TicketNumField & ",S.PriceGroupCode "
         sSql = sSql & " ORDER BY S.TicketCode DESC, S.Usage DESC"
+        Try
         b = GSaleGSLGlobal_definst.GSL.ExecuteQueryWithResult(sSql, rs, NbrEnr)
         If b Then
             If NbrEnr <> 0 Then
@@ -76,7 +77,7 @@ Public Class GReportSCancelBook
                     GRS.PriceGroupCode.Value = Trim$(rs.Fields("PriceGroupCode").Value)
                     GRS.CompanyCode.SQLToVB(rs.Fields("TicketCompanyCode").Value)
                     b = GDataGDGlobal_definst.GD.FindCompany(GRS.CompanyCode, Company)
-                    If b Then GRS.CompanyName.SQLToVB(Company.Name)
+                    If b Then GRS.CompanyName.SQLToVB(Company.Name) Else GRS.CompanyName.SQLToVB(String.Empty)
                     ' Code and usage are trimmed, then joined, so "AB " and "1" give "AB1".
                     GRS.Ticket.SQLToVB(Trim$(rs.Fields("TicketCode").Value) & Trim$(rs.Fields("Usage").Value))
                     GRS.Label.SQLToVB(rs.Fields("TicketLabel").Value)
@@ -93,11 +94,13 @@ Public Class GReportSCancelBook
                         If b Then GRS.euroAmount.Value = EuroAmount
                     End If
                     b = GRS.AddNew(True)
-                    If b Then rs.MoveNext()
+                    rs.MoveNext()
                 Loop
             End If
         End If
-        GMDBDAO.SafeCloseResult(rs)
+        Finally
+            GMDBDAO.SafeCloseResult(rs)
+        End Try
         Return returnValue
     End Function
     Sub Edit(ByVal destination As Short, ByVal windowTitle As String)
