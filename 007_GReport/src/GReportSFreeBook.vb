@@ -332,7 +332,7 @@ Public Class GReportSFreeBook
         GGlobal.GRI.CR.FFormulas(11) = "FGH2NumTicket='" & GGlobal.MMessage.FindMessage(13, Label.LNumTicket) & "'"
         GGlobal.GRI.CR.FFormulas(12) = "FGH2Label='" & GGlobal.MMessage.FindMessage(13, Label.LLabel) & "'"
         GGlobal.GRI.CR.FFormulas(13) = "FGH2InfoQte='" & GGlobal.MMessage.FindMessage(13, Label.LInfoQte) & "'"
-        ret = GData.GDGlobal.GD.FindMoreInfo(companys, company.FreeBookInfo1_Code, info1)
+        ret = GData.GDGlobal.GD.FindMoreInfo(company.FreeBookInfo1_CompanyCode, company.FreeBookInfo1_Code, info1)
         If ret = True Then
             GGlobal.GRI.CR.FFormulas(14) = "FGH2Info1='" & info1.Label.VBtoCR() & "'"
         End If
