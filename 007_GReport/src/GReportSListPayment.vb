@@ -105,7 +105,7 @@ Public Class GReportSListPayment
                     ' The text amount is kept only for operations in a currency other than the
                     ' main one. Trim allows for padded codes.
                     If Trim(RsHisto.Fields("CurrencyCode").Value) <> GDataGDGlobal_definst.GD.MainCurrency.Code.Value Then
-                        GRSListPayment.CurrencyAmount.SQLToVB(RsHisto.Fields("AmountLabel"))
+                        GRSListPayment.CurrencyAmount.SQLToVB(RsHisto.Fields("AmountLabel").Value)
                     Else
                         GRSListPayment.CurrencyAmount.Value = ""
                     End If
@@ -150,6 +150,7 @@ Public Class GReportSListPayment
 
                 ' Reads back the types already written to the temporary table, so each type gets a
                 ' zero row only when it has no operations.
+                GBasic.GMDBDAO.SafeCloseResult(RsHisto)
                 SQL = "SELECT DISTINCT PaymentTypeCode FROM RSListPayment"
                 RecordRSOK = GGlobal.MDB.ExecuteQueryWithResult(SQL, RsHisto, NbRecordRSListPayment)
                 If RecordRSOK Then
@@ -167,6 +168,7 @@ Public Class GReportSListPayment
                 ' The collection is indexed from 1.
                 For Cpt_RSPayment = 1 To PaymentTypeCodeArray.Count
                     If Not PaymentTypeListCodeArray.ExistItem(PaymentTypeCodeArray.Item(Cpt_RSPayment).Value) Then
+                        GRSListPayment = New GRSListPayment
                         GRSListPayment.PaymentTypeCode.Value = PaymentTypeCodeArray.Item(Cpt_RSPayment).Value
 
                         GPaymentType = New GData.GPaymentType()
