@@ -47,7 +47,9 @@ Public Class GReportSListTerm
 		' group layout.
 		SQL = SQL & " ORDER BY P.TicketCompanyCode,P.ContractCustomerCode,P.Voucher"
 
-        RecordRSOK = GSaleGSLGlobal_definst.GSL.ExecuteQueryWithResult(SQL, RsHisto, NbRecordRSListTerm)
+		If RecordRSOK Then
+			RecordRSOK = GSaleGSLGlobal_definst.GSL.ExecuteQueryWithResult(SQL, RsHisto, NbRecordRSListTerm)
+		End If
 		If RecordRSOK Then
 			If NbRecordRSListTerm Then
 				' Any term payment makes Make return False. It returns True only when there were
@@ -56,11 +58,13 @@ Public Class GReportSListTerm
 				
 				Do While Not RsHisto.EOF
                     GRSListTerm.CompanyCode.SQLToVB(RsHisto.Fields("TicketCompanyCode").Value)
-					' GRSListTerm is reused for every row. When a lookup fails, the name from the
-					' previous row stays in place.
+					' GRSListTerm is reused for every row. When a lookup fails, the name is
+					' cleared.
 					RecordRSOK = GDataGDGlobal_definst.GD.FindCompany(GRSListTerm.CompanyCode, GCompany)
 					If RecordRSOK Then
 						GRSListTerm.CompanyName.SQLToVB(GCompany.Name)
+					Else
+						GRSListTerm.CompanyName.SQLToVB(String.Empty)
 					End If
 					
                     GRSListTerm.ContractCustomerCode.SQLToVB(RsHisto.Fields("ContractCustomerCode").Value)
@@ -69,6 +73,8 @@ Public Class GReportSListTerm
                     RecordRSOK = GDataGDGlobal_definst.GD.FindContractCustomer(GRSListTerm.CompanyCode, GRSListTerm.ContractCustomerCode, GContractCustomer)
 					If RecordRSOK Then
 						GRSListTerm.ContractCustomerName.SQLToVB(GContractCustomer.Name)
+					Else
+						GRSListTerm.ContractCustomerName.SQLToVB(String.Empty)
 					End If
 					
                     GRSListTerm.Voucher.SQLToVB(RsHisto.Fields("Voucher"))
@@ -88,6 +94,8 @@ Public Class GReportSListTerm
 					RecordRSOK = GRSListTerm.AddNew(True)
 					If RecordRSOK Then
 						RsHisto.MoveNext()
+					Else
+						Exit Do
 					End If
 				Loop 
 			End If
