@@ -67,7 +67,7 @@ Public Class GReportSSaleBook
 				While Not RQr.EOF
                     RSR.CompanyCode.SQLToVB(RQr.Fields.Item("TicketCompanyCode").Value)
                     ret = GDataGDGlobal_definst.GD.FindCompany(RSR.CompanyCode, Company)
-					If ret Then RSR.CompanyName.SQLToVB(Company.Name)
+					If ret Then RSR.CompanyName.SQLToVB(Company.Name) Else RSR.CompanyName.SQLToVB(String.Empty)
 					RSR.PriceGroupCode.Value = VB.Trim(RQr.Fields.Item("PriceGroupCode").Value)
 					RSR.PriceGroupLabel.Value = String.Empty
 					Dim PriceGroup As GData.GPriceGroup = New GData.GPriceGroup
@@ -93,9 +93,7 @@ Public Class GReportSSaleBook
                         If ret Then RSR.euroAmount.Value = euroamount
                     End If
                     ret = RSR.AddNew()
-                    If ret Then
-						RQr.MoveNext()
-					End If
+                    RQr.MoveNext()
 				End While
 			End If
 		End If
@@ -152,6 +150,7 @@ Public Class GReportSSaleBook
         Gglobal.Gri.CR.set_FFormulas(24, "FSymbolPlace='" & IIf(GDataGDGlobal_definst.GD.MainCurrency.SymbolFirst.Value, "Before", "After") & "'")
         ' The layout file name comes from configuration and is resolved under G7Path.
         ret = Gglobal.Config.ReadString("ReportSSaleBook", "ReportEuro", String.Empty, defReport, False)
+        If Not ret Then Exit Sub
         Gglobal.Gri.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & defReport
         Gglobal.Gri.CR.Destination = destination
         Gglobal.Gri.InitCR()
