@@ -299,9 +299,9 @@ Public Class GReportSTermBook
                             RSTermBook.EuroOrderAmount.Value = 0#
                         End If
                     End If
-                    ' The loop moves to the next row only after the row has been added.
+                    ' The loop moves to the next row once the add has been tried.
                     Result = RSTermBook.AddNew(True)
-                    If Result Then Rec.MoveNext()
+                    Rec.MoveNext()
                     
                 End While
             End If
