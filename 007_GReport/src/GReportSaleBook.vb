@@ -914,7 +914,7 @@ Public Class GReportSaleBook
 				Case EGraphicType.EGTBars
 					GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;SIDEBYSIDE"
 				Case EGraphicType.EGTPie
-					GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;LINE"
+					GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;PIE"
 			End Select
 			GGlobal.GRI.CR.SectionFormat(0) = "REPORTFTR.0.0;F;;;;;;;;"
 			GGlobal.GRI.CR.FFormulas(NbC + 22) = "FGraph='TRUE'"
