@@ -74,9 +74,15 @@ Public Class GReportSaleCancel
         
         ' The work table is emptied first, so each run holds only this report's rows.
         Make = MRSaleCancel.DeleteAllGRSaleCancel(True)
+        If Not Make Then
+            Exit Function
+        End If
         
         If Not CalendarCode Is Nothing Then
             Make = MakeTMPPeriods(Company, CalendarCode, FCPeriod)
+            If Not Make Then
+                Exit Function
+            End If
         End If
         
         Sql = "SELECT S.TicketCompanyCode, S.TicketCode, S.TicketMinUnit, S.TicketUsage, SC.NumTicket"
@@ -257,8 +263,8 @@ Public Class GReportSaleCancel
                                 GR.CancelCashState.Value = CancelCashState
 
                                 GR.PriceGroupCode.SQLToVB(RS.rdoColumns("PriceGroupCode").Value)
-                                GR.UnitPrice.SQLToVB(RS.rdoColumns("TicketPrice"))
-                                GR.ContractCustomerCode.SQLToVB(RS.rdoColumns("ContractCustomerCode"))
+                                GR.UnitPrice.SQLToVB(RS.rdoColumns("TicketPrice").Value)
+                                GR.ContractCustomerCode.SQLToVB(RS.rdoColumns("ContractCustomerCode").Value)
                                 
                                 Make = GR.AddNew(True)
 
@@ -288,10 +294,10 @@ Public Class GReportSaleCancel
             
         End If
         
-        ' Returns True only while no row came back from the query (or MakeTS failed first); once
-        ' any row exists it returns False, even if every row is then filtered out. A failed query
-        ' returns False through Exit Function.
-        Return FirstSet
+        ' Returns True only when no row came back from the query and every step succeeded; once
+        ' any row exists it returns False, even if every row is then filtered out. A failed empty,
+        ' period build or query returns False through Exit Function.
+        Return FirstSet And Make
         
     End Function
 
