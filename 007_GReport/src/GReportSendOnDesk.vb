@@ -129,6 +129,7 @@ Public Class GReportSendOnDesk
 
         b = Config.ReadString("ReportStockOnDeskBook", "Report", _
             String.Empty, FileName, False)
+        If Not b Then Exit Sub
         GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & FileName
         GRI.CR.Destination = destination
         GRI.CR.WindowState = FormWindowState.Maximized
