@@ -168,7 +168,7 @@ Public Class GReportSkiBook
             database = LoadGStat(Company)
             ' A failed statistics load stops the report. Contract customer and price group loads
             ' below do not return a status.
-            If Not database Then Exit Function
+            If Not database Then Myrst.Close() : Exit Function
         End If
 
         'Charge les nom des contractcustomer
@@ -279,6 +279,7 @@ Public Class GReportSkiBook
                         End If
 
                     Case ESkiBookGrpCriteria.ESkiBGCContractCustomer
+                        database = False
                         If Not IsDBNull(Myrst.rdoColumns("ContractCustomer").Value) Then
                             RefTicket = CType(Myrst.rdoColumns("ContractCustomer").Value, String)
                             database = FindCC(RefTicket, LabelStr)
@@ -330,6 +331,7 @@ Public Class GReportSkiBook
                             End If
 
                         Case ESkiBookGrpCriteria.ESkiBGCContractCustomer
+                            database = False
                             If Not IsDBNull(Myrst.rdoColumns("ContractCustomer").Value) Then
                                 RefTicket = CType(Myrst.rdoColumns("ContractCustomer").Value, String)
                                 database = FindCC(RefTicket, LabelStr)
@@ -498,6 +500,7 @@ Public Class GReportSkiBook
             ' The cursor is moved on every row, including rejected ones, so the loop always ends.
             Myrst.MoveNext()
         End While
+        Myrst.Close()
 
         Make = True
     End Function
