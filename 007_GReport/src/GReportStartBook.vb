@@ -59,7 +59,8 @@ Public Class GReportStartBook
 
         Ret = Gglobal.MRStartBook.DeleteAllGRStartBook(True)
         ' Must run before the request is built and before MakeCLabel, because both read Codes.
-        Ret = MakeCodesAndStartCashs()
+        If Ret Then Ret = MakeCodesAndStartCashs()
+        If Not Ret Then Return Ret
 
         Request = "SELECT UserCode, CashDeskCode, CashDeskModelCode, PositionNumber"
         Request = Request & ", StartCash, StartCashRemark ,AccountingDate as AccDate"
@@ -119,7 +120,7 @@ Public Class GReportStartBook
 
                     If Not GDataGDGlobal_definst.GD.SecondCurrency Is Nothing Then
                         Ret = GDataGDGlobal_definst.GD.MainCurrency.Convert(RSR.StartCash.Value, GDataGDGlobal_definst.GD.SecondCurrency, euroamount)
-                        If Ret Then RSR.StartCashEuro.Value = euroamount
+                        If Ret Then RSR.StartCashEuro.Value = euroamount Else RSR.StartCashEuro.Value = 0
                     End If
                     Ret = RSR.AddNew()
                     If Ret Then
