@@ -275,7 +275,7 @@ StatusBar As GUI.GStatusBar) As Boolean
                             flagPar = False
                             SQL = SQL & ") "
                         End If
-                        SQL = SQL + GBasicGBGlobal_definst.GB.CreateSQLLimitation(False, "PaperCode", S1.Value, False)
+                        SQL = SQL & " AND " & GBasicGBGlobal_definst.GB.CreateSQLLimitation(False, "PaperCode", S1.Value, False)
                     End If
                 Next i
                 If flagPar = True Then
@@ -452,7 +452,7 @@ StatusBar As GUI.GStatusBar) As Boolean
                             flagPar = False
                             SQL = SQL & ") "
                         End If
-                        SQL = SQL + GBasicGBGlobal_definst.GB.CreateSQLLimitation(False, "CS.CashDeskCode", S1.Value, False)
+                        SQL = SQL & " AND " & GBasicGBGlobal_definst.GB.CreateSQLLimitation(False, "CS.CashDeskCode", S1.Value, False)
                     End If
                 Next i
                 If flagPar = True Then
