@@ -221,11 +221,15 @@ Public Class GReportStockStateBook
                     PQRSELECT = PQRSELECT & " AND Paper_Code " & Code.VBtoSQLEgal
                     PBCont = UpgradeSupport.GDataGDGlobal_definst.GD.ExecuteQueryWithResultNoNbr(PQRSELECT, RSDatas)
                     If PBCont Then
-                        ' A NULL sum, when no CashDeskModelPaper row matches, adds no CDQtePapers
-                        ' entry for that code.
+                        ' A NULL sum, when no CashDeskModelPaper row matches, stores "0" in
+                        ' CDQtePapers for that code.
                         If Not IsDBNull(RSDatas.rdoColumns("qty").Value) Then
                             QtyS = New GBasic.GBString
                             QtyS.Value = RSDatas.rdoColumns("qty").Value
+                            CDQtePapers.Add(QtyS, TrimObj(RSPaper.rdoColumns("Code").Value), Nothing, Nothing)
+                        Else
+                            QtyS = New GBasic.GBString
+                            QtyS.Value = "0"
                             CDQtePapers.Add(QtyS, TrimObj(RSPaper.rdoColumns("Code").Value), Nothing, Nothing)
                         End If
                     End If
