@@ -131,7 +131,7 @@ Public Class GReportTempoBook
                 End Select
             End If
             If Detail Then
-                sSQL = sSQL & ", InfoCardDet varchar(5)"
+                sSQL = sSQL & ", InfoCardDet varchar(7)"
                 sSQL = sSQL & ", quantity float null"
                 sSQL = sSQL & ", Receive float null"
             Else
@@ -202,7 +202,7 @@ Public Class GReportTempoBook
                 End Select
             End If
             If Detail Then
-                sSQL = sSQL & ", infoCardDet varchar(5)"
+                sSQL = sSQL & ", infoCardDet varchar(7)"
             End If
             sSQL = sSQL & ", Quantity float null"
             sSQL = sSQL & ", Send float null"
