@@ -135,6 +135,10 @@ Public Class GReportTermBook
         ' set.
         If CalendarCode IsNot Nothing Then
             Make = GGlobal.MakeTMPPeriods(Company.Code, CalendarCode, reqPeriods)
+
+            If Not Make Then
+                Return Make
+            End If
         End If
 
         ' The work table is emptied before any row is added, so each run prints only its own rows.
@@ -409,6 +413,10 @@ Public Class GReportTermBook
         ' only rows whose ticket key finds a non-empty label in it.
         Make = MakeTS(Company.Code, Stats, Accs, Types, Tickets, Periods)
 
+        If Make = False Then
+            Return Make
+        End If
+
         ' MakeContractCustomer fills Clients from TCCs, TCs, Cs and CCs. Rows whose customer is
         ' not in it are skipped, and Client.Name is read only after that check.
         Make = MakeContractCustomer(Company.Code, Clients, TCCs, TCs, Cs, CCs)
@@ -595,10 +603,9 @@ Public Class GReportTermBook
                                     rtbt.PeriodEndDate.Value = OnePeriod.EndDate.Value
                                     rtbt.PeriodLabel.Value = OnePeriod.PeriodType_Code.Value
                                     rtbt.CompanyCode.SQLToVB(ResultCashPayment.rdoColumns("TicketCompanyCode").Value)
-                                    ' The trimmed code and usage are joined without padding. For
-                                    ' example, "T1" with usage 3 gives "T13" here, while a sale
-                                    ' gets "T103".
-                                    rtbt.Ticket.SQLToVB(Trim(ResultCashPayment.rdoColumns("TicketCode").Value) + Trim(ResultCashPayment.rdoColumns("TicketUsage").Value))
+                                    ' The trimmed code and the usage padded to two digits. For
+                                    ' example, "T1" with usage 3 gives "T103", as for a sale.
+                                    rtbt.Ticket.SQLToVB(Trim(ResultCashPayment.rdoColumns("TicketCode").Value) + CInt(Trim(ResultCashPayment.rdoColumns("TicketUsage").Value)).ToString("00"))
                                     rtbt.Price.Value = ResultCashPayment.rdoColumns("TicketPrice").Value
                                     ' Order quantity and amount go to the Order fields, and the
                                     ' sale fields are zeroed below. A line therefore shows either
@@ -1053,13 +1060,13 @@ Public Class GReportTermBook
         GGlobal.GRI.CR.FFormulas(x + 15) = "FGH3CashDesk='" & GBasicGBGlobal_definst.GB.VBtoCR(GGlobal.MMessage.FindMessage(11, 28)) & "'"
         request = "SELECT label FROM MoreInfo"
         request = request + " WHERE Code " + Company.TermBookInfo_Code.VBtoSQLEgal()
-        request = request + " AND CompanyCode " + GDataGDGlobal_definst.GD.CompanyCode.VBtoSQLEgal()
+        request = request + " AND CompanyCode " + Company.TermBookInfo_CompanyCode.VBtoSQLEgal()
         ret = GDataGDGlobal_definst.GD.ExecuteQueryWithResult(request, result, res)
 
         ' The MoreInfo label is used only when exactly one row matches. No match, or several, fall
         ' back to the default message.
         If res = 1 Then
-            GGlobal.GRI.CR.FFormulas(x + 16) = "FGH3Moreinfo='" & result.rdoColumns("label").Value & "'"
+            GGlobal.GRI.CR.FFormulas(x + 16) = "FGH3Moreinfo='" & GBasicGBGlobal_definst.GB.VBtoCR(result.rdoColumns("label").Value & "") & "'"
         Else
             GGlobal.GRI.CR.FFormulas(x + 16) = "FGH3Moreinfo='" & GBasicGBGlobal_definst.GB.VBtoCR(GGlobal.MMessage.FindMessage(11, 26)) & "'"
         End If
@@ -1098,17 +1105,17 @@ Public Class GReportTermBook
                 Case GDeclaration.EGraphicType.EGTBars
                     GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;SIDEBYSIDE"
                 Case GDeclaration.EGraphicType.EGTPie
-                    GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;LINE"
+                    GGlobal.GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;PIE"
             End Select
 
             GGlobal.GRI.CR.SectionFormat(0) = "REPORTFTR.0.0;F;;;;;;;;"
-            GGlobal.GRI.CR.FFormulas(x + 23) = "FGraph='TRUE'"
+            GGlobal.GRI.CR.FFormulas(x + 20) = "FGraph='TRUE'"
             GGlobal.GRI.CR.GraphText(0) = "REPORTHDR.0.4;0;;;;;;;" + GGlobal.MMessage.FindMessage(11, 30) + ";"
         Else
-            GGlobal.GRI.CR.FFormulas(x + 23) = "FGraph='FALSE'"
+            GGlobal.GRI.CR.FFormulas(x + 20) = "FGraph='FALSE'"
         End If
 
-        GGlobal.GRI.CR.FFormulas(x + 24) = "FSymbolPlace='" & IIf(GDataGDGlobal_definst.GD.MainCurrency.SymbolFirst.Value = True, "Before", "After") & "'"
+        GGlobal.GRI.CR.FFormulas(x + 26) = "FSymbolPlace='" & IIf(GDataGDGlobal_definst.GD.MainCurrency.SymbolFirst.Value = True, "Before", "After") & "'"
         GGlobal.GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path + "\" + report
         GGlobal.GRI.CR.Destination = destination
         GGlobal.GRI.CR.WindowState = System.Windows.Forms.FormWindowState.Maximized
