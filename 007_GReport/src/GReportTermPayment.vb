@@ -78,11 +78,15 @@ Public Class GReportTermPayment
         OK = True
         StatusBar.State(GUI.GStatusBar.Spec.Message, MMessage.FindMessage(0, 0) & "...")
         OK = GGlobal.MRTermPayment.DeleteAllGRTermPayment(True)
-        If CalendarCode Is Nothing = False Then
-            ' TempoName receives the condition that is appended at 95 in place of the begin and
+        If CalendarCode Is Nothing = False And OK Then
+            ' TempoName receives the condition that is appended below in place of the begin and
             ' end date bounds.
             OK = MakeTMPPeriods(Company, CalendarCode, TempoName)
 
+        End If
+        If OK = False Then
+            Make = OK
+            Exit Function
         End If
         SQ = "SELECT P.ContractCustomerCompanyCode, P.ContractCustomerCode"
         ' The summed amount includes the difference column, and the count is the number of payment
@@ -133,7 +137,7 @@ Public Class GReportTermPayment
         End If
 
         ' This condition must stay identical to the one on the select list, because AccountingDate
-        ' is selected only when it is also grouped. It is read back at 142 and 167.
+        ' is selected only when it is also grouped. It is read back in the row loop.
         If CalendarCode Is Nothing = False Or _
                               grp = GDeclaration.EListPayGrpCriteria.ELPGCDateCashier Or _
                               grp = GDeclaration.EListPayGrpCriteria.ELPGCDate Then
@@ -154,7 +158,7 @@ Public Class GReportTermPayment
             Exit Function
         End If
         OK = MakeCCs(Company, ContractCustomers)
-        If grp = GDeclaration.EListPayGrpCriteria.ELPGCDateCashier Then
+        If OK And grp = GDeclaration.EListPayGrpCriteria.ELPGCDateCashier Then
             OK = MakeCs(Company, Users)
         End If
         If OK Then
@@ -187,12 +191,15 @@ Public Class GReportTermPayment
 
                             RG.Voucher.SQLToVB(RSQ.rdoColumns("Voucher").Value)
                             If grp = GDeclaration.EListPayGrpCriteria.ELPGCDateCashier Then
-                                ' A cashier missing from Cs leaves the cashier fields unset for
+                                ' A cashier missing from Cs leaves the cashier fields empty for
                                 ' this row.
                                 Cas = Cs.FindItem(TrimObj(RSQ.rdoColumns("UserCode").Value))
                                 If Cas Is Nothing = False Then
                                     RG.CashierCode.Value = Cas.Code.Value
                                     RG.CashierName.Value = Cas.Name.Value
+                                Else
+                                    RG.CashierCode.Value = String.Empty
+                                    RG.CashierName.Value = String.Empty
                                 End If
                             End If
                             ' Period and customer-voucher groupings leave the date out, because
@@ -373,7 +380,7 @@ Public Class GReportTermPayment
         GRI.CR.set_FFormulas(I + 17, "FDetail='" & IIf(Detail, 1, 0) & "'")
         GRI.CR.set_FFormulas(I + 18, "FGrp='" & grp & "'")
         ' The report file name comes from section ReportListPayment, key ReportTermEuro, with an
-        ' empty default, and is joined to G7Path at 341.
+        ' empty default, and is joined to G7Path below.
         OK = GGlobal.Config.ReadString("ReportListPayment", "ReportTermEuro", String.Empty, pathini, False)
         ' Any non-zero graph type turns the graph on. Only bars and pie set a graph type.
         If Graph Then
@@ -381,7 +388,7 @@ Public Class GReportTermPayment
                 Case GDeclaration.EGraphicType.EGTBars
                     GRI.CR.set_GraphType(0, "REPORTHDR.0.4;0;SIDEBYSIDE")
                 Case GDeclaration.EGraphicType.EGTPie
-                    GRI.CR.set_GraphType(0, "REPORTHDR.0.4;0;LINE")
+                    GRI.CR.set_GraphType(0, "REPORTHDR.0.4;0;PIE")
             End Select
             GRI.CR.set_SectionFormat(0, "REPORTFTR.0.0;F;;;;;;;;")
             GRI.CR.set_FFormulas(30, "FGraph='TRUE'")
