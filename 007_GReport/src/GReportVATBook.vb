@@ -192,6 +192,7 @@ Public Class GReportVATBook
         ' delete tmp table
         '-------------------------
         Success = MRSaleBook.DeleteAllGRVATBook(True)
+        If Not Success Then Exit Function
 
         ' These flags mark groupings that read customer data from Clients in FillData. If any of
         ' them is set, Clients must be loaded and rows with unknown customers are dropped.
@@ -444,6 +445,7 @@ Public Class GReportVATBook
 
         ' MakeTS fills LabelList with the ticket labels used as the row key in the loop below.
         Success = MakeTS(Company, Stats, Accs, Types, Tickets, LabelList)
+        If Not Success Then Exit Function
 
         ' build first grouping criteria label collection
         Success = MakeColLabel(Col2, Company, grp1)
@@ -1018,7 +1020,7 @@ Public Class GReportVATBook
                 Case EGraphicType.EGTBars
                     GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;SIDEBYSIDE"
                 Case EGraphicType.EGTPie
-                    GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;LINE"
+                    GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;PIE"
             End Select
             ' A chart also sets the report footer format, and FGraph tells the report which layout
             ' to use.
