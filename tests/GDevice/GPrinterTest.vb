@@ -69,4 +69,13 @@ Public Class GPrinterTest
         Assert.Null(PrinterSource.GetKnownPrinterSource(EPaperSource.EPSNone))
     End Sub
 
+    <Fact>
+    Public Sub APaperListEndingInACommaKeepsItsPapers()
+        Device.Start()
+        Dim other As String = Path.Combine(Installation.Use(), "other.ini")
+        File.WriteAllText(other, "[Device]" & vbCrLf & "NumberOfPrinter=1" & vbCrLf & "[Printer1]" & vbCrLf & "Type=1" & vbCrLf & "PaperSource_1=01-TK," & vbCrLf)
+        Dim printer As GPrinter = Assert.Single(GGDevice.FindAllDistantPrinters(other))
+        Assert.Equal("TK", printer.Papers("011").PaperCode.Value)
+    End Sub
+
 End Class
