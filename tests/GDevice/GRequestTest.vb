@@ -92,4 +92,29 @@ Public Class GRequestTest
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ACancelLeavesAPrinterOfAnotherFolderUnpaused()
+        Dim dev As GGDevice = Device.Start()
+        Dim remote As String = GB.GLocalPath & "\Remote"
+        Directory.CreateDirectory(Device.Native(remote & "\PRINT\WAIT"))
+        Try
+            Dim desk As New GPrinter With {.PrinterType = GPrinterType.GetKnownPrinterType(EPrinterType.EPTThomson), .PrinterName = "Desk printer", .Connection = remote}
+            desk.AddNew()
+            dev.CancelRequest("C1_*")
+            Assert.False(File.Exists(Device.Native(remote & "\PRINT\Pause")))
+        Finally
+            Directory.Delete(Device.Native(remote), True)
+            Device.Reinit(dev)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AMissingRequestFileIsNotFound()
+        Dim dev As GGDevice = Device.Start()
+        Dim missing As String = GB.GLocalPath & "\PRINT\WAIT\C1_0-0-0.1"
+        Dim find = Threading.Tasks.Task.Run(Function() dev.FindRequest(missing, New GRequest))
+        Assert.True(find.Wait(5000))
+        Assert.False(find.Result)
+    End Sub
+
 End Class
