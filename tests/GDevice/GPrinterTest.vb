@@ -78,4 +78,15 @@ Public Class GPrinterTest
         Assert.Equal("TK", printer.Papers("011").PaperCode.Value)
     End Sub
 
+    <Fact>
+    Public Sub AfterASecondCatalogueInitAnUnlistedTypeIsStillNotFound()
+        Dim dev As GGDevice = Device.Start()
+        Try
+            GPrinterType.Init()
+            Assert.Null(GPrinterType.GetKnownPrinterType(EPrinterType.EPTNone))
+        Finally
+            Device.Reinit(dev)
+        End Try
+    End Sub
+
 End Class
