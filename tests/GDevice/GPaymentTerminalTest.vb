@@ -55,4 +55,17 @@ Public Class GPaymentTerminalTest
         End Try
     End Sub
 
+    <Fact>
+    Public Sub APaymentEntryWithoutAModeIsLeftOut()
+        Dim dev As GGDevice = Device.Start()
+        Try
+            dev.Config.WriteLong("PaymentTerminal", "NbPayments", 3)
+            dev.Config.WriteString("PaymentTerminal", "Payment3", "CASH")
+            Device.Reinit(dev)
+            Assert.Equal({"CB", "DB"}, GPT.FindPT().PaymentLinks.Select(Function(l) l.G7Type))
+        Finally
+            Device.Reinstall(dev)
+        End Try
+    End Sub
+
 End Class
