@@ -36,8 +36,10 @@ Public Sub main()
 
                 If bResult Then
                     Dim frm As frmConnect = New frmConnect
+                    Dim Result As DialogResult = frm.ShowDialog()
+                    frm.Dispose()
 
-                    If frm.ShowDialog() = DialogResult.OK Then
+                    If Result = DialogResult.OK Then
                         System.Windows.Forms.Application.Run(frmMain.DefInstance)
                     End If
                 End If
@@ -150,6 +152,7 @@ Private Function RunAutomatic() As Boolean
 
     ' Removes the tray icon whatever the outcome.
     Notify.Dispose()
+    frm.Dispose()
 End Function
 
 End Module
