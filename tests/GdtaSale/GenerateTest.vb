@@ -85,6 +85,17 @@ Public Class GenerateTest
     End Sub
 
     <Fact>
+    Public Sub ARunWhoseLastOrderIsRolledBackSucceeds()
+        Try
+            Sales.Run()
+            ' only the failed order is left: it is rolled back, as in the first run, and the run goes on to its end
+            Assert.Equal("True", Sales.Run().Last())
+        Finally
+            Sales.Reinstall()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AFailedOrderIsRolledBack()
         Try
             Sales.Run()
