@@ -28,6 +28,19 @@ Public Class AccessControlTest
     End Sub
 
     <Fact>
+    Public Sub The370IsNotAskedWithoutTheWebCashDeskOfTheTicketsDomain()
+        Try
+            DtaSale.Start()
+            Sales.Rows("GDta.mdb", "DELETE FROM [370WebCashDesk]")
+            B2BTest.RunWorldTour()
+            ' the domain 15 names no web cash desk: no permission is asked for at the gates
+            Assert.Empty(Sales.Rows("GSDControl.mdb", "SELECT * FROM Permission"))
+        Finally
+            Sales.Reinstall()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub HS2NumbersAtTheDeskAndReadsTheKeyCardsBarcode()
         Try
             DtaSale.Start()
