@@ -96,6 +96,21 @@ Public Class GenerateTest
     End Sub
 
     <Fact>
+    Public Sub AnInfoGivenByTheOrderAndByTheTicketIsStoredFromBoth()
+        Try
+            DtaSale.Start()
+            ' Anna Berg's day passes ask for the info MCOWN; her order's item gives it, and her first ticket too
+            Sales.Rows("GData.mdb", "UPDATE PriceGroupTicketMoreInfo SET Mandatory = 1 WHERE MoreInfo_Code = 'MCOWN'")
+            Sales.Rows("GDta.mdb", "INSERT INTO OrderItemAttribute VALUES ('O-DTA3', '31', '01-MCOWN', 0, 'Own', NULL);" &
+                       "INSERT INTO TicketItemAttribute VALUES ('O-DTA3', '311', '01-MCOWN', 0, 'Mine', NULL)")
+            Assert.Equal("True", Sales.Run().Last())
+            Assert.Equal({"2|Own", "2|Mine", "3|Own"}, Sales.Rows(Sales.Shift, "SELECT SOperation_InternalRef, Info FROM SSaleMoreInfo WHERE Code = 'MCOWN' ORDER BY rowid"))
+        Finally
+            Sales.Reinstall()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AFailedOrderIsRolledBack()
         Try
             Sales.Run()
