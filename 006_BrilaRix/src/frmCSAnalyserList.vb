@@ -155,6 +155,7 @@ Friend Class frmCSAnalyserList
       If opResult Then
          CurrentState.CompanyCode = CompanyCode
          CurrentState.ShowDialog()
+         CurrentState.Dispose()
          GSaleGSLGlobal_definst.GSL.DisconnectSCashState()
       Else
          Call GErrorMessage.Display(GSaleGSLGlobal_definst.GSL.Error, True, "")
