@@ -221,6 +221,34 @@ Public Class AnalyserTest
     End Sub
 
     <Fact>
+    Public Sub AccountAnalyserDetailGoesBackFromTheFirstRowToTheLastError()
+        Dim host As GGAdmin = Admin.Start()
+        Assert.True(host.InitGA(Company))
+        ' tickets the inventory lacks
+        Assert.True(GAccount.GA.ExecuteQuery("UPDATE SaleOperation SET TicketCode='WEEK'"))
+        Dim d As New FormDriver
+        d.Add("frmAccountAnalyser", Sub(f)
+                                        FormDriver.Find(Of ListBox)(f, "lstDates").SelectedIndex = 1
+                                        FormDriver.Click(f, "cmdCSAnalyse")
+                                        f.Close()
+                                    End Sub)
+        d.Add("frmCSAnalyserDetail", Sub(f)
+                                         Dim g As Grid = Activate(f)
+                                         ' the three day passes: the third row from the bottom the last one
+                                         Assert.Equal({"", "Ticket not in the inventory", "", "", "Ticket not in the inventory", "", "", "Ticket not in the inventory", ""}, Column(g, DCOMMENT))
+                                         g.CurrentCell = g.Rows(0).Cells(DIREF)
+                                         FormDriver.Click(f, "cmdPreviousErr")
+                                         Assert.Equal(7, g.CurrentCell.RowIndex)
+                                         f.Close()
+                                     End Sub)
+        Try
+            d.Run(Sub() host.ShowAccountAnalyser(Company))
+        Finally
+            Admin.Reinstall(host)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AccountAnalyserFlagsACashStateNotClosedOverOneWithoutItsShiftFile()
         Dim host As GGAdmin = Admin.Start()
         Assert.True(host.InitGA(Company))
