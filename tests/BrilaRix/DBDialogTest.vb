@@ -261,6 +261,30 @@ Public Class DBDialogTest
     End Sub
 
     <Fact>
+    Public Sub DBConfigConvertsTheDatabaseToTheOneNamedInTheCreationDialog()
+        Dim host As GGAdmin = Admin.Start()
+        Dim user As New User(Sub(u)
+                                 Dim f As Form = u.WaitFor("frmDBConfig")
+                                 u.Post(f, Sub() u.Find(Of ComboBox)(f, "cmbDBType").SelectedIndex = 1)
+                                 Dim create As Form = u.WaitFor("frmDBCreate")
+                                 u.SetText(create, "cmbDBSQLServerName", Server)
+                                 u.SetText(create, "txtDatabaseName", "Chosen")
+                                 u.Click(create, "cmdCreate")
+                                 u.Answer("OK")
+                                 u.Close(f, "cmdCancel")
+                             End Sub)
+        Try
+            AtAdminDesk(host)
+            ShowDBConfig(host, New GInvoicing.GGInvoicing)
+            user.Done()
+            Assert.Equal("Chosen", New GInvoicing.GGInvoicing().GetDSN(Company.Value).SQLDatabase)
+        Finally
+            Admin.Reinstall(host)
+            DeleteDatabase("Chosen")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DBConfigOnSQLServerFindsTheDatabaseAndReturnsTheBackupLocation()
         Dim host As GGAdmin = Admin.Start()
         Dim folder As String = Temp("backup")
