@@ -190,6 +190,32 @@ Public Class AnalyserTest
     End Sub
 
     <Fact>
+    Public Sub DetailFlagsAnExemptedSaleWithNoSaleBeforeIt()
+        Dim host As GGAdmin = Admin.Start()
+        Dim db As New GMDBDAO
+        Assert.True(db.Init(GB.GPath & "\DB\01\20250115\01-ADMIN-M1-D1-1.mdb"))
+        ' the first day pass made an exempted sale, which must name a sale before it
+        Assert.True(db.ExecuteQuery("UPDATE SOperation SET OperationType=" & CInt(GSale.GDeclaration.EOperation.EType_ExemptedSale) & " WHERE InternalRef=2"))
+        db.Dispose()
+        Dim d As New FormDriver
+        d.Add("frmCSAnalyserList", Sub(f)
+                                       FormDriver.Find(Of ListBox)(f, "lstDates").SelectedIndex = 2
+                                       FormDriver.Click(f, "cmdAnalyse")
+                                       f.Close()
+                                   End Sub)
+        d.Add("frmCSAnalyserDetail", Sub(f)
+                                         Dim g As Grid = Activate(f)
+                                         Assert.Equal("Invalid link quantity (=0); Linked ticket does not name its main sale", Column(g, DCOMMENT)(9))
+                                         f.Close()
+                                     End Sub)
+        Try
+            d.Run(Sub() host.ShowCSAnalyserList(Company))
+        Finally
+            Admin.Reinstall(host)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AccountAnalyserListsTheAccountedCashStatesAndAnalysesOne()
         Dim host As GGAdmin = Admin.Start()
         Assert.True(host.InitGA(Company))
