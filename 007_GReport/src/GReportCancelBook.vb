@@ -542,11 +542,11 @@ Public Class GReportCancelBook
 
         Res = GGlobal.MakeColLabel(Col2, Company, grp1)
 
-        If nbgrp >= 2 Then
+        If nbgrp >= 2 AndAlso Res Then
             Res = GGlobal.MakeColLabel(Col4, Company, grp2)
         End If
 
-        If nbgrp >= 3 Then
+        If nbgrp >= 3 AndAlso Res Then
             Res = GGlobal.MakeColLabel(Col6, Company, grp3)
         End If
 
