@@ -324,8 +324,8 @@ Public Class GReportListPayment
 
         'compute 3 columns 
         Res = MakeColLabel(Col2, Company, grp1)
-        If nbGrp >= 2 Then Res = MakeColLabel(Col4, Company, grp2)
-        If nbGrp >= 3 Then Res = MakeColLabel(Col6, Company, grp3)
+        If nbGrp >= 2 AndAlso Res Then Res = MakeColLabel(Col4, Company, grp2)
+        If nbGrp >= 3 AndAlso Res Then Res = MakeColLabel(Col6, Company, grp3)
 
         If Res Then
             Do While Not myResult.EOF And Res
