@@ -873,10 +873,10 @@ Public Class GReportFreeBook
             ' Label collections are built only for the grouping levels that are counted in
             ' ctrGrp2.
             FileSucceded = MakeColLabel(Col2, Company.Code, grp1)
-            If ctrGrp2 >= 2 Then
+            If ctrGrp2 >= 2 AndAlso FileSucceded Then
                 FileSucceded = MakeColLabel(Col4, Company.Code, grp2)
             End If
-            If ctrGrp2 >= 3 Then
+            If ctrGrp2 >= 3 AndAlso FileSucceded Then
                 FileSucceded = MakeColLabel(Col6, Company.Code, grp3)
             End If
             ' Type, account and stat group labels are loaded only when one of the three groupings
