@@ -361,17 +361,17 @@ Public Class GReportCardBook
 
         ' On failure the code jumps to Make_Quit and returns False. The report table has already
         ' been emptied by then.
-        result = GAccountGAGlobal_definst.GA.ExecuteQueryWithResultNoNbr(SQL, myResult)
+        If result Then result = GAccountGAGlobal_definst.GA.ExecuteQueryWithResultNoNbr(SQL, myResult)
         If Not result Then GoTo Make_Quit
 
         'Creation de la collection de ticket
         result = MakeTS(Company, Nothing, Accs, Types, Tickets, myTicketLabel)
         'Mise à jour de la collection des labels pour les colonnes
         result = GGlobal.MakeColLabel(Col2, Company, grp1)
-        If NbGrp > 1 Then
+        If NbGrp > 1 AndAlso result Then
             result = GGlobal.MakeColLabel(Col4, Company, grp2)
         End If
-        If NbGrp > 2 Then
+        If NbGrp > 2 AndAlso result Then
             result = GGlobal.MakeColLabel(Col6, Company, grp3)
         End If
 
