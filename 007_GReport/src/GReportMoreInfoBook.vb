@@ -148,6 +148,7 @@ Public Class GReportMoreInfoBook
         ' DateDeb/DateEnd range.
         If CalendarCode IsNot Nothing Then
             ret = MakeTMPPeriods(Company, CalendarCode, sql)
+            If Not ret Then Exit Function
         End If
 
         ' These flags tell whether any grouping level uses contract data. Together with the
@@ -490,7 +491,7 @@ Public Class GReportMoreInfoBook
                 ret = MakeColLabel(Col5, Company, grp2)
             End If
 
-            If nbGrp = 3 Then
+            If nbGrp = 3 And ret Then
                 Col7 = New GCollectionGBString
                 ret = MakeColLabel(Col7, Company, grp3)
             End If
