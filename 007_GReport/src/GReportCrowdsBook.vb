@@ -99,7 +99,7 @@ Public Class GReportCrowdsBook
         blnResult = GGlobal.MRCrowdsBook.DeleteAllGRCrowdsBook(True)
         ' The period table is built only when a calendar code is given.
         If Not CalendarCode Is Nothing Then
-            blnResult = GGlobal.MakeTMPPeriods(Company, CalendarCode, strCalendarCode)
+            If blnResult Then blnResult = GGlobal.MakeTMPPeriods(Company, CalendarCode, strCalendarCode)
         End If
 
 
@@ -212,7 +212,7 @@ Public Class GReportCrowdsBook
             End Select
         End If
 
-        blnResult = GAccount.GAGlobal.GA.ExecuteQueryWithResultNoNbr(strSQL, RSOperation)
+        If blnResult Then blnResult = GAccount.GAGlobal.GA.ExecuteQueryWithResultNoNbr(strSQL, RSOperation)
 
         If blnResult Then
             ' Col2, Col4 and Col6 receive the labels of the first, second and third group levels.
