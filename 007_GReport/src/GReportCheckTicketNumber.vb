@@ -78,7 +78,7 @@ Public Class GReportCheckTicketNumber
         ' Rows of the same user, cash desk model and cash desk must be adjacent and in ticket
         ' order, because each row is checked only against the row just before it.
         SQL = SQL & " ORDER BY UserCode,CashDeskModelCode,CashDeskCode,AccountingDate,NumFirstTicket,NumLastTicket"
-        RQ = GA.ExecuteQueryWithResult(SQL, myResult, Age)
+        If RQ Then RQ = GA.ExecuteQueryWithResult(SQL, myResult, Age)
 
         ' On a failed query the stored rows are already deleted, so the report is empty.
         If Not RQ Then Return RQ
