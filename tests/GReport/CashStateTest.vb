@@ -31,4 +31,26 @@ Public Class CashStateTest
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheSessionHeaderNamesTheFirstOfTheSelectedCashiersAsItsMainUser()
+        Dim gr = Report.Start()
+        Dim data As New GMDBDAO
+        Assert.True(data.Init(GB.GPath & "\DB\GData.mdb"))
+        Assert.True(data.ExecuteQuery("INSERT INTO Cashier (CompanyCode, Code, Name, Surname, Password, Administrator) VALUES ('01', 'BOB', 'Bob', '', 'bob', 0)"))
+        data.Dispose()
+        Try
+            With gr.RSHeader
+                .CompanyCodes = New GCollectionString : .CompanyCodes.Add("01", "01")
+                .UserCodes = New GCollectionString : .UserCodes.Add("ADMIN", "ADMIN") : .UserCodes.Add("BOB", "BOB")
+                .MainUserName = "" : .UserName = ""
+                .Make()
+                Assert.Equal("Administrator", .MainUserName)
+                Assert.EndsWith(" Bob (BOB)", .UserName)
+            End With
+        Finally
+            gr.RSHeader.UserCodes = New GCollectionString : gr.RSHeader.UserName = ""
+            Installation.Rebuild()
+        End Try
+    End Sub
+
 End Class
