@@ -187,6 +187,7 @@ Public Class GReportVATBook
         'on fait la table des périodes de ventes concernées
         If Not CalendarCode Is Nothing Then
             Success = MakeTMPPeriods(Company, CalendarCode, calendarPeriods)
+            If Not Success Then Exit Function
         End If
         '------------------------
         ' delete tmp table
