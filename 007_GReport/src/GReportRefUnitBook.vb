@@ -188,6 +188,7 @@ Public Class GReportRefUnitBook
 
         ' Recupere les tmp period si calandre choisie
         If Not CalendarCode Is Nothing Then Make = GGlobal.MakeTMPPeriods(Company, CalendarCode, CritStr)
+        If Not Make Then Exit Function
 
         ' These flags say whether any grouping level needs contract customer data. They decide,
         ' together with the contract filters, whether Clients is loaded and checked per row.
@@ -384,6 +385,7 @@ Public Class GReportRefUnitBook
         If Not Make Then Exit Function
 
         Make = GGlobal.MakeTS(Company, Stats, Accs, Types, Tickets, Ts)
+        If Not Make Then Exit Function
         Make = GGlobal.MakeRefUnits(Company, refUnit, RefUnits)
 
         ' Col2, Col4 and Col6 receive the label lists for levels one, two and three. FillData's
