@@ -197,6 +197,7 @@ Public Class GReportSaleBook
 			' place of the DateDeb/DateEnd range. Those two dates then play no part in the
 			' selection.
 			Make = GGlobal.MakeTMPPeriods(Company, CalendarCode, ValueSaleBook)
+			If Not Make Then Exit Function
 		End If
 		
 		WithContractCustomer = (grp1 = ESaleBookGrpCriteria.ESBGCContractCustomer) Or (grp2 = ESaleBookGrpCriteria.ESBGCContractCustomer) Or (grp3 = ESaleBookGrpCriteria.ESBGCContractCustomer)
@@ -396,6 +397,7 @@ Public Class GReportSaleBook
 		' CodeLibelles receives the ticket labels looked up per row. The MakeColLabel calls fill
 		' the label lists for levels 1 to 3 that FillData uses.
 		Make = GGlobal.MakeTS(Company, Stats, Accs, Types, Tickets, CodeLibelles)
+		If Not Make Then Exit Function
 		Make = (GGlobal.MakeColLabel(Col2, Company, grp1))
 		If NbGrp >= 2 Then Make = (GGlobal.MakeColLabel(Col4, Company, grp2))
 		If NbGrp >= 3 Then Make = (GGlobal.MakeColLabel(Col6, Company, grp3))
@@ -423,8 +425,8 @@ Public Class GReportSaleBook
 		Dim cvValues, cvStrings As New List(Of String)
 		Call GGlobal.GetCodesInCriterion(Validities, cvValues, cvStrings)
 		
-		' Make holds only the result of the last call above. An earlier False from MakeTS,
-		' MakeColLabel or MakeGroupLabel does not by itself stop the loop.
+		' Make holds only the result of the last call above. An earlier False from MakeColLabel
+		' or MakeGroupLabel does not by itself stop the loop; a failed MakeTS ends Make above.
 		If Make Then
 			' The loop ends at end of data or at the first False in Make, which includes a failed
 			' currency conversion or a failed AddNew. Rows after that point are not added.
