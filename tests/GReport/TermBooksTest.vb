@@ -17,7 +17,7 @@ Public Class TermBooksTest
         Dim book As New GReport.GReportTermBook
         Assert.True(book.Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
                               first, last, True, Nothing, Report.Bar()), GB.Error.ToString())
-        Assert.Equal({"HOTEL|V100|1|DAY01|3|60|0|0|0|0", "HOTEL|V100|2||0|0|0|0|0|20", "HOTEL|V100|2||0|0|0|0|40|0", "HOTEL|V101|3|DAY1|0|0|1|20|0|0"},
+        Assert.Equal({"HOTEL|V100|1|DAY01|3|60|0|0|0|0", "HOTEL|V100|2||0|0|0|0|0|20", "HOTEL|V100|2||0|0|0|0|40|0", "HOTEL|V101|3|DAY01|0|0|1|20|0|0"},
                      Report.Rows("SELECT ContractCustomerCode, Voucher, OperationType, Ticket, Quantity, Amount, OrderQuantity, OrderAmount, TermAmount, CashAmount FROM TermBook ORDER BY Voucher, OperationType, TermAmount"))
         book.Header(company, "01", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Report.Crit("HOTEL"), Nothing, Nothing, Nothing, first, last, Nothing)
         book.Edit(company, file, True, True, New GBString(""), Nothing, EGraphicType.EGTNone)
