@@ -80,4 +80,26 @@ Public Class TermBooksTest
         Assert.Equal({"12|2|40", "|1|20"}, Report.Rows("SELECT Info, Quantity, Amount FROM TermBook WHERE OperationType = 1 ORDER BY Info DESC"))
     End Sub
 
+    ''' <summary>Edit keeps the detail flag and the validity-date caption beside the graph flag and the symbol place, and asks for the pie it is given.</summary>
+    <Fact>
+    Public Sub EditKeepsEveryFormulaAndDrawsThePie()
+        Report.Start()
+        Dim company As New GData.GCompany
+        Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
+        Dim first As GBDate = Report.Day("2025-12-01"), last As GBDate = Report.Day("2025-12-31")
+        Dim book As New GReport.GReportTermBook
+        Assert.True(book.Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                              first, last, True, Nothing, Report.Bar()), GB.Error.ToString())
+        book.Header(company, "01", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, first, last, Nothing)
+        book.Edit(company, GUI.GReportViewer.DestinationEnum.eFile, True, True, New GBString(""), Nothing, EGraphicType.EGTPie)
+        Dim text As String = Report.Printed("TermBookEuro")
+        Assert.Contains("FDetailCmd='1'", text)
+        Assert.Contains("FGH3ValidityDate=", text)
+        Assert.Contains("FGraph='TRUE'", text)
+        Assert.Contains("FSymbolPlace=", text)
+        Dim gri = GetType(GReport.GGReport).Assembly.GetType("GReport.GGlobal").GetField("GRI").GetValue(Nothing)
+        Dim doc = CType(GetType(GReport.GGReport).GetField("CR", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(gri), GUI.GReportDoc)
+        Assert.Equal("REPORTHDR.0.4;0;PIE", doc.GraphType(0))
+    End Sub
+
 End Class
