@@ -66,4 +66,14 @@ Public Class StockBooksTest
         Assert.Contains("ADMIN | Administrator  | KC0002 |  | 2025-01-15 11:05:00 | 01/15/2025 11:05:00 | KC0002", text)
     End Sub
 
+    ''' <summary>The stock control book with a paper and a cash desk left out: January's row stays.</summary>
+    <Fact>
+    Public Sub StockControlBookLeavesOutAPaperAndADesk()
+        Report.Start()
+        Dim control As New GReport.GReportStockControlBook
+        Dim g1 = ESaleBookGrpCriteria.ESBGCUser, g2 = ESaleBookGrpCriteria.ESBGCShift
+        Assert.True(control.Make(New GBString("01"), New GBString("01"), Nothing, Report.Crit("D9", False), Nothing, Report.Crit("P9", False), Nothing, Report.Day("2025-01-01"), Report.Day("2025-01-31"), g1, g2, True, True, Report.Bar()), GB.Error.ToString())
+        Assert.Equal({"ADMIN|20250115 ADMIN-M1-D1-1|P1|2|1|1"}, Report.Rows("SELECT Col1, Col3, PaperCode, QuantityUsed, QuantityPrinted, NPrQty FROM StockControlBook"))
+    End Sub
+
 End Class
