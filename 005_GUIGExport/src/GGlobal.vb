@@ -36,8 +36,10 @@ Public Sub main()
 
                 If bResult Then
                     Dim frm As frmConnect = New frmConnect
+                    Dim Result As DialogResult = frm.ShowDialog()
+                    frm.Dispose()
 
-                    If frm.ShowDialog() = DialogResult.OK Then
+                    If Result = DialogResult.OK Then
                         System.Windows.Forms.Application.Run(frmMain.DefInstance)
                     End If
                 End If
@@ -100,7 +102,9 @@ Private Function RunAutomatic() As Boolean
 
 
         'Load company data into global object
-        bResult = GDataGDGlobal_definst.GD.FindCompany(sCashier.CompanyCode, GGExportGGExportGlobal_definst.GGEXP.Company)
+        If bResult Then
+            bResult = GDataGDGlobal_definst.GD.FindCompany(sCashier.CompanyCode, GGExportGGExportGlobal_definst.GGEXP.Company)
+        End If
 
     End If
 
@@ -148,6 +152,7 @@ Private Function RunAutomatic() As Boolean
 
     ' Removes the tray icon whatever the outcome.
     Notify.Dispose()
+    frm.Dispose()
 End Function
 
 End Module

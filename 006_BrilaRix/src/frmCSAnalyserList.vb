@@ -147,10 +147,15 @@ Friend Class frmCSAnalyserList
          ' The session file is connected here. It is disconnected only after the detail dialog
          ' closes, so the dialog can use it.
          opResult = GSaleGSLGlobal_definst.GSL.GetSCashStateFromFile(GBasicFile.Path)
+      Else
+         Call GErrorMessage.Display(GBasicGBGlobal_definst.GB.Error, True, "")
+         Cursor = Cursors.Default
+         Exit Sub
       End If
       If opResult Then
          CurrentState.CompanyCode = CompanyCode
          CurrentState.ShowDialog()
+         CurrentState.Dispose()
          GSaleGSLGlobal_definst.GSL.DisconnectSCashState()
       Else
          Call GErrorMessage.Display(GSaleGSLGlobal_definst.GSL.Error, True, "")
@@ -439,6 +444,8 @@ Friend Class frmCSAnalyserList
 
       End With
 
+      UpdateContext()
+
    End Sub
 
    '*****************************************************************************
@@ -614,6 +621,8 @@ Friend Class frmCSAnalyserList
       End If
 
       PrevIndex = SSTab.SelectedIndex
+
+      UpdateContext()
 
    End Sub
 

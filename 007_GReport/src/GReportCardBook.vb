@@ -361,17 +361,17 @@ Public Class GReportCardBook
 
         ' On failure the code jumps to Make_Quit and returns False. The report table has already
         ' been emptied by then.
-        result = GAccountGAGlobal_definst.GA.ExecuteQueryWithResultNoNbr(SQL, myResult)
+        If result Then result = GAccountGAGlobal_definst.GA.ExecuteQueryWithResultNoNbr(SQL, myResult)
         If Not result Then GoTo Make_Quit
 
         'Creation de la collection de ticket
         result = MakeTS(Company, Nothing, Accs, Types, Tickets, myTicketLabel)
         'Mise à jour de la collection des labels pour les colonnes
         result = GGlobal.MakeColLabel(Col2, Company, grp1)
-        If NbGrp > 1 Then
+        If NbGrp > 1 AndAlso result Then
             result = GGlobal.MakeColLabel(Col4, Company, grp2)
         End If
-        If NbGrp > 2 Then
+        If NbGrp > 2 AndAlso result Then
             result = GGlobal.MakeColLabel(Col6, Company, grp3)
         End If
 
@@ -607,8 +607,10 @@ Make_Quit:
                     ' Reads the InfoCompany alias that Make adds to the query when a level groups
                     ' by card company.
                     colCode.SQLToVB(myResult.rdoColumns("InfoCompany").Value)
+                    colLabel.Value = colCode.Value
                 Case ECardBookGrpCriteria.ECBGCCardNumber
                     colCode.SQLToVB(myResult.rdoColumns("InfoCard").Value)
+                    colLabel.Value = colCode.Value
             End Select
 
             'Détermination du label du code colonne
@@ -617,9 +619,11 @@ Make_Quit:
                     colLabel.Value = GGlobal.FindBestValidityLabel(Ticket.Unit_CompanyCode.Value, Ticket.Unit_Code.Value, TicketUsage)
 
                 Case ECardBookGrpCriteria.ECBGCTicket
-                    ' With detail on, the label is not set here.
+                    ' With detail on, the label is left empty here.
                     If Not detail Then
                         colLabel.Value = Ticket.Label.Value
+                    Else
+                        colLabel.Value = String.Empty
                     End If
 
                 Case ECardBookGrpCriteria.ECBGCDate, ECardBookGrpCriteria.ECBGCCardCompany, ECardBookGrpCriteria.ECBGCCardNumber

@@ -188,6 +188,7 @@ Public Class GReportRefUnitBook
 
         ' Recupere les tmp period si calandre choisie
         If Not CalendarCode Is Nothing Then Make = GGlobal.MakeTMPPeriods(Company, CalendarCode, CritStr)
+        If Not Make Then Exit Function
 
         ' These flags say whether any grouping level needs contract customer data. They decide,
         ' together with the contract filters, whether Clients is loaded and checked per row.
@@ -384,6 +385,7 @@ Public Class GReportRefUnitBook
         If Not Make Then Exit Function
 
         Make = GGlobal.MakeTS(Company, Stats, Accs, Types, Tickets, Ts)
+        If Not Make Then Exit Function
         Make = GGlobal.MakeRefUnits(Company, refUnit, RefUnits)
 
         ' Col2, Col4 and Col6 receive the label lists for levels one, two and three. FillData's
@@ -516,7 +518,7 @@ Public Class GReportRefUnitBook
 
                         ' The amount is converted only when a second currency exists. If the
                         ' conversion fails, Make becomes False and the loop ends after this row.
-                        ' euroAmount then keeps its previous value for the row inserted next.
+                        ' That row is then not inserted.
                         If Not GDataGDGlobal_definst.GD.SecondCurrency Is Nothing Then
                             Make = GDataGDGlobal_definst.GD.MainCurrency.Convert(MyRoot.Amount.Value, GDataGDGlobal_definst.GD.SecondCurrency, ctt)
                             If Make Then
@@ -577,7 +579,7 @@ Public Class GReportRefUnitBook
 
                         ' Each kept row is inserted as its own record in the work table. A failed
                         ' insert stops the whole loop.
-                        Make = MyRoot.AddNew(True)
+                        If Make Then Make = MyRoot.AddNew(True)
 
                         If Make Then
                             counter = counter + 1
@@ -619,7 +621,7 @@ Public Class GReportRefUnitBook
                 colLabel.Value = GDataGDGlobal_definst.GD.MainCurrency.FormatCurrency(myResult.rdoColumns("TicketPrice").Value, True)
 
             Case ESaleBookGrpCriteria.ESBGCVoucher
-                colCode.SQLToVB(myResult.rdoColumns("Voucher"))
+                colCode.SQLToVB(myResult.rdoColumns("Voucher").Value)
                 PriceGroup.Value = colCode.Value
 
             Case ESaleBookGrpCriteria.ESBGCTime

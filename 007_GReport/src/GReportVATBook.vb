@@ -187,11 +187,13 @@ Public Class GReportVATBook
         'on fait la table des périodes de ventes concernées
         If Not CalendarCode Is Nothing Then
             Success = MakeTMPPeriods(Company, CalendarCode, calendarPeriods)
+            If Not Success Then Exit Function
         End If
         '------------------------
         ' delete tmp table
         '-------------------------
         Success = MRSaleBook.DeleteAllGRVATBook(True)
+        If Not Success Then Exit Function
 
         ' These flags mark groupings that read customer data from Clients in FillData. If any of
         ' them is set, Clients must be loaded and rows with unknown customers are dropped.
@@ -444,6 +446,7 @@ Public Class GReportVATBook
 
         ' MakeTS fills LabelList with the ticket labels used as the row key in the loop below.
         Success = MakeTS(Company, Stats, Accs, Types, Tickets, LabelList)
+        If Not Success Then Exit Function
 
         ' build first grouping criteria label collection
         Success = MakeColLabel(Col2, Company, grp1)
@@ -1018,7 +1021,7 @@ Public Class GReportVATBook
                 Case EGraphicType.EGTBars
                     GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;SIDEBYSIDE"
                 Case EGraphicType.EGTPie
-                    GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;LINE"
+                    GRI.CR.GraphType(0) = "REPORTHDR.0.4;0;PIE"
             End Select
             ' A chart also sets the report footer format, and FGraph tells the report which layout
             ' to use.

@@ -17,7 +17,7 @@ Public Class TermBooksTest
         Dim book As New GReport.GReportTermBook
         Assert.True(book.Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
                               first, last, True, Nothing, Report.Bar()), GB.Error.ToString())
-        Assert.Equal({"HOTEL|V100|1|DAY01|3|60|0|0|0|0", "HOTEL|V100|2||0|0|0|0|0|20", "HOTEL|V100|2||0|0|0|0|40|0", "HOTEL|V101|3|DAY1|0|0|1|20|0|0"},
+        Assert.Equal({"HOTEL|V100|1|DAY01|3|60|0|0|0|0", "HOTEL|V100|2||0|0|0|0|0|20", "HOTEL|V100|2||0|0|0|0|40|0", "HOTEL|V101|3|DAY01|0|0|1|20|0|0"},
                      Report.Rows("SELECT ContractCustomerCode, Voucher, OperationType, Ticket, Quantity, Amount, OrderQuantity, OrderAmount, TermAmount, CashAmount FROM TermBook ORDER BY Voucher, OperationType, TermAmount"))
         book.Header(company, "01", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Report.Crit("HOTEL"), Nothing, Nothing, Nothing, first, last, Nothing)
         book.Edit(company, file, True, True, New GBString(""), Nothing, EGraphicType.EGTNone)
@@ -78,6 +78,28 @@ Public Class TermBooksTest
         Assert.True(New GReport.GReportTermBook().Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
                     Nothing, Nothing, Report.Day("2025-12-01"), Report.Day("2025-12-31"), False, Nothing, Report.Bar()), GB.Error.ToString())
         Assert.Equal({"12|2|40", "|1|20"}, Report.Rows("SELECT Info, Quantity, Amount FROM TermBook WHERE OperationType = 1 ORDER BY Info DESC"))
+    End Sub
+
+    ''' <summary>Edit keeps the detail flag and the validity-date caption beside the graph flag and the symbol place, and asks for the pie it is given.</summary>
+    <Fact>
+    Public Sub EditKeepsEveryFormulaAndDrawsThePie()
+        Report.Start()
+        Dim company As New GData.GCompany
+        Assert.True(GData.GDGlobal.GD.FindCompany(New GBString("01"), company))
+        Dim first As GBDate = Report.Day("2025-12-01"), last As GBDate = Report.Day("2025-12-31")
+        Dim book As New GReport.GReportTermBook
+        Assert.True(book.Make(company, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                              first, last, True, Nothing, Report.Bar()), GB.Error.ToString())
+        book.Header(company, "01", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, first, last, Nothing)
+        book.Edit(company, GUI.GReportViewer.DestinationEnum.eFile, True, True, New GBString(""), Nothing, EGraphicType.EGTPie)
+        Dim text As String = Report.Printed("TermBookEuro")
+        Assert.Contains("FDetailCmd='1'", text)
+        Assert.Contains("FGH3ValidityDate=", text)
+        Assert.Contains("FGraph='TRUE'", text)
+        Assert.Contains("FSymbolPlace=", text)
+        Dim gri = GetType(GReport.GGReport).Assembly.GetType("GReport.GGlobal").GetField("GRI").GetValue(Nothing)
+        Dim doc = CType(GetType(GReport.GGReport).GetField("CR", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(gri), GUI.GReportDoc)
+        Assert.Equal("REPORTHDR.0.4;0;PIE", doc.GraphType(0))
     End Sub
 
 End Class
