@@ -557,8 +557,9 @@ Public Class GReportAnomaliesBook
 
 
         ' The report file name comes from the Report key of the ReportAnomaliesBook section. When
-        ' the key is missing, the path is G7Path followed by "\" alone.
+        ' the key is missing, nothing is printed.
         Suc = GGlobal.Config.ReadString("ReportAnomaliesBook", "Report", String.Empty, reportname, False)
+        If Not Suc Then Exit Sub
         GGlobal.GRI.CR.ReportFileName = UpgradeSupport.GBasicGBGlobal_definst.GB.G7Path & "\" & reportname
         GGlobal.GRI.CR.Destination = 0
         GGlobal.GRI.CR.WindowState = System.Windows.Forms.FormWindowState.Maximized
