@@ -1109,6 +1109,7 @@ Public Class GReportCancelBook
         Else
             Res = GGlobal.Config.ReadString("ReportCancelBook", "ReportEuroSimple", String.Empty, ReportName, False)
         End If
+        If Not Res Then Exit Sub
 
         If CalendarCode IsNot Nothing Then
             GGlobal.GRI.CR.FFormulas(Col + 18) = "FCalendarCode='" & CalendarCode.Value & "'"
