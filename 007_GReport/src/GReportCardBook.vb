@@ -883,6 +883,7 @@ Make_Quit:
             End If
 
         End If
+        If Not result Then Exit Sub
 
         ' The file name comes from the ReportCardBook section of the config, with one key for each
         ' combination of detail and card type.
