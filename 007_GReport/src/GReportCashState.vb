@@ -466,8 +466,9 @@ Public Class GReportCashState
         GRI.CR.ParameterFields(0) = "PMode;" & Mode & ";TRUE"
 
         ' The report file name comes from the ReportCashState/Report setting and is joined to
-        ' G7Path. An empty setting leaves only the folder path.
+        ' G7Path. Without the setting nothing is printed.
         Ret = [Config].ReadString("ReportCashState", "Report", String.Empty, FileN, False)
+        If Not Ret Then Exit Sub
         GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & FileN
 
         GRI.CR.Destination = destination
