@@ -455,9 +455,10 @@ Public Class GReportCrowdsBook
         ' IIf yields 1 or 0, so the formula value is '1' or '0'.
         GGlobal.GRI.CR.FFormulas(CShort(pos + 7)) = "FDetailGroup='" & IIf(DetailGroup = True, 1, 0) & "'"
 
-        ' strTitle receives the report file name, which is used for ReportFileName below. It stays
-        ' empty when the setting is absent.
+        ' strTitle receives the report file name, which is used for ReportFileName below. Without
+        ' the setting nothing is printed.
         blnResult = GGlobal.Config.ReadString("ReportCrowdsBook", "Report", String.Empty, strTitle, False)
+        If Not blnResult Then Exit Sub
 
 
         If Not Graph = GDeclaration.EGraphicType.EGTNone Then
