@@ -154,8 +154,9 @@ Public Class GReportDeskStockStateBook
 		End If
 		GGlobal.GRI.CR.FFormulas(13) = "FCodeAlpha='" & SCurrency & "'"
 		GGlobal.GRI.CR.FFormulas(14) = "FFormat='" & GDataGDGlobal_definst.GD.MainCurrency.CFormat.VBtoCR & "'"
-		' With no configured entry the name stays empty, and the path ends in "\".
+		' With no configured entry nothing is printed.
 		R = GGlobal.Config.ReadString("ReportDeskStockStateBook", "Report", String.Empty, ReportFileName, False)
+		If Not R Then Exit Sub
 		GGlobal.GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & ReportFileName
 		GGlobal.GRI.CR.Destination = destination
 		GGlobal.GRI.CR.WindowState = System.Windows.Forms.FormWindowState.Maximized
