@@ -1535,8 +1535,9 @@ Public Class GReportFreeBook
 
         If Detail Then
             ' Detail and summary use different report files named in configuration. If the entry
-            ' is missing, rFileName stays empty and the path is just the folder.
+            ' is missing, nothing is printed.
             Res = Config.ReadString("ReportFreeBook", "Report", String.Empty, rFileName, False)
+            If Not Res Then Exit Sub
             GRI.CR.FFormulas(Section + 9) = "FGH1Ticket='" & GB.VBtoCR(MMessage.FindMessage(14, 1)) & "'"
             GRI.CR.FFormulas(Section + 10) = "FGH1Label='" & GB.VBtoCR(MMessage.FindMessage(14, 2)) & "'"
             GRI.CR.FFormulas(Section + 11) = "FGH1NumTicket='" & GB.VBtoCR(MMessage.FindMessage(14, 24)) & "'"
@@ -1554,6 +1555,7 @@ Public Class GReportFreeBook
             GRI.CR.FFormulas(Section + 15) = "FGH1PriceGroup='" & GB.VBtoCR(MMessage.FindMessage(14, 28)) & "'"
         Else
             Res = Config.ReadString("ReportFreeBook", "ReportSimple", String.Empty, rFileName, False)
+            If Not Res Then Exit Sub
         End If
 
         If Graph <> 0 Then
