@@ -722,6 +722,7 @@ Public Class GReportListPayment
 
         ' The report file name comes from the ReportEuro key and is joined to G7Path below.
         Res = Config.ReadString("ReportListPayment", "ReportEuro", String.Empty, Repfile, False)
+        If Not Res Then Exit Sub
 
         ' Any nonzero Graph turns on the chart, but only Bars and Pie set a graph type.
         If CInt(Graph) Then
