@@ -213,6 +213,7 @@ Public Class GReportModelStockStateBook
 
 
         Ok = Config.ReadString("ReportModelStockStateBook", "Report", String.Empty, OutputFileName, False)
+        If Not Ok Then Exit Sub
 
         GRI.CR.ReportFileName = GB.G7Path & "\" & OutputFileName
         GRI.CR.Destination = destination
