@@ -1172,6 +1172,7 @@ Public Class GReportMoreInfoBook
 
         'récuperation du progId de l'état
         CoefFound = Config.ReadString("ReportMoreInfoBook", "Report", String.Empty, ReportFileName, False)
+        If Not CoefFound Then Exit Sub
         GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & ReportFileName
 
         ' The date flags are set only in detail mode. Outside it FNbGrp is sent as 0.
