@@ -156,6 +156,7 @@ Public Class GReportPrintedOnDesk
     GRI.CR.FFormulas(15) = "FRFGeneral='" & UpgradeSupport.GBasicGBGlobal_definst.GB.VBtoCR(MMessage.FindMessage(30, 4)) & "'"
 
     lRead = Config.ReadString("ReportPrintedOnDeskBook", "Report", String.Empty, lStSReq, False)
+    If Not lRead Then Exit Sub
     GRI.CR.ReportFileName = UpgradeSupport.GBasicGBGlobal_definst.GB.G7Path & "\" & lStSReq
 
     GRI.CR.Destination = destination
