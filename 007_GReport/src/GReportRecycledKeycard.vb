@@ -418,6 +418,7 @@ Public Class GReportRecycledKeycard
 
         'Report Name Root
         Ok = GGlobal.Config.ReadString("ReportRecycledKeycard", "ReportAccount", String.Empty, myKey, False)
+        If Not Ok Then Exit Sub
 
         'Define the file name
         GGlobal.GRI.CR.ReportFileName = UpgradeSupport.GBasicGBGlobal_definst.GB.G7Path & "\" & myKey
