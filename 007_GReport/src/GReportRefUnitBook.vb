@@ -1128,6 +1128,7 @@ Public Class GReportRefUnitBook
             GRI.CR.FFormulas(EchelleF + 13) = "FDetailGroup='" & IIf(DetailGroup, 1, 0) & "'"
 
         End If
+        If Not MakeThePrint Then Exit Sub
 
         ' The report file is taken relative to the G7Path folder.
         GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & COFile
