@@ -144,9 +144,10 @@ Public Class GReportSCancelBook
         End If
         GRI.CR.FFormulas(24) = "FGH1PriceGroup='" & MMessage.FindMessage(6, 11) & "'"
         GRI.CR.FFormulas(25) = "FSymbolPlace='" & IIf(GDataGDGlobal_definst.GD.MainCurrency.SymbolFirst.Value, "Before", "After") & "'"
-        ' An empty setting leaves the path ending in a backslash.
+        ' Without the setting nothing is printed.
         b = Config.ReadString("ReportSCancelBook", "ReportEuro", _
             String.Empty, FileName, False)
+        If Not b Then Exit Sub
         GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & FileName
         GRI.CR.Destination = destination
         GRI.InitCR()
