@@ -364,6 +364,7 @@ Public Class GReportSFreeBook
                 ret = GGlobal.Config.ReadString("ReportSFreeBook", "ReportDetailed2Info", String.Empty, myReport, False)
             End If
         End If
+        If Not ret Then Exit Sub
 
         GGlobal.GRI.CR.ReportFileName = GBasic.GBGlobal.GB.G7Path + "\" + myReport
         GGlobal.GRI.CR.Destination = destination
