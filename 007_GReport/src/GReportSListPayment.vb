@@ -262,6 +262,7 @@ Public Class GReportSListPayment
 		GGlobal.GRI.CR.FFormulas(23) = "FSymbolPlace='" & IIf(GDataGDGlobal_definst.GD.MainCurrency.SymbolFirst.Value, "Before", "After") & "'"
 		
         RecordRSOK = GGlobal.Config.ReadString("ReportSListPayment", "ReportEuro", String.Empty, Title, False)
+		If Not RecordRSOK Then Exit Sub
 		GGlobal.GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & Title
 		
 		GGlobal.GRI.CR.Destination = destination
