@@ -152,6 +152,7 @@ Public Class GReportSListTerm
 		GGlobal.GRI.CR.FFormulas(19) = "FSymbolPlace='" & IIf(GDataGDGlobal_definst.GD.MainCurrency.SymbolFirst.Value, "Before", "After") & "'"
 		
         RecordRSOK = GGlobal.Config.ReadString("ReportSListTerm", "ReportEuro", String.Empty, Title, False)
+		If Not RecordRSOK Then Exit Sub
 		GGlobal.GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & Title
 		
 		GGlobal.GRI.CR.Destination = destination
