@@ -384,6 +384,7 @@ Public Class GReportSTermBook
             ' The report file name comes from the ReportEuro key in the ReportSTermBook section,
             ' with an empty default, and is joined to the application path.
             Result = Config.ReadString("ReportSTermBook", "ReportEuro", "", NomRPT, False)
+            If Not Result Then Exit Sub
             GRI.CR.ReportFileName = GB.G7Path & "\" & NomRPT
             GRI.CR.Destination = destination
             ' All formulas, the file name and the destination are set before InitCR, and Action =
