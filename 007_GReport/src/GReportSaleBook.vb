@@ -911,6 +911,7 @@ Public Class GReportSaleBook
 		Else 
 			Temp = GGlobal.Config.ReadString("ReportSaleBook", "ReportEuroSimple", "", FileName, False)
 		End If
+		If Not Temp Then Exit Sub
 		If Graph <> EGraphicType.EGTNone Then
 			Select Case Graph
 				Case EGraphicType.EGTBars
