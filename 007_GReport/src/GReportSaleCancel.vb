@@ -335,6 +335,7 @@ Public Class GReportSaleCancel
         GRI.CR.FFormulas(Path + 7) = "FGH1UnitPrice='" & GB.VBtoCR(MMessage.FindMessage(32, 21)) & "'"
 
         Res = Config.ReadString("ReportSaleCancel", "Report", String.Empty, Title, False)
+        If Not Res Then Exit Sub
         
         Dim TextSymbol As String
     
