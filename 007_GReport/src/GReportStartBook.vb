@@ -177,6 +177,7 @@ Public Class GReportStartBook
         Gglobal.Gri.CR.set_FFormulas(formulaIndex + 6, "FFormat='" & GDataGDGlobal_definst.GD.MainCurrency.CFormat.VBtoCR & "'")
         Gglobal.Gri.CR.set_FFormulas(formulaIndex + 7, "FSymbolPlace='" & IIf(GDataGDGlobal_definst.GD.MainCurrency.SymbolFirst.Value, "Before", "After") & "'")
         ret = Gglobal.Config.ReadString("ReportStartBook", "Report", String.Empty, defreport, False)
+        If Not ret Then Exit Sub
         Gglobal.Gri.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & defreport
         Gglobal.Gri.CR.Destination = destination
         Gglobal.Gri.CR.WindowState = Windows.Forms.FormWindowState.Maximized
