@@ -1098,6 +1098,7 @@ ByRef DateEnd As GBasic.GBDate)
             ' The report file name is read from the configuration, section ReportStockControlBook,
             ' key Report, and joined to G7Path below.
             flagReturn = GGlobal.Config.ReadString("ReportStockControlBook", "Report", String.Empty, ReportName, False)
+            If Not flagReturn Then Exit Sub
 
             ' Report file name.
             .ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & ReportName
