@@ -145,6 +145,7 @@ Public Class GReportStockStateBook
         GGlobal.GRI.CR.FFormulas(15) = "FSymbolPlace='" & IIf(UpgradeSupport.GDataGDGlobal_definst.GD.MainCurrency.SymbolFirst.Value, "Before", "After") & "'"
 
         PBCont = GGlobal.Config.ReadString("ReportStockStateBook", "Report", String.Empty, reportName, False)
+        If Not PBCont Then Exit Sub
         GGlobal.GRI.CR.ReportFileName = UpgradeSupport.GBasicGBGlobal_definst.GB.G7Path & "\" & reportName
 
         GGlobal.GRI.CR.Destination = destination
