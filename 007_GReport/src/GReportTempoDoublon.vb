@@ -106,8 +106,9 @@ Public Class GReportTempoDoublon
         GGlobal.GRI.CR.FFormulas(13) = "FGHAmount='" + GBasicGBGlobal_definst.GB.VBtoCR(GGlobal.MMessage.FindMessage(20, ELabel.ELAmount)) + "'"
         GGlobal.GRI.CR.FFormulas(14) = "FGFTotal='" + GBasicGBGlobal_definst.GB.VBtoCR(GGlobal.MMessage.FindMessage(20, ELabel.ELTotal)) + "'"
         Dim Ret As Boolean
-        ' If the key is missing, C stays empty and the file name becomes the folder path alone.
+        ' If the key is missing, nothing is printed.
         Ret = GGlobal.Config.ReadString("ReportTempoDoublon", "Report", String.Empty, C, False)
+        If Not Ret Then Exit Sub
         GGlobal.GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & C
         GGlobal.GRI.CR.WindowState = System.Windows.Forms.FormWindowState.Maximized
 
