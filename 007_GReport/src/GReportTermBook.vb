@@ -1098,6 +1098,7 @@ Public Class GReportTermBook
         ' The report file name is read from the ReportTermBook section, key ReportEuro, and joined
         ' to G7Path below.
         ret = GGlobal.Config.ReadString("ReportTermBook", "ReportEuro", String.Empty, report, False)
+        If Not ret Then Exit Sub
 
         If Graph <> GDeclaration.EGraphicType.EGTNone Then
             ' Graph types other than bars and pie leave GraphType unchanged.
