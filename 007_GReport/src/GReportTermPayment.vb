@@ -382,6 +382,7 @@ Public Class GReportTermPayment
         ' The report file name comes from section ReportListPayment, key ReportTermEuro, with an
         ' empty default, and is joined to G7Path below.
         OK = GGlobal.Config.ReadString("ReportListPayment", "ReportTermEuro", String.Empty, pathini, False)
+        If Not OK Then Exit Sub
         ' Any non-zero graph type turns the graph on. Only bars and pie set a graph type.
         If Graph Then
             Select Case Graph
