@@ -1013,6 +1013,7 @@ Public Class GReportVATBook
 
         'on recupère le nom du report
         Success = Config.ReadString("ReportVATBook", "Report", String.Empty, ReportName, False)
+        If Not Success Then Exit Sub
 
         ' Graph is compared with 0 here, not with EGTNone.
         If Not Graph = 0 Then
