@@ -176,6 +176,7 @@ Public Class GReportCheckTicketNumber
         ' Edit of the report
         Dim RC As Short
         RC = Config.ReadString("ReportCheckTicketNumber", "Report", String.Empty, File, False)
+        If RC = 0 Then Exit Sub
 
         GRI.CR.ReportFileName = GB.G7Path & "\" & File
 
