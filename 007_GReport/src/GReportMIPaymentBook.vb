@@ -758,6 +758,7 @@ Public Class GReportMIPaymentBook
         ' The report file name comes from the configuration, key Report in section
         ' ReportMIPaymentBook, and is taken relative to G7Path.
         Res = GGlobal.Config.ReadString("ReportMIPaymentBook", "Report", String.Empty, cr, False)
+        If Res = 0 Then Exit Sub
 
         GGlobal.GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" + cr
 
