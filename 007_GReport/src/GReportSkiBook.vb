@@ -624,8 +624,9 @@ Public Class GReportSkiBook
         GGlobal.GRI.CR.FFormulas(19) = "FGHSeason='" & UpgradeSupport.GBasicGBGlobal_definst.GB.VBtoCR(GGlobal.MMessage.FindMessage(17, 25)) & "'"
 
         ' The report file name is read from the "Report" key of the "ReportSkiBook" section.
-        ' SFileName stays empty if the key is missing.
+        ' Nothing is printed if the key is missing.
         retour = CShort(Config.ReadString("ReportSkiBook", "Report", String.Empty, SFileName, False))
+        If retour = 0 Then Exit Sub
 
         'Déterminer le nom du fichier .rpt du rapport
         GGlobal.GRI.CR.ReportFileName = UpgradeSupport.GBasicGBGlobal_definst.GB.G7Path & "\" & SFileName
