@@ -1413,6 +1413,7 @@ Public Class GReportTempoBook
 
         'Print criterias
         Ret = CType(GGlobal.Config.ReadString("ReportTempoBook", "Report", String.Empty, StrConfigFile, False), Short)
+        If Ret = 0 Then Exit Sub
         ' StrConfigFile was filled by ReadString from the ReportTempoBook/Report entry. The report
         ' file is looked up under G7Path.
         GGlobal.GRI.CR.ReportFileName = GBasicGBGlobal_definst.GB.G7Path & "\" & StrConfigFile
