@@ -698,7 +698,7 @@ Public Class GReportTempoBook
                     End Select
                 End If
 
-                sSQL = sSQL & " FROM ReceiveTempo as R , SendTempo as S"
+                sSQL = sSQL & " FROM ReceiveTempo as R WHERE EXISTS (SELECT * FROM SendTempo as S"
                 sSQL = sSQL & " WHERE "
                 Select Case grp1
                     Case ETempoBookGrpCriteria.ETBGCCashdesk
@@ -748,71 +748,71 @@ Public Class GReportTempoBook
                     End Select
                 End If
                 'and InfoCardDet in both table
-                sSQL = sSQL & " AND R.InfoCardDet = S.InfoCardDet"
+                sSQL = sSQL & " AND R.InfoCardDet = S.InfoCardDet)"
 
                 'UNION : send desk but no receive desk
-                sSQL = sSQL & ") UNION (SELECT "
-                ' The key columns come from R. They are equal to S's through the join, so the row
+                sSQL = sSQL & ") UNION ALL (SELECT "
+                ' The key columns come from S. They are equal to R's in the EXISTS, so the row
                 ' lands under the same group as its receive row.
                 sSQL = sSQL & " 0 , 0 ,  S.Quantity , Send "
                 If Detail Then
                     'detail -> CHAMP INFOCARDDET
-                    sSQL = sSQL & ",R.InfoCardDet "
+                    sSQL = sSQL & ",S.InfoCardDet "
                 End If
                 'Col1
                 Select Case grp1
                     Case ETempoBookGrpCriteria.ETBGCCashdesk
-                        sSQL = sSQL & ", R.CashDeskCode"
+                        sSQL = sSQL & ", S.CashDeskCode"
                     Case ETempoBookGrpCriteria.ETBGCCashDeskModel
-                        sSQL = sSQL & ", R.CashDeskModelCode"
+                        sSQL = sSQL & ", S.CashDeskModelCode"
                     Case ETempoBookGrpCriteria.ETBGCUser
-                        sSQL = sSQL & ", R.UserCode"
+                        sSQL = sSQL & ", S.UserCode"
                     Case ETempoBookGrpCriteria.ETBGCDate
-                        sSQL = sSQL & ", R.AccountingDate"
+                        sSQL = sSQL & ", S.AccountingDate"
                     Case ETempoBookGrpCriteria.ETBGCCompany
-                        sSQL = sSQL & ", R.CompanyCode"
+                        sSQL = sSQL & ", S.CompanyCode"
                     Case ETempoBookGrpCriteria.ETBGCCardNumber
-                        sSQL = sSQL & ", R.CardNumber"
+                        sSQL = sSQL & ", S.CardNumber"
                 End Select
                 'Col2
                 If nbrGrp > 1 Then
                     Select Case grp2
                         Case ETempoBookGrpCriteria.ETBGCCashdesk
-                            sSQL = sSQL & ", R.CashDeskCode"
+                            sSQL = sSQL & ", S.CashDeskCode"
                         Case ETempoBookGrpCriteria.ETBGCCashDeskModel
-                            sSQL = sSQL & ", R.CashDeskModelCode"
+                            sSQL = sSQL & ", S.CashDeskModelCode"
                         Case ETempoBookGrpCriteria.ETBGCUser
-                            sSQL = sSQL & ", R.UserCode"
+                            sSQL = sSQL & ", S.UserCode"
                         Case ETempoBookGrpCriteria.ETBGCDate
-                            sSQL = sSQL & ", R.AccountingDate"
+                            sSQL = sSQL & ", S.AccountingDate"
                         Case ETempoBookGrpCriteria.ETBGCCompany
-                            sSQL = sSQL & ", R.CompanyCode"
+                            sSQL = sSQL & ", S.CompanyCode"
                         Case ETempoBookGrpCriteria.ETBGCCardNumber
-                            sSQL = sSQL & ", R.CardNumber"
+                            sSQL = sSQL & ", S.CardNumber"
                     End Select
                 End If
                 'Col3
                 If nbrGrp > 2 Then
                     Select Case grp3
                         Case ETempoBookGrpCriteria.ETBGCCashdesk
-                            sSQL = sSQL & ", R.CashDeskCode"
+                            sSQL = sSQL & ", S.CashDeskCode"
                         Case ETempoBookGrpCriteria.ETBGCCashDeskModel
-                            sSQL = sSQL & ", R.CashDeskModelCode"
+                            sSQL = sSQL & ", S.CashDeskModelCode"
                         Case ETempoBookGrpCriteria.ETBGCUser
-                            sSQL = sSQL & ", R.UserCode"
+                            sSQL = sSQL & ", S.UserCode"
                         Case ETempoBookGrpCriteria.ETBGCDate
-                            sSQL = sSQL & ", R.AccountingDate"
+                            sSQL = sSQL & ", S.AccountingDate"
                         Case ETempoBookGrpCriteria.ETBGCCompany
-                            sSQL = sSQL & ", R.CompanyCode"
+                            sSQL = sSQL & ", S.CompanyCode"
                         Case ETempoBookGrpCriteria.ETBGCCardNumber
-                            sSQL = sSQL & ", R.CardNumber"
+                            sSQL = sSQL & ", S.CardNumber"
                     End Select
                 End If
 
                 ' This part also needs a matching receive row, so here send figures appear only
                 ' for cards that have sales on the same keys. Sends with no sale come from the NOT
                 ' EXISTS part below.
-                sSQL = sSQL & " FROM ReceiveTempo as R , SendTempo as S "
+                sSQL = sSQL & " FROM SendTempo as S WHERE EXISTS (SELECT * FROM ReceiveTempo as R "
                 sSQL = sSQL & "WHERE "
                 Select Case grp1
                     Case ETempoBookGrpCriteria.ETBGCCashdesk
@@ -861,13 +861,13 @@ Public Class GReportTempoBook
                     End Select
                 End If
                 'and InfoCardDet in both table
-                sSQL = sSQL & " and R.InfoCardDet = S.InfoCardDet"
+                sSQL = sSQL & " and R.InfoCardDet = S.InfoCardDet)"
 
             End If
 
             'UNION 
             'if send but no receive
-            sSQL = sSQL & ") UNION ( SELECT  "
+            sSQL = sSQL & ") UNION ALL ( SELECT  "
             ' This part and the next run in both modes. Send rows with no receive row on the same
             ' keys come first, then receive rows with no send row. Together with the parts above,
             ' every row of either table reaches the report.
@@ -984,7 +984,7 @@ Public Class GReportTempoBook
             End If
 
             'if receive but no send
-            sSQL = sSQL & " ) ) UNION ( SELECT  "
+            sSQL = sSQL & " ) ) UNION ALL ( SELECT  "
             sSQL = sSQL & " R.Quantity as QuantityR, Receive, 0, 0 "
             If Detail Then
                 'detail -> CHAMP INFOCARDDET

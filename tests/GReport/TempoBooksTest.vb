@@ -22,6 +22,10 @@ Public Class TempoBooksTest
         Dim text As String = Report.Window()
         Assert.Contains("PNbGrp;2;TRUE", text)
         Assert.Contains("ADMIN | Administrator  | 1234567 |  |  |  |  | 3 | 50 | 2 | -40", text)
+        ' in detail, each credit on a row of its own: the two equal credits of 20 both
+        book = New GReport.GReportTempoBook
+        Assert.True(book.Make(New GBString("01"), Nothing, Nothing, Nothing, Nothing, Nothing, first, last, g1, g2, g2, True), GB.Error.ToString())
+        Assert.Equal({"0|0|1|10", "0|0|1|20", "0|0|1|20", "2|-40|0|0"}, Report.Rows("SELECT QuantityR, Receive, QuantityS, Send FROM TempoBook ORDER BY QuantityR, Send"))
 
         ' the two credits of bar code BC0001, and the run that ends the set whole: BC0003 credited at 09:30 and at 09:35
         Assert.True(GAccount.GA.ExecuteQuery("INSERT INTO CreditTemposki VALUES ('01', '01D120250115080000', 4, '2025-01-15 09:30:00', '1234567', 'BC0003', 15), ('01', '01D120250115080000', 5, '2025-01-15 09:35:00', '1234567', 'BC0003', 15)"), GB.Error.ToString())
