@@ -92,7 +92,7 @@ Public Class GReportTicketDetailList
             req = req & "," & ProrataPrice.VBtoSQL(GGlobal.MDB.BaseType)
             req = req & "," & Discount.VBtoSQL(GGlobal.MDB.BaseType)
             req = req & "," & Valid.VBtoSQL(GGlobal.MDB.BaseType)
-            req = req & "," & Duration
+            req = req & "," & Duration.ToString(Globalization.CultureInfo.InvariantCulture)
             req = req & "," & DurationUnit
             req = req & "," & ValidityDateType
             req = req & "," & ValidityDate.DateVBtoSQL(GGlobal.MDB.BaseType)

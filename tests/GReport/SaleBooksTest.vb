@@ -109,6 +109,18 @@ Public Class SaleBooksTest
         Assert.Contains("FTitle='Tariffs'", printed)
         Assert.Contains("PIsOtherConfigSuppliers;False", printed)
         Assert.Contains("DAY | 1 | 1 | Day pass | ADULT | Adult", printed)
+        ' a tariff of one and a half days, listed where the decimal separator is a comma
+        Dim data As String = GB.GPath & "/DB/GData.mdb", culture = Threading.Thread.CurrentThread.CurrentCulture
+        Sql(data, "UPDATE PriceGroupTicket SET Duration = 1.5")
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
+        Try
+            Assert.True(GReport.GReportTicketDetailList.Make(Company(), "SELECT T.CompanyCode, T.Code, T.MinUnit, T.MaxUnit, T.Label, G.Label AS PriceGroupLabel, P.* FROM Ticket T, PriceGroupTicket P, PriceGroup G" &
+                " WHERE P.CompanyCode = T.CompanyCode AND P.Ticket_Code = T.Code AND P.Ticket_MinUnit = T.MinUnit AND G.CompanyCode = P.PriceGroup_CompanyCode AND G.Code = P.PriceGroup_Code"), GB.Error.ToString())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            Sql(data, "UPDATE PriceGroupTicket SET Duration = 1")
+        End Try
+        Assert.Equal({"DAY|1.5"}, Report.Rows("SELECT Ticket_Code, Duration FROM TicketDetailList"))
         Assert.True(GReport.GReportUnitList.Make(Company(), "SELECT CompanyCode, Code AS ReportCode, Code AS UnitCode, Label, RefUnit, NumberOfRefUnit, Usage FROM Validity"), GB.Error.ToString())
         Assert.Equal({"D|D|One day|0|1|1"}, Report.Rows("SELECT Code, UnitCode, Label, RefUnit, NumberOfRefUnit, Usage FROM UnitList"))
         GReport.GReportUnitList.Edit(Company(), GUI.GReportViewer.DestinationEnum.eFile, "Units", GB.G7Path & "\DesignReport\UnitList.rpt", New List(Of String) From {"FTitle='Units'"})
