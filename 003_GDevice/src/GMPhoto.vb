@@ -10,9 +10,9 @@ Public Class GMPhoto
 
         Const Domain As String = "Camera"
 
-        ' A camera is created only when ReadString returns True for existCamera. NumDriver
+        ' A camera is created only when existCamera is present and not 0. NumDriver
         ' defaults to 0.
-        If GDevI.Config.ReadString(Domain, "existCamera", "", buf) Then
+        If GDevI.Config.ReadString(Domain, "existCamera", "", buf) AndAlso Val(buf) <> 0 Then
             GDevI.Config.ReadLong(Domain, "NumDriver", 0, value)
             mvarCamera = New GCamera(value)
         End If

@@ -31,6 +31,17 @@ Public Class GGDeviceTest
         Assert.Equal(2, GPT.FindPT().PaymentLinks.Length)
         Assert.False(dev.TouchScreenIsUsed())
         Assert.True(dev.FiscalDevice.IsEnabled)
+        ' a camera set off in the settings (ExistCamera=0) is not found, as in a new process
+        Dim ini As String = Device.Native(GB.GLocalPath & "\LocalIni\" & GB.ActiveSeasonCode & "\GDevice.ini"), text As String = File.ReadAllText(ini)
+        Try
+            File.WriteAllText(ini, text.Replace("ExistCamera=1", "ExistCamera=0"))
+            dev.DeleteCamera()
+            Device.Reinit(dev)
+            Assert.False(dev.FindCamera(camera))
+        Finally
+            File.WriteAllText(ini, text)
+            Device.Reinit(dev)
+        End Try
     End Sub
 
     <Fact>
