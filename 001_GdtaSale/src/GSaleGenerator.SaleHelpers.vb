@@ -377,12 +377,10 @@ Partial Public Class GSaleGenerator
         ref2.ContactID.Value = ord.Contact_ContactID.Value
 
         For Each t As GDta.GTicketItem In ticks
-            ' Tickets without a contact are skipped. A ticket fails only when both its contact ID
-            ' and its company code differ from the order item's.
+            ' Tickets without a contact are skipped. A ticket fails when its contact ID or its
+            ' company code differs from the order item's.
             If Not String.IsNullOrEmpty(t.Contact_ContactID.Value) Then
-                If t.Contact_ContactID.Value = ref2.ContactID.Value Then
-                    'continue
-                ElseIf t.Contact_CompanyCode.Value = ref2.CompanyCode.Value Then
+                If t.Contact_ContactID.Value = ref2.ContactID.Value And t.Contact_CompanyCode.Value = ref2.CompanyCode.Value Then
                     'continue
                 Else
                     Return False
