@@ -99,8 +99,9 @@ Public Class SaleBooksTest
     <Fact>
     Public Sub TicketDetailAndUnitListsListWhatTheHostQueries()
         Report.Start()
-        Assert.True(GReport.GReportTicketDetailList.Make(Company(), "SELECT T.CompanyCode, T.Code, T.MinUnit, T.MaxUnit, T.Label, G.Label AS PriceGroupLabel, P.* FROM Ticket T, PriceGroupTicket P, PriceGroup G" &
-            " WHERE P.CompanyCode = T.CompanyCode AND P.Ticket_Code = T.Code AND P.Ticket_MinUnit = T.MinUnit AND G.CompanyCode = P.PriceGroup_CompanyCode AND G.Code = P.PriceGroup_Code"), GB.Error.ToString())
+        Dim tariffs As String = "SELECT T.CompanyCode, T.Code, T.MinUnit, T.MaxUnit, T.Label, G.Label AS PriceGroupLabel, P.* FROM Ticket T, PriceGroupTicket P, PriceGroup G" &
+            " WHERE P.CompanyCode = T.CompanyCode AND P.Ticket_Code = T.Code AND P.Ticket_MinUnit = T.MinUnit AND G.CompanyCode = P.PriceGroup_CompanyCode AND G.Code = P.PriceGroup_Code"
+        Assert.True(GReport.GReportTicketDetailList.Make(Company(), tariffs), GB.Error.ToString())
         ' the tariff's default support first (starred), then its other supports, its printing formats and extra informations
         Assert.Equal({"DAY|ADULT|Adult|VAT|CARD *" & vbCrLf & "PAPER" & vbCrLf & "|F1" & vbCrLf & "|MCOWN" & vbCrLf & "NAME" & vbCrLf},
                      Report.Rows("SELECT Ticket_Code, PriceGroup_Code, PriceGroup_Label, TaxCode, PSupports, PFormats, MoreInfos FROM TicketDetailList"))
@@ -114,8 +115,7 @@ Public Class SaleBooksTest
         Sql(data, "UPDATE PriceGroupTicket SET Duration = 1.5")
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
         Try
-            Assert.True(GReport.GReportTicketDetailList.Make(Company(), "SELECT T.CompanyCode, T.Code, T.MinUnit, T.MaxUnit, T.Label, G.Label AS PriceGroupLabel, P.* FROM Ticket T, PriceGroupTicket P, PriceGroup G" &
-                " WHERE P.CompanyCode = T.CompanyCode AND P.Ticket_Code = T.Code AND P.Ticket_MinUnit = T.MinUnit AND G.CompanyCode = P.PriceGroup_CompanyCode AND G.Code = P.PriceGroup_Code"), GB.Error.ToString())
+            Assert.True(GReport.GReportTicketDetailList.Make(Company(), tariffs), GB.Error.ToString())
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culture
             Sql(data, "UPDATE PriceGroupTicket SET Duration = 1")
